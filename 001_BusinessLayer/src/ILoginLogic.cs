@@ -1,0 +1,8 @@
+using DataLayer;
+namespace BusinessLayer
+{
+    interface ILoginLogic
+    {
+        LoginObject Login_Select(LoginObject obj);
+    }
+}
