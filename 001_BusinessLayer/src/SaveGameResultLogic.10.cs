@@ -15,7 +15,7 @@ namespace BusinessLayer
 	/// field, so calls on the same instance must not overlap; a method that opens it without
 	/// closing leaves it open for the next caller.
 	/// </summary>
-	public class SaveGameResultLogic
+	public partial class SaveGameResultLogic
 	{
 		/// <summary>
 		/// One connection per instance, taken when the object is built; every method below reuses

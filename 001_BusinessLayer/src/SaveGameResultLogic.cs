@@ -15,8 +15,6 @@ namespace BusinessLayer
 {
     public partial class SaveGameResultLogic
     {
-        private DataTable dt;
-        string settings_id;
 
         public Int64 FetchResultOfHead(string ConcatString, string settingId)
         {

@@ -12,10 +12,8 @@ namespace BusinessLayer
     /// shares the one connection field, and most of them replace the shared table field, so one
     /// instance should not serve two calls at once.
     /// </summary>
-    public class StrategyLogic : IStrategyLogic 
+    public partial class StrategyLogic : IStrategyLogic 
     {
-        DataTable dt;
-        SqlConnection con;
             
 
         #region Get Fetch_From_UserSetting_WithUserId_ByPriority in saved table

@@ -13,7 +13,7 @@ namespace BusinessLayer
     /// an instance must not run two calls at the same time. Each call opens con itself and closes
     /// it in finally, so it is closed again when the call returns.
     /// </summary>
-    public class StrategyLogic : IStrategyLogic
+    public partial class StrategyLogic : IStrategyLogic
     {
 
         /// <summary>
