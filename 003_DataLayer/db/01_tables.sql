@@ -28,6 +28,7 @@ CREATE TABLE Blackjack_Simulator_User (
   Favourite_Casino VARCHAR(200),
   Casino_Id BIGINT,
   Casino_Name VARCHAR(200),
+  CasinoName VARCHAR(200),
   Favourite_Game VARCHAR(200),
   Max_Range BIGINT,
   Min_Range BIGINT,
@@ -68,4 +69,27 @@ CREATE TABLE Blackjack_Simulator_Mapping (
   Map_Id BIGINT AUTO_INCREMENT PRIMARY KEY,
   Role_Id BIGINT NOT NULL,
   Simulator_Id BIGINT NOT NULL
+);
+
+CREATE TABLE Blackjack_SecurityQA (
+  Question_Id BIGINT AUTO_INCREMENT PRIMARY KEY,
+  Question VARCHAR(500) NOT NULL,
+  Answer VARCHAR(500) NOT NULL
+);
+
+CREATE TABLE Blackjack_Forum_Command (
+  Command_ID BIGINT AUTO_INCREMENT PRIMARY KEY,
+  Simulator_Id BIGINT,
+  Topic_Name VARCHAR(500),
+  Post_User_Id BIGINT,
+  Created_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
+);
+
+CREATE TABLE Blackjack_Forum_Post (
+  Post_Id BIGINT AUTO_INCREMENT PRIMARY KEY,
+  Command_ID BIGINT NOT NULL,
+  Post_User_Id BIGINT,
+  Command TEXT,
+  Is_Deleted BOOLEAN NOT NULL DEFAULT 0,
+  Created_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
 );

@@ -190,7 +190,8 @@ public sealed class Backend : IDisposable
                 Mode = r.GetString(1).ToUpperInvariant(),
                 Kind = type switch
                 {
-                    "int" or "smallint" or "mediumint" or "tinyint" => SqlKind.Int,
+                    "int" or "smallint" or "mediumint" => SqlKind.Int,
+                    "tinyint" => SqlKind.Bit,
                     "bigint" => SqlKind.BigInt,
                     "decimal" => SqlKind.Decimal,
                     "float" or "double" => SqlKind.Float,
