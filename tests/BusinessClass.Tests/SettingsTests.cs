@@ -1,0 +1,74 @@
+using System;
+using System.Data;
+using System.Linq;
+using BusinessLayer;
+using DataLayer;
+using Xunit;
+
+namespace BusinessClass.Tests
+{
+    public class SettingsTests
+    {
+        /// <summary>Saves a settings row through the library and returns its id.</summary>
+        internal static long Save(StrategyObject settings)
+        {
+            new StrategyLogic().Strategy_Insert_ForUserSettings(settings);
+            return new StrategyLogic().Strategy_Fetch_FromUserSettingByUserID(settings).Rows.Cast<DataRow>()
+                .Select(r => Convert.ToInt64(r["Settings_ID"])).Max();
+        }
+
+        [Fact]
+        public void SettingsReadBackAsSavedAndUpdated()
+        {
+            string simulator = StrategyTests.NewStrategy(Db.Unique("set"));
+            long userId = 700000 + new Random().Next(99999);
+            var settings = new StrategyObject
+            {
+                Simulator_Id = simulator, Simulator_UserId = userId, Simulator_UserName = "owner", Simulator_Rounds = "1000",
+                Simulator_BetAmount = 10m, Simulator_DecksID = 4, Simulator_Player_Id = 3, Simulator_Handsperround = 60,
+                Simulator_G1Start = -2.5f, Simulator_Split = "NYN", Simulator_Win1 = 2,
+            };
+            long id = Save(settings);
+            DataRow row = new StrategyLogic().Strategy_Fetch_FromUserSettingBySettingID(new StrategyObject { Simulator_SettingId = id }).Rows[0];
+            Assert.Equal("1000", row["Rounds"]);
+            Assert.Equal(10m, row["Bet_Amount"]);
+            Assert.Equal(6, row["Decks_Size"]);
+            Assert.Equal(3, row["Players"]);
+            Assert.Equal(-2.5, row["G1_Start"]);
+            Assert.Equal("NYN", row["Split"]);
+
+            settings.Simulator_SettingId = id;
+            settings.Simulator_Rounds = "2000";
+            new StrategyLogic().Strategy_UpdateForUserSettings(settings);
+            row = new StrategyLogic().Strategy_Fetch_FromUserSettingBySettingID(new StrategyObject { Simulator_SettingId = id }).Rows[0];
+            Assert.Equal("2000", row["Rounds"]);
+            Assert.Equal(userId, row["UserId"]);
+            Assert.Equal(simulator, row["Simulator_Id"].ToString());
+            Assert.Equal(1, new StrategyLogic().GetUserCount(settings));
+            Assert.Single(new StrategyLogic().GetStrategyByUser(new StrategyObject { Simulator_Id = simulator }).Rows);
+        }
+
+        [Fact]
+        public void FiltersReturnJustTheRowsThatMatch()
+        {
+            string simulator = StrategyTests.NewStrategy(Db.Unique("flt"));
+            long userId = 600000 + new Random().Next(99999);
+            long six = Save(new StrategyObject { Simulator_Id = simulator, Simulator_UserId = userId, Simulator_DecksID = 4, Simulator_Player_Id = 1 });
+            long two = Save(new StrategyObject { Simulator_Id = simulator, Simulator_UserId = userId, Simulator_DecksID = 2, Simulator_Player_Id = 1 });
+            var logic = new StrategyLogic();
+
+            var filter = new StrategyObject { Simulator_UserId = userId, Simulator_Decks = "6" };
+            Assert.Equal(new[] { six }, logic.Strategy_Fetch_FromUserSettingForFilter(filter).Rows.Cast<DataRow>().Select(r => Convert.ToInt64(r["Settings_ID"])));
+            Assert.Equal(new[] { two, six }.OrderBy(x => x),
+                logic.Strategy_Fetch_From_UserSetting_WithUserId_ByPriority(new StrategyObject { Simulator_UserId = userId }).Rows.Cast<DataRow>().Select(r => Convert.ToInt64(r["Settings_ID"])));
+            Assert.Contains(logic.Strategy_Fetch_From_UserSetting_WithoutUserId(new StrategyObject { Simulator_Decks = "2" }).Rows.Cast<DataRow>(), r => Convert.ToInt64(r["Settings_ID"]) == two);
+            Assert.Contains(logic.Strategy_Fetch_FromUserSetting().Rows.Cast<DataRow>(), r => Convert.ToInt64(r["Settings_ID"]) == six);
+            Assert.Equal(six, Convert.ToInt64(logic.Strategy_Fetch_FromAlternateTable((int)six).Rows[0]["Settings_ID"]));
+
+            var user = new UserObject { User_ID = userId, Simulator_Id = long.Parse(simulator), AdStrategyChecked = true };
+            logic.Insert_Strategy_Of_Admin(user);
+            Assert.Equal(2, logic.Get_Strategy_ByUser_NF(user).Rows.Count);
+            Assert.Single(logic.Strategy_Fetch_From_UserSetting_WithUserId_AndAdmin_ByPriority(new StrategyObject { Simulator_UserId = userId, Simulator_Decks = "2" }).Rows);
+        }
+    }
+}
