@@ -14,13 +14,13 @@ namespace BusinessLayer {
                     DataTable dtCount = new DataTable();
                     dtCount = lgc.FetchResult_ForUserWithCount_ForSummeryOfCount(Convert.ToString(dr["Save_ID"]));
                     if (dtCount.Rows.Count > 0) {
+                        ds.Tables.Add(dtCount);
                         // max and MaxSaveID are instance fields, so their values from an earlier
-                        // call on the same object carry into this one. The loop stops at the first
-                        // result set that has more rows than max.
+                        // call on the same object carry into this one. The save with the most
+                        // rows gives the template.
                         if (dtCount.Rows.Count > max) {
                             max = dtCount.Rows.Count;
                             MaxSaveID = Convert.ToString(dr["Save_ID"]);
-                            break;
                         }
                     }
                 }

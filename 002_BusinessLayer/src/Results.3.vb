@@ -215,10 +215,10 @@ Partial Public Class Results
                     cardcounter = cardcounter + Convert.ToInt32(CntmethodNameV(10).ToString().Substring(0, CntmethodNameV(10).ToString().IndexOf(".")))
                 End If
             Case 2
-                If CntmethodNameV(5).ToString.Substring(0, 1) = "-" Then
-                    cardcounter = cardcounter - Convert.ToInt32(CntmethodNameV(5).ToString().Substring(1, CntmethodNameV(5).ToString().IndexOf(".") - 1))
+                If CntmethodNameV(2).ToString.Substring(0, 1) = "-" Then
+                    cardcounter = cardcounter - Convert.ToInt32(CntmethodNameV(2).ToString().Substring(1, CntmethodNameV(2).ToString().IndexOf(".") - 1))
                 Else
-                    cardcounter = cardcounter + Convert.ToInt32(CntmethodNameV(5).ToString().Substring(0, CntmethodNameV(5).ToString().IndexOf(".")))
+                    cardcounter = cardcounter + Convert.ToInt32(CntmethodNameV(2).ToString().Substring(0, CntmethodNameV(2).ToString().IndexOf(".")))
                 End If
             Case 3
                 If CntmethodNameV(3).ToString.Substring(0, 1) = "-" Then
@@ -270,8 +270,9 @@ Partial Public Class Results
     End Function
 
     ''' <summary>
-    ''' Joins columns 1 to 9 of each row without separators. It stops at the first row whose first
-    ''' column is blank or Nothing, and never reads past maxDisplayResults - 100.
+    ''' Joins columns 1 to 10 of each round row without separators, then the final-result rows. The
+    ''' round rows stop at the first row whose first column is blank or Nothing, and never go past
+    ''' maxDisplayResults - 100.
     ''' </summary>
     Public Function CreateDataSource(ByVal DisplayResultsCards, ByVal FinalResults, ByVal maxDisplayResults) As String
 
@@ -282,7 +283,7 @@ Partial Public Class Results
         For io = 1 To maxDisplayResults - 100
 
             If DisplayResultsCards(io, 1) > " " Then
-                For io2 = 1 To 9
+                For io2 = 1 To 10
                     str.Append(DisplayResultsCards(io, io2))
                 Next io2
             Else
@@ -292,6 +293,12 @@ Partial Public Class Results
             End If
 
 
+        Next
+
+        For io = 1 To UBound(FinalResults, 1)
+            For io2 = 1 To 10
+                str.Append(FinalResults(io, io2))
+            Next io2
         Next
 
         stx = str.ToString()

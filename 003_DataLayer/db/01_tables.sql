@@ -423,5 +423,87 @@ CREATE TABLE Blackjack_Simulator_SaveResult (Save_ID BIGINT AUTO_INCREMENT PRIMA
   CRounds BIGINT NOT NULL DEFAULT 0, GRounds BIGINT NOT NULL DEFAULT 0);
 CREATE TABLE Blackjack_ResultFinal (Result_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Save_ID BIGINT NOT NULL,
   Player_Seq VARCHAR(50), Player_dealer_flag VARCHAR(10), Win_Lost_Amount DECIMAL(18,2), EV DECIMAL(18,4),
-  TOTAL_BETS DECIMAL(18,2), BUST BIGINT, BLACKJACK BIGINT, WORST_STRIKE BIGINT, BEST_STRIKE BIGINT, LOWEST DECIMAL(18,2),
+  TOTAL_BETS DECIMAL(18,2), BUST DECIMAL(18,4), BLACKJACK DECIMAL(18,4), WORST_STRIKE VARCHAR(20), BEST_STRIKE VARCHAR(20), LOWEST DECIMAL(18,2),
   HIGHEST DECIMAL(18,2), Game_No INT, Session_Id VARCHAR(50), Active BOOLEAN NOT NULL DEFAULT 1, RecordType VARCHAR(20));
+
+-- Count ranges: bands of win/loss, highest and lowest bank per simulator, in 21 sets.
+CREATE TABLE Blackjack_Simulator_WinLose_Range (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_2 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_2 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_2 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_3 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_3 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_3 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_4 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_4 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_4 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_5 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_5 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_5 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_6 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_6 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_6 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_7 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_7 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_7 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_8 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_8 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_8 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_9 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_9 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_9 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_10 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_10 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_10 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_11 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_11 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_11 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_12 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_12 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_12 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_13 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_13 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_13 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_14 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_14 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_14 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_15 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_15 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_15 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_16 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_16 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_16 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_17 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_17 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_17 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_18 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_18 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_18 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_19 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_19 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_19 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_20 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_20 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_20 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_WinLose_Range_21 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Highest_Range_21 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+CREATE TABLE Blackjack_Simulator_Lowest_Range_21 (Range_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Simulator_Id BIGINT NOT NULL, Start_Range DOUBLE NOT NULL, End_Range DOUBLE NOT NULL, Count_Range BIGINT NOT NULL DEFAULT 0, KEY (Simulator_Id));
+-- Results that fell in no band.
+CREATE TABLE TestRange (Id BIGINT AUTO_INCREMENT PRIMARY KEY, Winlosss VARCHAR(100), Forwhich VARCHAR(50));
+
+-- Counting statistics of a save (ResultCount, BustCount) and their sums per settings id
+-- (RoutineCount, AlternateBusterCount) that Results.page_load keeps after its games.
+CREATE TABLE Blackjack_Simulator_ResultCount (Count_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Save_ID BIGINT NOT NULL,
+  Save_Cards VARCHAR(10), Save_From DOUBLE, Save_To DOUBLE, Save_Occurs DOUBLE, Save_OccursPercent DOUBLE, Save_EV DOUBLE,
+  KEY (Save_ID));
+CREATE TABLE Blackjack_Simulator_BustCount (Bust_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Save_ID BIGINT NOT NULL,
+  Save_Cards VARCHAR(10), Bust_From DOUBLE, Bust_To DOUBLE, No_Bust BIGINT, Bust_3 BIGINT, Bust_4 BIGINT, Bust_5 BIGINT,
+  Bust_6 BIGINT, Bust_7 BIGINT, Bust_8 BIGINT, KEY (Save_ID));
+CREATE TABLE Blackjack_Simulator_RoutineCount (Routine_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Settings_ID BIGINT NOT NULL,
+  Save_Id BIGINT, Save_Cards VARCHAR(10), Save_From DOUBLE, Save_To DOUBLE, Save_Occurs DOUBLE, Save_OccursPercent DOUBLE,
+  Save_EV DOUBLE, Simulator_Name VARCHAR(200), Simulator_Description TEXT, GRounds DOUBLE, KEY (Settings_ID));
+CREATE TABLE Blackjack_Simulator_AlternateBusterCount (Buster_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Settings_ID BIGINT NOT NULL,
+  Save_Id BIGINT, Save_Cards VARCHAR(10), Bust_From DOUBLE, Bust_To DOUBLE, No_Bust BIGINT, Bust_3 BIGINT, Bust_4 BIGINT,
+  Bust_5 BIGINT, Bust_6 BIGINT, Bust_7 BIGINT, Bust_8 BIGINT, KEY (Settings_ID));
