@@ -126,6 +126,7 @@ namespace BusinessLayer
                 SqlCmd.Parameters.AddWithValue("@Settings_ID", "");
                 SqlCmd.Parameters.AddWithValue("@Configration_Name", "");
                 SqlCmd.Parameters.AddWithValue("@ModeType", "I");
+                SqlCmd.Connection = con;
                 con.Open();
                 SqlCmd.ExecuteNonQuery();
             }

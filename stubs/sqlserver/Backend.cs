@@ -63,7 +63,9 @@ public sealed class Backend : IDisposable
     {
         sql = Regex.Replace(sql, @"\[?\bdbo\]?\.", "", RegexOptions.IgnoreCase);
         sql = Regex.Replace(sql, @"\[([^\]\r\n]+)\]", "`$1`");
-        return Regex.Replace(sql, @"\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase);
+        sql = Regex.Replace(sql, @"\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase);
+        // An alias that MariaDB reserves and T-SQL does not is quoted, as T-SQL lets it stand bare.
+        return Regex.Replace(sql, @"\bAS\s+(RANGE)\b", "AS `$1`", RegexOptions.IgnoreCase);
     }
 
     public void Batch(string sql, TdsWriter w)

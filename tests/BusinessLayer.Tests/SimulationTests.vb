@@ -1,16 +1,30 @@
 Public Class SimulationTests
 
     <Fact>
-    Public Sub ShownRunHandsBackTheRoundAndFinalTables()
+    Public Sub ShownRunHandsBackTheRoundAndFinalTablesThatAddUp()
         Dim rule = Game.Rules()
         rule("PSimID") = Game.NewSettings("shown")
         Dim html = Game.Play(rule)
         Assert.Contains("Final Results 200 Rounds", html)
-        Assert.Contains("Dealer", html)
+        Assert.Equal(200, Text.RegularExpressions.Regex.Matches(html, "Dealer showing").Count)
+        ' The dealer wins what the two players lose.
+        Dim players = Text.RegularExpressions.Regex.Matches(html, "<tr  bgcolor=#F0F8FF><td>\d+</td><td><b>(-?[\d,]+)</b>")
+        Dim dealer = Text.RegularExpressions.Regex.Match(html, "<td>Dealer</td><td><b>(-?\$[-\d,]+)</b>")
+        Assert.Equal(2, players.Count)
+        Dim sum = 0D
+        For Each m As Text.RegularExpressions.Match In players
+            sum += Money(m.Groups(1).Value)
+        Next
+        Assert.Equal(-sum, Money(dealer.Groups(1).Value))
+        Assert.Empty(New SaveGameResultLogic().FetchAllResult_BySettingId(CStr(rule("PSimID"))).Rows)
     End Sub
 
+    Private Shared Function Money(ByVal text As String) As Decimal
+        Return Decimal.Parse(text.Replace("$", "").Replace(",", ""))
+    End Function
+
     <Fact>
-    Public Sub SavedRunStoresItsResults()
+    Public Sub SavedRunStoresWhatItReturned()
         Dim rule = Game.Rules()
         Dim settingsId = Game.NewSettings("saved")
         Dim simulatorId = Convert.ToInt64(Db.Scalar("SELECT Simulator_Id FROM Blackjack_Simulator_UserSettings WHERE Settings_ID = @p0", settingsId))
@@ -21,8 +35,26 @@ Public Class SimulationTests
         rule("PRType") = "Save"
         rule("PRange1") = 1
         rule("PCntgame") = 2
-        Game.Play(rule)
-        IO.File.WriteAllText("/tmp/ids", settingsId & " " & simulatorId)
+        Dim html = Game.Play(rule)
+
+        Dim results As New SaveGameResultLogic()
+        Dim saves = results.FetchAllResult_BySettingId(settingsId.ToString())
+        Assert.Equal(2, saves.Rows.Count)
+        Dim lastSave = Convert.ToInt64(saves.Rows(1)("Save_ID"))
+        ' Every save balances: what the players win the dealer loses.
+        For Each save As DataRow In saves.Rows
+            Assert.Equal(0D, Convert.ToDecimal(Db.Scalar("SELECT SUM(Win_Lost_Amount) FROM Blackjack_ResultFinal WHERE Save_ID = @p0", save("Save_ID"))))
+        Next
+        Dim dealer = Convert.ToDecimal(Db.Scalar("SELECT Win_Lost_Amount FROM Blackjack_ResultFinal WHERE Save_ID = @p0 AND Player_Seq = 'Dealer'", lastSave))
+        Assert.Contains("<td>Dealer</td><td><b>" & dealer.ToString("$###,###,##0") & "</b>", html)
+        ' One range count a game, bust counts for every save, and their sums per settings id.
+        Dim counted = results.highrange(simulatorId.ToString()).Rows(0)(0)
+        Dim lost = New SaveGameResultLogic().lowrange(simulatorId.ToString()).Rows(0)(0)
+        Assert.Equal(2L, If(IsDBNull(counted), 0L, Convert.ToInt64(counted)) + If(IsDBNull(lost), 0L, Convert.ToInt64(lost)))
+        Assert.NotEmpty(New SaveGameResultLogic().FetchResult_ForBusterWithCount_ForSummeryOfCount(lastSave.ToString()).Rows)
+        Assert.NotEmpty(New SaveGameResultLogic().GetBusterCount(settingsId).Rows)
+        Assert.NotEmpty(New SaveGameResultLogic().GetRoutineCount(settingsId).Rows)
+        Assert.Equal(2L, Convert.ToInt64(Db.Scalar("SELECT No_Of_Game FROM Blackjack_Simulator_No_Of_Game WHERE Settings_Id = @p0", settingsId)))
     End Sub
 
 End Class
