@@ -507,3 +507,38 @@ CREATE TABLE Blackjack_Simulator_RoutineCount (Routine_Id BIGINT AUTO_INCREMENT 
 CREATE TABLE Blackjack_Simulator_AlternateBusterCount (Buster_Id BIGINT AUTO_INCREMENT PRIMARY KEY, Settings_ID BIGINT NOT NULL,
   Save_Id BIGINT, Save_Cards VARCHAR(10), Bust_From DOUBLE, Bust_To DOUBLE, No_Bust BIGINT, Bust_3 BIGINT, Bust_4 BIGINT,
   Bust_5 BIGINT, Bust_6 BIGINT, Bust_7 BIGINT, Bust_8 BIGINT, KEY (Settings_ID));
+
+-- Notes: the note types an administrator sets up (with the role priorities that may post, read and
+-- reply, and photo and length limits), the subjects posted under them, and the replies.
+CREATE TABLE Blackjack_AdminNotes (Note_Id BIGINT AUTO_INCREMENT PRIMARY KEY, NoteType VARCHAR(200),
+  Minimum_Role_ToPost INT, Minimum_Role_ToRead INT, Minimum_Role_ToReply INT, Maximum_Role_ToPost INT,
+  Maximum_Role_ToRead INT, Maximum_Role_ToReply INT, Maximum_Photo_Allowed INT, Maximum_Photo_InReply INT,
+  Maximum_Length_Reply INT, Maximum_Length_Text INT,
+  Generic_Header_1 VARCHAR(500),
+  Generic_Header_2 VARCHAR(500),
+  Generic_Header_3 VARCHAR(500),
+  Generic_Header_4 VARCHAR(500),
+  Generic_Header_5 VARCHAR(500),
+  Generic_Header_6 VARCHAR(500),
+  Generic_Header_7 VARCHAR(500),
+  Generic_Header_8 VARCHAR(500),
+  Generic_Header_9 VARCHAR(500),
+  Generic_Header_10 VARCHAR(500),
+  Text_Url_1 VARCHAR(500), Text_Url_2 VARCHAR(500), Text_Url_3 VARCHAR(500),
+  Created_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP);
+CREATE TABLE Blackjack_UserNotes (User_NoteId BIGINT AUTO_INCREMENT PRIMARY KEY, Note_Id BIGINT NOT NULL,
+  Posted_By BIGINT, Posted_Date VARCHAR(50), Subject VARCHAR(500),
+  Generic_Header_text_1 TEXT,
+  Generic_Header_text_2 TEXT,
+  Generic_Header_text_3 TEXT,
+  Generic_Header_text_4 TEXT,
+  Generic_Header_text_5 TEXT,
+  Generic_Header_text_6 TEXT,
+  Generic_Header_text_7 TEXT,
+  Generic_Header_text_8 TEXT,
+  Generic_Header_text_9 TEXT,
+  Generic_Header_text_10 TEXT,
+  Generic_Header_Picture_1 VARCHAR(500), expiredate DATE, Text_Url_1 VARCHAR(500), Text_Url_2 VARCHAR(500),
+  Text_Url_3 VARCHAR(500), Post TEXT, active_sub BOOLEAN NOT NULL DEFAULT 1, KEY (Note_Id));
+CREATE TABLE Blackjack_UserNotes_Reply (Reply_Id BIGINT AUTO_INCREMENT PRIMARY KEY, User_NoteId BIGINT NOT NULL,
+  User_Id BIGINT, Command TEXT, Image VARCHAR(500), Reply_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP, KEY (User_NoteId));
