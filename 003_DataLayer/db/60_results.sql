@@ -242,3 +242,28 @@ BEGIN
 END//
 
 DELIMITER ;
+
+DELIMITER //
+
+-- The progressive betting chart of a settings row as HTML: for each streak of 1 to 20 wins or
+-- losses in a row, the multiplier of the next bet.
+CREATE PROCEDURE BJ_Progressive(IN SettingsId BIGINT, OUT strResult TEXT)
+BEGIN
+  DECLARE i INT DEFAULT 1;
+  DECLARE wins, loses TEXT;
+  DECLARE html TEXT DEFAULT '<table border=1 cellpadding=1><tr bgcolor=#F5F5DC><td>Streak</td><td>Win</td><td>Lose</td></tr>';
+  SELECT CONCAT_WS(',', IFNULL(us.Win1, 0), IFNULL(us.Win2, 0), IFNULL(us.Win3, 0), IFNULL(us.Win4, 0), IFNULL(us.Win5, 0), IFNULL(us.Win6, 0), IFNULL(us.Win7, 0), IFNULL(us.Win8, 0), IFNULL(us.Win9, 0), IFNULL(us.Win10, 0), IFNULL(us.Win11, 0), IFNULL(us.Win12, 0), IFNULL(us.Win13, 0), IFNULL(us.Win14, 0), IFNULL(us.Win15, 0), IFNULL(us.Win16, 0), IFNULL(us.Win17, 0), IFNULL(us.Win18, 0), IFNULL(us.Win19, 0), IFNULL(us.Win20, 0)), CONCAT_WS(',', IFNULL(us.Lose1, 0), IFNULL(us.Lose2, 0), IFNULL(us.Lose3, 0), IFNULL(us.Lose4, 0), IFNULL(us.Lose5, 0), IFNULL(us.Lose6, 0), IFNULL(us.Lose7, 0), IFNULL(us.Lose8, 0), IFNULL(us.Lose9, 0), IFNULL(us.Lose10, 0), IFNULL(us.Lose11, 0), IFNULL(us.Lose12, 0), IFNULL(us.Lose13, 0), IFNULL(us.Lose14, 0), IFNULL(us.Lose15, 0), IFNULL(us.Lose16, 0), IFNULL(us.Lose17, 0), IFNULL(us.Lose18, 0), IFNULL(us.Lose19, 0), IFNULL(us.Lose20, 0)) INTO wins, loses
+  FROM Blackjack_Simulator_UserSettings us WHERE us.Settings_ID = SettingsId;
+  IF wins IS NULL THEN
+    SET strResult = '';
+  ELSE
+    WHILE i <= 20 DO
+      SET html = CONCAT(html, '<tr><td>', i, '</td><td>', 0 + SUBSTRING_INDEX(SUBSTRING_INDEX(wins, ',', i), ',', -1),
+        '</td><td>', 0 + SUBSTRING_INDEX(SUBSTRING_INDEX(loses, ',', i), ',', -1), '</td></tr>');
+      SET i = i + 1;
+    END WHILE;
+    SET strResult = CONCAT(html, '</table>');
+  END IF;
+END//
+
+DELIMITER ;

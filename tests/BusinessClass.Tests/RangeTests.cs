@@ -1,0 +1,95 @@
+using System;
+using System.Collections;
+using System.Data;
+using System.Linq;
+using BusinessLayer;
+using DataLayer;
+using Xunit;
+
+namespace BusinessClass.Tests
+{
+    public class RangeTests
+    {
+        /// <summary>A strategy with bands set up from a bet of 10, and one saved run of it.</summary>
+        static (long simulator, long save) Setup()
+        {
+            string simulator = StrategyTests.NewStrategy(Db.Unique("rng"));
+            var strategy = new StrategyObject { Simulator_Id = simulator, Simulator_BetAmount_HL = 10, Simulator_BetAmount_HL2 = 10, Simulator_BetAmount_HL3 = 10 };
+            var logic = new StrategyLogic();
+            logic.Insert_Range(strategy);
+            logic.Insert_Range2(strategy);
+            logic.Insert_Range3(strategy);
+            logic.Update_RangeTables(long.Parse(simulator));
+            logic.Update_RangeTables_2(long.Parse(simulator));
+            logic.Update_RangeTables_3(long.Parse(simulator));
+            long settings = SettingsTests.Save(new StrategyObject { Simulator_Id = simulator, Simulator_UserId = 11 });
+            long save = new SaveGameResultLogic().FetchResultOfHead("<table></table>", settings.ToString());
+            return (long.Parse(simulator), save);
+        }
+
+        /// <summary>The dealer's row of a run as page_load hands it on: result, ..., lowest, highest.</summary>
+        static ArrayList Dealer(string winLose, string lowest, string highest) =>
+            new ArrayList { "Dealer", winLose, "1.5", "1000", "25", "5", "N/A", "N/A", lowest, highest };
+
+        static long Count(DataTable bands, double start) =>
+            Convert.ToInt64(bands.Rows.Cast<DataRow>().Single(r => Convert.ToDouble(r["Start_Range"]) == start)["Count_Range"]);
+
+        [Fact]
+        public void ResultsAreCountedIntoTheirBands()
+        {
+            var (simulator, save) = Setup();
+            var results = new SaveGameResultLogic();
+            DataTable bands = new SaveGameResultLogic().GetWinLose_Range_Value(simulator);
+            Assert.Equal(22, bands.Rows.Count);
+            Assert.Equal(20000d, Convert.ToDouble(bands.Rows[0]["Start_Range"]));
+            Assert.Equal(-20001d, Convert.ToDouble(bands.Rows[21]["Start_Range"]));
+            Assert.Equal(22, new SaveGameResultLogic().GetHighest_Range_Value(simulator).Rows.Count);
+
+            results.InsertIntoRange(Dealer("500", "-700", "1,200"), save, 1, "s");
+            new SaveGameResultLogic().InsertIntoRange(Dealer("1,500", "-100", "2500"), save, 1, "s");
+            new SaveGameResultLogic().InsertIntoRange(Dealer("-500", "-2500", "300"), save, 1, "s");
+
+            bands = new SaveGameResultLogic().GetWinLose_Range_Value(simulator);
+            Assert.Equal(2, Count(bands, 0));
+            Assert.Equal(1, Count(bands, -2000));
+            Assert.Equal(0, Count(bands, 2000));
+            Assert.Equal(2, Count(new SaveGameResultLogic().GetHighest_Range_Value(simulator), 0));
+            Assert.Equal(1, Count(new SaveGameResultLogic().GetHighest_Range_Value(simulator), 2000));
+            Assert.Equal(2, Count(new SaveGameResultLogic().GetLowest_Range_Value(simulator), -2000));
+            Assert.Equal(2L, Convert.ToInt64(new SaveGameResultLogic().highrange(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange_highest1(simulator.ToString()).Rows[0][0]) - 2);
+            Assert.Equal(3L, Convert.ToInt64(new SaveGameResultLogic().lowrange_lowest1(simulator.ToString()).Rows[0][0]));
+
+            new SaveGameResultLogic().DeleteRangeBySimulatorId(simulator);
+            Assert.Empty(new SaveGameResultLogic().GetWinLose_Range_Value(simulator).Rows);
+            Assert.NotEmpty(new SaveGameResultLogic().GetWinLose_Range_Value2(simulator).Rows);
+        }
+
+        [Fact]
+        public void AResultOfNoBandIsLoggedAndTheOtherSetsCountTheirOwn()
+        {
+            var (simulator, save) = Setup();
+            long logged = Convert.ToInt64(Db.Scalar("SELECT COUNT(*) FROM TestRange"));
+            new SaveGameResultLogic().InsertIntoRange(Dealer("0", "0", "0"), save, 1, "s");
+            Assert.True(Convert.ToInt64(Db.Scalar("SELECT COUNT(*) FROM TestRange")) > logged);
+            Assert.Equal(0L, Convert.ToInt64(new SaveGameResultLogic().highrange(simulator.ToString()).Rows[0][0]));
+
+            new SaveGameResultLogic().InsertIntoRange_2(Dealer("700", "-10", "800"), save, 1, "s");
+            new SaveGameResultLogic().InsertIntoRange_3(Dealer("-700", "-800", "10"), save, 1, "s");
+            Assert.Equal(1, Count(new SaveGameResultLogic().GetWinLose_Range_Value2(simulator), 0));
+            Assert.Equal(1, Count(new SaveGameResultLogic().GetHighest_Range_Value2(simulator), 0));
+            Assert.Equal(1, Count(new SaveGameResultLogic().GetWinLose_Range_Value3(simulator), -4000));
+            Assert.Equal(1, Count(new SaveGameResultLogic().GetLowest_Range_Value3(simulator), -4000));
+            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange2(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange3(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(Db.Scalar("SELECT Simulator_Name FROM Blackjack_Simulators WHERE Simulator_Id = @p0", simulator),
+                new SaveGameResultLogic().GetSimulatorName_Desc_RangeDetails_2(simulator).Rows[0]["Simulator_Name"]);
+
+            new SaveGameResultLogic().DeleteRangeBySimulatorId_2(simulator);
+            new SaveGameResultLogic().DeleteRangeBySimulatorId_3(simulator);
+            Assert.Empty(new SaveGameResultLogic().GetLowest_Range_Value2(simulator).Rows);
+            Assert.Empty(new SaveGameResultLogic().GetHighest_Range_Value3(simulator).Rows);
+        }
+    }
+}
