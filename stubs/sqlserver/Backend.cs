@@ -65,7 +65,11 @@ public sealed class Backend : IDisposable
         sql = Regex.Replace(sql, @"\[([^\]\r\n]+)\]", "`$1`");
         sql = Regex.Replace(sql, @"\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase);
         // An alias that MariaDB reserves and T-SQL does not is quoted, as T-SQL lets it stand bare.
-        return Regex.Replace(sql, @"\bAS\s+(RANGE)\b", "AS `$1`", RegexOptions.IgnoreCase);
+        sql = Regex.Replace(sql, @"\bAS\s+(RANGE)\b", "AS `$1`", RegexOptions.IgnoreCase);
+        // T-SQL lets HAVING name a grouping column that a select alias of the same name hides on
+        // MariaDB; MAX of a grouping column is that column's value in its group.
+        return Regex.Replace(sql, @"\bHAVING\b[^;]*", having => Regex.Replace(having.Value,
+            @"\b([A-Za-z_]\w*)\.([A-Za-z_]\w*)\b(?!\s*\()", "MAX($1.$2)"), RegexOptions.IgnoreCase);
     }
 
     public void Batch(string sql, TdsWriter w)

@@ -52,10 +52,20 @@ Friend Module Game
         logic.Strategy_Insert(strategy)
         Dim owner As Long = New Random().Next(100000, 999999)
         Dim settings As New DataLayer.StrategyObject With {.Simulator_Id = strategy.Simulator_Id, .Simulator_UserId = owner,
-            .Simulator_DecksID = 4, .Simulator_Player_Id = 2, .Simulator_BetAmount = 10D, .Simulator_Handsperround = 60,
+            .Simulator_DecksID = 4, .Simulator_Player_Id = 2, .Simulator_CardCountingId = 1, .Simulator_BetAmount = 10D, .Simulator_Handsperround = 60,
             .Simulator_G1BetAmount = 1, .Simulator_G2BetAmount = 1, .Simulator_G3BetAmount = 2, .Simulator_G4BetAmount = 4}
         logic.Strategy_Insert_ForUserSettings(settings)
         Return CInt(logic.Strategy_Fetch_FromUserSettingByUserID(settings).Rows(0)("Settings_ID"))
+    End Function
+
+    ' A strategy with settings, saved with two games of 200 rounds; returns the settings id.
+    Friend Function SavedRun(ByVal name As String) As Integer
+        Dim rule = Rules()
+        rule("PSimID") = NewSettings(name)
+        rule("PRType") = "Save"
+        rule("PCntgame") = 2
+        Play(rule)
+        Return CInt(rule("PSimID"))
     End Function
 
     Private Const NoSpots As String = "NA,NA,NA,NA,NA,NA,NA,NA,NA,NA"
