@@ -119,6 +119,26 @@ namespace BusinessClass.Tests
             Assert.Equal("Admin", logic.getuserRoleNamebypriority(5).Rows[0]["Role_Name"]);
             logic.DeleteSimulateDetailsByid(runId);
             Assert.Empty(logic.GetnoofRoundById(runId).Rows);
+
+            logic.InsertSimulateDetails(userId, name, "User", 7, "Sim " + name, 10, "another", 1);
+            logic.DeleteAllSimulationDetails();
+            Assert.Empty(logic.GetSimulatorDetails(1, "Admin").Rows);
+        }
+
+        [Fact]
+        public void UsersAreFoundByNameIdAndRole()
+        {
+            var logic = new StrategyLogic();
+            long admin = Db.User("Admin");
+            string name = (string)logic.getUserNamebyAdminid(admin).Rows[0]["User_Name"];
+            Assert.Equal(admin, Convert.ToInt64(logic.GetUsernameWiseUserid(name).Rows[0]["User_ID"]));
+            Assert.Equal("Admin", logic.GetRoleByuserId(new UserObject { User_ID = admin }).Rows[0]["Role_Name"]);
+            Assert.Empty(logic.GetUsernameWiseUserid(Db.Unique("nobody")).Rows);
+
+            long settings = SettingsTests.Save(new StrategyObject { Simulator_Id = NewStrategy(Db.Unique("cnt")), Simulator_UserId = admin });
+            Assert.Equal(0, logic.GetUserCount_Maxgame_Played(new StrategyObject { Simulator_Id = settings.ToString() }));
+            new SaveGameResultLogic().FetchResultOfHead("<table></table>", settings.ToString());
+            Assert.Equal(1, logic.GetUserCount_Maxgame_Played(new StrategyObject { Simulator_Id = settings.ToString() }));
         }
     }
 }
