@@ -151,10 +151,7 @@ CREATE PROCEDURE SP_Blackjack_UserNotes_ForReply_Note_Update_User_Id(IN User_Not
   IN Generic_Header_text_1 TEXT, IN Generic_Header_text_2 TEXT, IN Generic_Header_text_3 TEXT, IN Generic_Header_text_4 TEXT, IN Generic_Header_text_5 TEXT, IN Generic_Header_text_6 TEXT, IN Generic_Header_text_7 TEXT, IN Generic_Header_text_8 TEXT, IN Generic_Header_text_9 TEXT, IN Generic_Header_text_10 TEXT, IN Generic_Header_Picture_1 VARCHAR(500), IN expiredate VARCHAR(50), IN Text_Url_1 VARCHAR(500),
   IN Text_Url_2 VARCHAR(500), IN Text_Url_3 VARCHAR(500), IN Post TEXT, IN active_sub BOOLEAN)
 BEGIN
-  UPDATE Blackjack_UserNotes n SET n.Note_Id = Note_Id, n.Subject = Note_Subject, n.Generic_Header_text_1 = Generic_Header_text_1, n.Generic_Header_text_2 = Generic_Header_text_2, n.Generic_Header_text_3 = Generic_Header_text_3, n.Generic_Header_text_4 = Generic_Header_text_4, n.Generic_Header_text_5 = Generic_Header_text_5, n.Generic_Header_text_6 = Generic_Header_text_6, n.Generic_Header_text_7 = Generic_Header_text_7, n.Generic_Header_text_8 = Generic_Header_text_8, n.Generic_Header_text_9 = Generic_Header_text_9, n.Generic_Header_text_10 = Generic_Header_text_10,
-    n.Generic_Header_Picture_1 = Generic_Header_Picture_1, n.expiredate = NULLIF(expiredate, ''), n.Text_Url_1 = Text_Url_1,
-    n.Text_Url_2 = Text_Url_2, n.Text_Url_3 = Text_Url_3, n.Post = Post, n.active_sub = IFNULL(active_sub, 1)
-  WHERE n.User_NoteId = User_NoteId;
+  CALL SP_Blackjack_UserNotes_Upadate(User_NoteId, Note_Id, Note_Subject, Generic_Header_text_1, Generic_Header_text_2, Generic_Header_text_3, Generic_Header_text_4, Generic_Header_text_5, Generic_Header_text_6, Generic_Header_text_7, Generic_Header_text_8, Generic_Header_text_9, Generic_Header_text_10, Generic_Header_Picture_1, expiredate, Text_Url_1, Text_Url_2, Text_Url_3, Post, active_sub);
 END//
 
 CREATE PROCEDURE SP_Blackjack_Selectby_NoteSubjectWise(IN Note_Subject VARCHAR(500))
