@@ -1121,15 +1121,18 @@ END//
 
 -- The filters: a value that is NULL, empty or 0 lets every row through; any other value must
 -- equal the row's (the simulator name need only be contained in it). Priroty keeps the rows of
--- owners whose role priority is at most that.
+-- owners whose role priority is at most that; PickedBy, the strategies that user has picked.
 CREATE PROCEDURE SP_Blackjack_Simulator_UserSettings_FORFILTER(IN UserId BIGINT, IN Simulator_Name VARCHAR(200),
   IN Decks_Size VARCHAR(50), IN Blackjack_Pay VARCHAR(50), IN Counting_Name VARCHAR(100),
   IN Split_Aces_Allowed VARCHAR(50), IN Max_Split VARCHAR(50), IN Insurance VARCHAR(100), IN Even_Money VARCHAR(100),
   IN Dlr_Hit_Soft VARCHAR(50), IN Shuffle_AT VARCHAR(50), IN Players VARCHAR(50), IN Surrender VARCHAR(50),
-  IN Priroty INT, IN BetAmount VARCHAR(50), IN DoubleOnTwoCards VARCHAR(50), IN StrategyType VARCHAR(50))
+  IN Priroty INT, IN BetAmount VARCHAR(50), IN DoubleOnTwoCards VARCHAR(50), IN StrategyType VARCHAR(50),
+  IN PickedBy BIGINT)
 BEGIN
   SELECT v.* FROM Blackjack_Simulator_SettingsView v
   WHERE (IFNULL(UserId, 0) = 0 OR v.UserId = UserId)
+    AND (PickedBy IS NULL OR v.Simulator_Id IN
+      (SELECT a.Simulator_Id FROM Blackjack_Simulator_AdminStrategyByUser a WHERE a.User_Id = PickedBy))
     AND (IFNULL(Simulator_Name, '') = '' OR v.Simulator_Name LIKE CONCAT('%', Simulator_Name, '%'))
     AND (IFNULL(Decks_Size, '') IN ('', '0') OR v.Decks_Size = Decks_Size)
     AND (IFNULL(Blackjack_Pay, '') IN ('', '0') OR v.Blackjack_Pay = Blackjack_Pay)
@@ -1158,7 +1161,7 @@ CREATE PROCEDURE SP_Blackjack_Simulator_UserSettings_S_FORFILTER(IN UserId BIGIN
 BEGIN
   CALL SP_Blackjack_Simulator_UserSettings_FORFILTER(UserId, Simulator_Name, Decks_Size, Blackjack_Pay, Counting_Name,
     Split_Aces_Allowed, Max_Split, Insurance, Even_Money, Dlr_Hit_Soft, Shuffle_AT, Players, Surrender, NULL, BetAmount,
-    DoubleOnTwoCards, StrategyType);
+    DoubleOnTwoCards, StrategyType, NULL);
 END//
 
 -- The settings of the strategies that a user has picked from the administrators' (User_Id or
@@ -1169,26 +1172,9 @@ CREATE PROCEDURE SP_Blackjack_Simulator_User_AllAdmin_Strategy(IN User_Id BIGINT
   IN Dlr_Hit_Soft VARCHAR(50), IN Shuffle_AT VARCHAR(50), IN Players VARCHAR(50), IN Surrender VARCHAR(50),
   IN Priroty INT, IN BetAmount VARCHAR(50), IN DoubleOnTwoCards VARCHAR(50))
 BEGIN
-  DECLARE who BIGINT DEFAULT IFNULL(User_Id, UserId);
-  SELECT v.* FROM Blackjack_Simulator_SettingsView v
-  JOIN Blackjack_Simulator_AdminStrategyByUser a ON a.Simulator_Id = v.Simulator_Id AND a.User_Id = who
-  WHERE (IFNULL(Simulator_Name, '') = '' OR v.Simulator_Name LIKE CONCAT('%', Simulator_Name, '%'))
-    AND (IFNULL(Decks_Size, '') IN ('', '0') OR v.Decks_Size = Decks_Size)
-    AND (IFNULL(Blackjack_Pay, '') IN ('', '0') OR v.Blackjack_Pay = Blackjack_Pay)
-    AND (IFNULL(Counting_Name, '') IN ('', '0') OR v.Counting_Name = Counting_Name)
-    AND (IFNULL(Split_Aces_Allowed, '') IN ('', '0') OR v.Split_Aces_Allowed = Split_Aces_Allowed)
-    AND (IFNULL(Max_Split, '') IN ('', '0') OR v.Max_Split_Allowed = Max_Split)
-    AND (IFNULL(Insurance, '') IN ('', '0') OR v.Insurance_Id = Insurance OR v.Insurance = Insurance)
-    AND (IFNULL(Even_Money, '') IN ('', '0') OR v.Even_Money_ID = Even_Money OR v.Even_Money = Even_Money)
-    AND (IFNULL(Dlr_Hit_Soft, '') IN ('', '0') OR v.Dlr_Hit_Code = Dlr_Hit_Soft OR v.Dlr_Hit_Soft = Dlr_Hit_Soft)
-    AND (IFNULL(Shuffle_AT, '') IN ('', '0') OR v.Shuffle_AT = Shuffle_AT)
-    AND (IFNULL(Players, '') IN ('', '0') OR v.Players = Players)
-    AND (IFNULL(Surrender, '') IN ('', '0') OR v.Surrender_Code = Surrender OR v.Surrender_Name = Surrender)
-    AND (IFNULL(Priroty, 0) = 0 OR v.Priroty <= Priroty)
-    AND (IFNULL(BetAmount, '') IN ('', '0') OR v.Bet_Amount = BetAmount)
-    AND (IFNULL(DoubleOnTwoCards, '') IN ('', '0') OR v.Double_On2Cards = DoubleOnTwoCards)
-    AND v.Is_Active = 1
-  ORDER BY v.Settings_ID;
+  CALL SP_Blackjack_Simulator_UserSettings_FORFILTER(NULL, Simulator_Name, Decks_Size, Blackjack_Pay, Counting_Name,
+    Split_Aces_Allowed, Max_Split, Insurance, Even_Money, Dlr_Hit_Soft, Shuffle_AT, Players, Surrender, Priroty, BetAmount,
+    DoubleOnTwoCards, NULL, IFNULL(User_Id, UserId));
 END//
 
 DELIMITER ;
