@@ -38,12 +38,15 @@ for f in "$root"/003_DataLayer/db/*.sql; do
   "${sql[@]}" BlackJack <"$f"
 done
 
-if ! alive "$run/standin.pid"; then
-  dotnet build "$here/SqlServerStandIn.csproj" -c Release -o "$run/bin" >"$run/build.log" 2>&1 \
-    || { cat "$run/build.log"; exit 1; }
-  nohup dotnet "$run/bin/SqlServerStandIn.dll" "$TDS_PORT" "$MARIA_PORT" >"$run/standin.log" 2>&1 &
-  echo $! >"$run/standin.pid"
+# A running stand-in is replaced: it keeps what it learned of the procedures it has called.
+if alive "$run/standin.pid"; then
+  kill "$(cat "$run/standin.pid")"
+  while alive "$run/standin.pid"; do sleep 0.1; done
 fi
+dotnet build "$here/SqlServerStandIn.csproj" -c Release -o "$run/bin" >"$run/build.log" 2>&1 \
+  || { cat "$run/build.log"; exit 1; }
+nohup dotnet "$run/bin/SqlServerStandIn.dll" "$TDS_PORT" "$MARIA_PORT" >"$run/standin.log" 2>&1 &
+echo $! >"$run/standin.pid"
 for _ in $(seq 60); do
   (exec 3<>"/dev/tcp/127.0.0.1/$TDS_PORT") 2>/dev/null && { echo "stand-in ready on 127.0.0.1:$TDS_PORT"; exit 0; }
   sleep 0.5

@@ -40,6 +40,7 @@ namespace BusinessClass.Tests
             var names = logic.Role_Select_ByPriority(new Role { Priroty = 5 }).Rows.Cast<DataRow>().Select(r => (string)r["Role_Name"]).ToList();
             Assert.Contains("Admin", names);
             Assert.DoesNotContain("SuperAdmin", names);
+            Assert.Equal("", logic.GetPriority(-1));
         }
     }
 }
