@@ -83,13 +83,39 @@ namespace BusinessClass.Tests
             Assert.Equal(1, Count(new SaveGameResultLogic().GetLowest_Range_Value3(simulator), -4000));
             Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange2(simulator.ToString()).Rows[0][0]));
             Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange3(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(0L, Convert.ToInt64(new SaveGameResultLogic().lowrange2(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(0L, Convert.ToInt64(new SaveGameResultLogic().highrange3(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange_highest2(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange_highest3(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange_lowest2(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange_lowest3(simulator.ToString()).Rows[0][0]));
             Assert.Equal(Db.Scalar("SELECT Simulator_Name FROM Blackjack_Simulators WHERE Simulator_Id = @p0", simulator),
                 new SaveGameResultLogic().GetSimulatorName_Desc_RangeDetails_2(simulator).Rows[0]["Simulator_Name"]);
+            Assert.Single(new SaveGameResultLogic().GetSimulatorName_Desc_RangeDetails_1(simulator).Rows);
+            Assert.Single(new SaveGameResultLogic().GetSimulatorName_Desc_RangeDetails_3(simulator).Rows);
 
             new SaveGameResultLogic().DeleteRangeBySimulatorId_2(simulator);
             new SaveGameResultLogic().DeleteRangeBySimulatorId_3(simulator);
             Assert.Empty(new SaveGameResultLogic().GetLowest_Range_Value2(simulator).Rows);
             Assert.Empty(new SaveGameResultLogic().GetHighest_Range_Value3(simulator).Rows);
+        }
+
+        [Fact]
+        public void EverySetFrom4To21CountsIntoItsOwnTables()
+        {
+            var (simulator, save) = Setup();
+            for (int set = 4; set <= 21; set++)
+            {
+                // No call of the library sets up the bands of these sets; they take those of set 1.
+                foreach (string kind in new[] { "WinLose", "Highest", "Lowest" })
+                    Db.Scalar($"INSERT INTO Blackjack_Simulator_{kind}_Range_{set} (Simulator_Id, Start_Range, End_Range, Count_Range) " +
+                              "SELECT Simulator_Id, Start_Range, End_Range, 0 FROM Blackjack_Simulator_WinLose_Range WHERE Simulator_Id = @p0 ORDER BY Range_Id", simulator);
+                typeof(SaveGameResultLogic).GetMethod("InsertIntoRange_" + set)
+                    .Invoke(new SaveGameResultLogic(), new object[] { Dealer("500", "-2500", "2500"), save, (short)1, "s" });
+                foreach (var (kind, start) in new[] { ("WinLose", 0d), ("Highest", 2000d), ("Lowest", -4000d) })
+                    Assert.Equal(1L, Convert.ToInt64(Db.Scalar($"SELECT Count_Range FROM Blackjack_Simulator_{kind}_Range_{set} " +
+                        "WHERE Simulator_Id = @p0 AND Start_Range = @p1", simulator, start)));
+            }
         }
     }
 }

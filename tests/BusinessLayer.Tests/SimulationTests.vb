@@ -54,7 +54,16 @@ Public Class SimulationTests
         Assert.NotEmpty(New SaveGameResultLogic().FetchResult_ForBusterWithCount_ForSummeryOfCount(lastSave.ToString()).Rows)
         Assert.NotEmpty(New SaveGameResultLogic().GetBusterCount(settingsId).Rows)
         Assert.NotEmpty(New SaveGameResultLogic().GetRoutineCount(settingsId).Rows)
-        Assert.Equal(2L, Convert.ToInt64(Db.Scalar("SELECT No_Of_Game FROM Blackjack_Simulator_No_Of_Game WHERE Settings_Id = @p0", settingsId)))
+        Dim games = Function() Convert.ToInt64(Db.Scalar("SELECT No_Of_Game FROM Blackjack_Simulator_No_Of_Game WHERE Settings_Id = @p0", settingsId))
+        Assert.Equal(2L, games())
+        Call New SaveGameResultLogic().InsertNoOfGames(New DataLayer.StrategyObject With {.Simulator_SettingId = settingsId, .Simulator_No_Of_Game = 7})
+        Assert.Equal(7L, games())
+        Call New SaveGameResultLogic().UpdateNoofGames(settingsId)
+        Assert.Equal(2L, games())
+        Dim blankHeads = Function() Convert.ToInt64(Db.Scalar("SELECT COUNT(*) FROM Blackjack_Simulator_SaveResult WHERE Settings_ID = 0"))
+        Dim before = blankHeads()
+        Call New SaveGameResultLogic().UpdateIntoResultFinal()
+        Assert.Equal(before + 1, blankHeads())
     End Sub
 
 End Class
