@@ -3,6 +3,7 @@
 # from 003_DataLayer/db/*.sql into a fresh BlackJack database, then starts the TDS stand-in in
 # front of it and waits until both answer. stop.sh ends both.
 set -euo pipefail
+export PATH="$PATH:/usr/sbin:/sbin"
 here=$(cd "$(dirname "$0")" && pwd)
 root=$(cd "$here/../.." && pwd)
 run="$here/.run"
