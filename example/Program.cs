@@ -38,7 +38,7 @@ namespace Example
                 ["Pdeckno"] = 6, ["PShuffleprc"] = 75, ["PMaxSplit"] = 4, ["PMaxSplita"] = 2, ["PDoubleAftSplit"] = 'Y',
                 ["PBJpay"] = 1.5m, ["PSrndOptions"] = 'N', ["PDLRHitSoft17"] = 'N', ["PEvenMoney"] = "N", ["PInsurance"] = "N",
                 ["PGameStyle"] = 'S', ["PPlayerCnt"] = 2, ["Pbankcover"] = 100m, ["PCodeCnt"] = 'T', ["PMax_Bet"] = 500L,
-                ["PMin_Bet"] = 10L, ["PSplitCode"] = strategies.Strategy_Split().Rows[0]["Split_Code"],
+                ["PMin_Bet"] = 10L, ["PTrip_bankroll_per_player"] = 10000L, ["PSplitCode"] = strategies.Strategy_Split().Rows[0]["Split_Code"],
                 ["PDoubleCode"] = strategies.Strategy_DoubleHard().Rows[0]["DoubleHard_Code"],
                 ["PDoubleSCode"] = strategies.Strategy_DoubleHitSoft().Rows[0]["DoubleHitSoft_Code"],
                 ["PSrndCode"] = strategies.Strategy_SurrenderGame().Rows[0]["SurrenderGame_Code"],
