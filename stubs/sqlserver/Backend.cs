@@ -109,12 +109,9 @@ public sealed class Backend : IDisposable
         name = Regex.Replace(name.Replace("[", "").Replace("]", ""), @"^dbo\.", "", RegexOptions.IgnoreCase);
         try
         {
-            List<ProcParam> declared = Procedures.GetOrAdd(name, Describe);
-            if (declared == null)
-            {
-                Procedures.TryRemove(name, out _);
-                throw new StandInException(2812, $"Could not find stored procedure '{name}'.");
-            }
+            if (!Procedures.TryGetValue(name, out List<ProcParam> declared))
+                Procedures[name] = declared = Describe(name)
+                    ?? throw new StandInException(2812, $"Could not find stored procedure '{name}'.");
             foreach (RpcParam a in args)
                 if (!declared.Any(d => d.Name.Equals(a.Name.TrimStart('@'), StringComparison.OrdinalIgnoreCase)))
                     throw new StandInException(8145, $"{a.Name} is not a parameter for procedure {name}.");

@@ -31,7 +31,7 @@ public sealed class TdsSession : IDisposable
             {
                 case 0x12: PreLogin(w); break;
                 case 0x10: Login(payload, w); break;
-                case 0x01: backend.Batch(Encoding.Unicode.GetString(payload, SkipHeaders(payload), payload.Length - SkipHeaders(payload)), w); break;
+                case 0x01: backend.Batch(Encoding.Unicode.GetString(payload[SkipHeaders(payload)..]), w); break;
                 case 0x03: Rpc(payload, w); break;
                 case 0x0E: Transaction(payload, w); break;
                 case 0x06: w.Done(0xFD, 0x20, null); break;
