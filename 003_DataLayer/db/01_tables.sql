@@ -65,7 +65,7 @@ CREATE TABLE Blackjack_Simulators (
   Created_Date DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP
 );
 
-CREATE TABLE Blackjack_Simulator_Mapping (
+CREATE TABLE Blackjack_SimulatorMapping (
   Map_Id BIGINT AUTO_INCREMENT PRIMARY KEY,
   Role_Id BIGINT NOT NULL,
   Simulator_Id BIGINT NOT NULL

@@ -21,7 +21,7 @@ INSERT INTO Blackjack_Simulator_BetAmount (BetAmount) VALUES (1), (5), (10), (25
 INSERT INTO Blackjack_Simulator_CountStartEnd (Count_Value) VALUES (-10), (-8), (-6), (-5), (-4), (-3), (-2), (-1), (0), (1), (2), (3), (4), (5), (6), (8), (10);
 INSERT INTO Blackjack_Simulator_IncludeDouble (Include_Double, Include_Code) VALUES ('Include', 'Y'), ('Leave out', 'N');
 INSERT INTO Blackjack_Simulator_20Cards (Card_Name, Card_Code) VALUES ('A', 'A'), ('2', '2'), ('3', '3'), ('4', '4'), ('5', '5'),
-  ('6', '6'), ('7', '7'), ('8', '8'), ('9', '9'), ('10', 'T'), ('J', 'J');
+  ('6', '6'), ('7', '7'), ('8', '8'), ('9', '9'), ('10', 'J'), ('J', 'J');
 INSERT INTO Blackjack_Simulator_AdminOption (Option_Text) VALUES ('BJ1');
 INSERT INTO Blackjack_Simulator_CardCounting (Counting_Name, Card_A, Card_2, Card_3, Card_4, Card_5, Card_6, Card_7, Card_8, Card_9, Card_10, Start_Count)
 VALUES ('Hi-Lo', '-1.0', '1.0', '1.0', '1.0', '1.0', '1.0', '0.0', '0.0', '0.0', '-1.0', '0.0'),

@@ -10,7 +10,7 @@ BEGIN
     UPDATE Blackjack_Roles r SET r.Role_Name = Role_Name, r.Role_Description = Role_Description, r.Priroty = Priroty
     WHERE r.Role_Id = Role_Id;
   ELSEIF ModeType = 'D' THEN
-    DELETE m FROM Blackjack_Simulator_Mapping m WHERE m.Role_Id = Role_Id;
+    DELETE m FROM Blackjack_SimulatorMapping m WHERE m.Role_Id = Role_Id;
     DELETE r FROM Blackjack_Roles r WHERE r.Role_Id = Role_Id;
   END IF;
 END//
@@ -33,9 +33,9 @@ CREATE PROCEDURE SP_Blackjack_SimulatorMapping_ID(IN Map_Id BIGINT, IN Role_Id B
   IN Simulator_Id BIGINT, IN ModeType VARCHAR(1))
 BEGIN
   IF ModeType = 'I' THEN
-    INSERT INTO Blackjack_Simulator_Mapping (Role_Id, Simulator_Id) VALUES (Role_Id, Simulator_Id);
+    INSERT INTO Blackjack_SimulatorMapping (Role_Id, Simulator_Id) VALUES (Role_Id, Simulator_Id);
   ELSEIF ModeType = 'R' THEN
-    DELETE m FROM Blackjack_Simulator_Mapping m WHERE m.Simulator_Id = Simulator_Id;
+    DELETE m FROM Blackjack_SimulatorMapping m WHERE m.Simulator_Id = Simulator_Id;
   END IF;
 END//
 
@@ -43,7 +43,7 @@ END//
 CREATE PROCEDURE SP_Blackjack_SimulatorMapping_Select(IN Role_Id BIGINT, IN Simulator_Id BIGINT)
 BEGIN
   SELECT m.Map_Id, m.Role_Id, m.Simulator_Id, r.Role_Name, r.Priroty
-  FROM Blackjack_Simulator_Mapping m JOIN Blackjack_Roles r ON r.Role_Id = m.Role_Id
+  FROM Blackjack_SimulatorMapping m JOIN Blackjack_Roles r ON r.Role_Id = m.Role_Id
   WHERE m.Simulator_Id = Simulator_Id AND (IFNULL(Role_Id, 0) = 0 OR m.Role_Id = Role_Id)
   ORDER BY r.Priroty;
 END//

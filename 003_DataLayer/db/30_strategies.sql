@@ -14,7 +14,7 @@ BEGIN
     UPDATE Blackjack_Simulators s SET s.Simulator_Name = Simulator_Name, s.Simulator_Description = Simulator_Description
     WHERE s.Simulator_Id = Simulator_Id;
   ELSEIF ModeType = 'D' THEN
-    DELETE m FROM Blackjack_Simulator_Mapping m WHERE m.Simulator_Id = Simulator_Id;
+    DELETE m FROM Blackjack_SimulatorMapping m WHERE m.Simulator_Id = Simulator_Id;
     DELETE c FROM Blackjack_Simulator_CasinoMapping c WHERE c.Simulator_Id = Simulator_Id;
     DELETE a FROM Blackjack_Simulator_AdminStrategyByUser a WHERE a.Simulator_Id = Simulator_Id;
     DELETE s FROM Blackjack_Simulators s WHERE s.Simulator_Id = Simulator_Id;
@@ -52,7 +52,7 @@ CREATE PROCEDURE SP_Blackjack_Simulator_Admin_User_BasedStrategy(IN User_Id BIGI
 BEGIN
   SELECT s.Simulator_Id, s.Simulator_Name, s.Simulator_Description,
     EXISTS (SELECT 1 FROM Blackjack_Simulator_AdminStrategyByUser a WHERE a.User_Id = User_Id AND a.Simulator_Id = s.Simulator_Id) AS Checked
-  FROM Blackjack_Simulators s JOIN Blackjack_Simulator_Mapping m ON m.Simulator_Id = s.Simulator_Id
+  FROM Blackjack_Simulators s JOIN Blackjack_SimulatorMapping m ON m.Simulator_Id = s.Simulator_Id
   WHERE m.Role_Id = Role_Id ORDER BY s.Simulator_Id;
 END//
 

@@ -1114,9 +1114,15 @@ BEGIN
   SELECT v.* FROM Blackjack_Simulator_SettingsView v WHERE v.UserId = UserId ORDER BY v.Settings_ID;
 END//
 
+-- The settings row with 0.00 for the figures that its caller works out over every save of it.
 CREATE PROCEDURE SP_Blackjack_Simulator_UserSettings_For_Alternate_Table(IN Settings_ID BIGINT)
 BEGIN
-  SELECT v.* FROM Blackjack_Simulator_SettingsView v WHERE v.Settings_ID = Settings_ID;
+  DROP TEMPORARY TABLE IF EXISTS AlternateRow;
+  CREATE TEMPORARY TABLE AlternateRow AS SELECT v.* FROM Blackjack_Simulator_SettingsView v WHERE v.Settings_ID = Settings_ID;
+  UPDATE AlternateRow SET SDEPR = 0, TotalRound = 0, PerHand = 0, PerRound = 0, PerHour = 0, PerHourPerPlayer = 0,
+    Simulatednewdealerearningperhour = 0;
+  SELECT * FROM AlternateRow;
+  DROP TEMPORARY TABLE AlternateRow;
 END//
 
 -- The filters: a value that is NULL, empty or 0 lets every row through; any other value must

@@ -70,5 +70,23 @@ namespace BusinessClass.Tests
             Assert.Equal(2, logic.Get_Strategy_ByUser_NF(user).Rows.Count);
             Assert.Single(logic.Strategy_Fetch_From_UserSetting_WithUserId_AndAdmin_ByPriority(new StrategyObject { Simulator_UserId = userId, Simulator_Decks = "2" }).Rows);
         }
+
+        [Fact]
+        public void AlternateTableWorksOutTheDealersEarningOverTheSaves()
+        {
+            string simulator = StrategyTests.NewStrategy(Db.Unique("alt"));
+            new RoleLogics().Role_MapWithSimulator(new Role { Role_Id = Db.RoleId("User") }, new StrategyObject { Simulator_Id = simulator });
+            long id = Save(new StrategyObject { Simulator_Id = simulator, Simulator_UserId = 500000 + new Random().Next(99999), Simulator_Player_Id = 1,
+                Simulator_Handsperround = 60, Simulator_Tips_Per_Hour = 5, Simulator_Income_Expense = 10 });
+            var results = new SaveGameResultLogic();
+            long save = results.FetchResultOfHead_Mod("<table></table>", id.ToString(), 1000, "alt", "one run");
+            results.InsertIntoResultFinal(new System.Collections.ArrayList { "Dealer", "4,500", "2.25", "200000", "28", "4", "N/A", "N/A", "-300", "5000" }, save, 1, "s");
+
+            DataRow row = new StrategyLogic().Strategy_Fetch_FromAlternateTable((int)id).Rows[0];
+            // 4,500 over 1,000 rounds, 60 rounds an hour, less tips of 5 and expenses of 10.
+            Assert.Equal(-285m, Convert.ToDecimal(row["Simulatednewdealerearningperhour"]));
+            Assert.Equal(2.25m, Convert.ToDecimal(row["AVERAGEEV"]));
+            Assert.Equal(1000m, Convert.ToDecimal(row["TotalRound"]));
+        }
     }
 }

@@ -33,6 +33,13 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub TheTenOfThe20CardListIsForced()
+        ' Player 10,10 against the dealer's 9,8.
+        Dim ten = New StrategyLogic().Strategy_Fetch_From20Cards().Select("Card_Name = '10'")(0)("Card_Code")
+        Assert.Equal(10D, Round(ten & "9" & ten & "8").Result)
+    End Sub
+
+    <Fact>
     Public Sub BlackjackPaysThePayout()
         Assert.Equal(15D, Round("A9J8").Result)
         Assert.Equal(12D, Round("A9J8", "PBJpay", 1.2D).Result)

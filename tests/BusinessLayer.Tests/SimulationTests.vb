@@ -46,6 +46,11 @@ Public Class SimulationTests
             Assert.Equal(0D, Convert.ToDecimal(Db.Scalar("SELECT SUM(Win_Lost_Amount) FROM Blackjack_ResultFinal WHERE Save_ID = @p0", save("Save_ID"))))
         Next
         Dim dealer = Convert.ToDecimal(Db.Scalar("SELECT Win_Lost_Amount FROM Blackjack_ResultFinal WHERE Save_ID = @p0 AND Player_Seq = 'Dealer'", lastSave))
+        ' The alternate data stored after the last game holds the figures over both games.
+        Dim alternate = Function(column As String) Convert.ToDouble(Db.Scalar("SELECT " & column & " FROM Blackjack_Simulator_AlternateData WHERE Settings_ID = @p0", settingsId))
+        Dim dealerPerRound = Convert.ToDouble(Db.Scalar("SELECT SUM(f.Win_Lost_Amount) FROM Blackjack_ResultFinal f JOIN Blackjack_Simulator_SaveResult s ON s.Save_ID = f.Save_ID WHERE s.Settings_ID = @p0 AND f.Player_Seq = 'Dealer'", settingsId)) / 400
+        Assert.Equal(400.0, alternate("TotalRound"))
+        Assert.InRange(alternate("PerRound"), dealerPerRound - 0.005, dealerPerRound + 0.005)
         Assert.Contains("<td>Dealer</td><td><b>" & dealer.ToString("$###,###,##0") & "</b>", html)
         ' One range count a game, bust counts for every save, and their sums per settings id.
         Dim counted = results.highrange(simulatorId.ToString()).Rows(0)(0)
