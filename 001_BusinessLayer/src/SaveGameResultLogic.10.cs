@@ -256,9 +256,8 @@ namespace BusinessLayer
        	    return dtb;
         }
 		/// <summary>
-		/// Reads rounds, players, bet amount and settings id for one save into the instance fields.
-		/// The table returned is the dt field, not the one filled here, so it is null unless
-		/// FetchResult_ForBusterWithCount_ForSummeryOfCount ran earlier on this instance.
+		/// Reads rounds, players, bet amount and settings id for one save into the instance fields,
+		/// closes the connection again and returns the table it filled.
 		/// </summary>
 		public DataTable GetPlyr_betamnt_rnd(long save_id)
         {
@@ -279,7 +278,8 @@ namespace BusinessLayer
         		 Betamount=Convert.ToDouble(dtb.Rows[0]["Bet_Amount"].ToString());
         		 settings_id=dtb.Rows[0]["Settings_ID"].ToString();
             }
-            return dt;
+            con.Close();
+            return dtb;
         }
         
         /// <summary>
@@ -344,7 +344,7 @@ namespace BusinessLayer
          /// <summary>
          /// Returns bust counts for a save. Any error is swallowed and an empty table comes back,
          /// so an empty result can mean either no rows or a failure. The result is also stored in
-         /// the dt field that GetPlyr_betamnt_rnd returns.
+         /// the dt field.
          /// </summary>
          public DataTable FetchResult_ForBusterWithCount_ForSummeryOfCount(string SaveID)
         {

@@ -351,7 +351,7 @@ namespace BusinessLayer
                 DataTable myGlo1 = new DataTable();
                 foreach (DataRow dr in dt.Rows)
                 {
-                    for (int t = 1; t < 24; t++)
+                    for (int t = 1; t <= 24; t++)
                     {
                         if (Convert.ToInt32(dr["Save_Cards"].ToString()) == t)
                         {

@@ -46,14 +46,14 @@ Friend Module Game
     End Function
 
     ''' <summary>A new strategy with one settings row, saved through StrategyLogic; returns the settings id.</summary>
-    Friend Function NewSettings(ByVal name As String) As Integer
+    Friend Function NewSettings(ByVal name As String, Optional ByVal unitsOfRange24 As Decimal = 0) As Integer
         Dim logic As New StrategyLogic()
         Dim strategy As New DataLayer.StrategyObject With {.Simulator_Name = name, .Simulator_Description = "test strategy"}
         logic.Strategy_Insert(strategy)
         Dim owner As Long = New Random().Next(100000, 999999)
         Dim settings As New DataLayer.StrategyObject With {.Simulator_Id = strategy.Simulator_Id, .Simulator_UserId = owner,
             .Simulator_DecksID = 4, .Simulator_Player_Id = 2, .Simulator_CardCountingId = 1, .Simulator_BetAmount = 10D, .Simulator_Handsperround = 60,
-            .Simulator_G1BetAmount = 1, .Simulator_G2BetAmount = 1, .Simulator_G3BetAmount = 2, .Simulator_G4BetAmount = 4}
+            .Simulator_G1BetAmount = 1, .Simulator_G2BetAmount = 1, .Simulator_G3BetAmount = 2, .Simulator_G4BetAmount = 4, .Simulator_G24BetAmount = unitsOfRange24}
         logic.Strategy_Insert_ForUserSettings(settings)
         Return CInt(logic.Strategy_Fetch_FromUserSettingByUserID(settings).Rows(0)("Settings_ID"))
     End Function

@@ -23,15 +23,15 @@ Public Class ReportTests
         Assert.Equal(2, New SaveGameResultLogic().FetchResult_BySettingId(settingsId.ToString()).Rows.Count)
         Assert.Equal(6, New SaveGameResultLogic().FetchResult_BySettingId_ForAllPlayer(settingsId.ToString()).Rows.Count)
 
-        ' GetPlyr_betamnt_rnd keeps the players, bet and rounds of the save for the count report and
-        ' leaves the connection open; CalculaterGRounds closes it again, as a page's next call would.
+        ' The count report, read through one object as a page does: GetPlyr_betamnt_rnd hands back
+        ' and keeps the players, bet and rounds an hour of the save for FetchResult_ForUserWithCount.
         Dim counts As New SaveGameResultLogic()
-        counts.GetPlyr_betamnt_rnd(save)
-        counts.CalculaterGRounds(save.ToString())
+        Assert.Equal(2, Convert.ToInt32(counts.GetPlyr_betamnt_rnd(save).Rows(0)("Players")))
         Dim countHtml = counts.FetchResult_ForUserWithCount(save.ToString()).ToString()
-        Assert.Contains("Cards Counting Statistics", countHtml)
         ' Original bets: units of the range times 2 players times a bet of 10.
         Assert.Contains("<td>4</td><td>$80</td>", countHtml)
+        ' Every round falls in a range: 200 occurrences, 60 of them an hour at 60 rounds an hour.
+        Assert.Matches("<td>Total</td><td></td><td>200</td><td >[\d.]+%</td><td ></td><td></td><td></td><td>60</td>", countHtml)
         Dim rows = New SaveGameResultLogic().FetchResult_ForUserWithCount_ForSummeryOfCount(save.ToString())
         Assert.Equal(200.0, rows.Rows.Cast(Of DataRow)().Sum(Function(r) Convert.ToDouble(r("Save_Occurs"))))
         Assert.NotEmpty(New SaveGameResultLogic().GetCombinedRoutineCount(settingsId.ToString(), save).Rows)
@@ -40,6 +40,21 @@ Public Class ReportTests
         Assert.Equal(settingsId, Convert.ToInt32(summary.Rows(0)("Settings_ID")))
         Assert.True(summary.Columns.Contains("AVERAGEEV"))
         Assert.Equal(1, New SaveGameResultLogic().GetSelectedDataFor_SummaryofCount(settingsId).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub TheCountReportShowsTheUnitsOfRange24()
+        ' Range 4 is left empty and range 24 takes its counts, at 7 units.
+        Dim rule = Game.Rules()
+        rule("PSimID") = Game.NewSettings("range 24", 7D)
+        rule("PRType") = "Save"
+        rule("PEndGRP4") = 2D
+        rule("PBetGRP24") = 7D : rule("PstartGRP24") = 2D : rule("PEndGRP24") = 100D
+        Game.Play(rule)
+        Dim save = Saves(CInt(rule("PSimID")))(0)
+        Dim counts As New SaveGameResultLogic()
+        counts.GetPlyr_betamnt_rnd(save)
+        Assert.Contains("<td>7</td><td>$140</td>", counts.FetchResult_ForUserWithCount(save.ToString()).ToString())
     End Sub
 
     <Fact>
