@@ -39,6 +39,13 @@ namespace BusinessLayer {
                 }
 
                 string[] simulator_details = lgc.GetSimulatorName(id);
+                // A range that the template's save did not meet is taken from a save that met it,
+                // so the template holds one row per range that any save met.
+                for (int i = 0; i < cnt - 1; i++) {
+                    foreach (DataRow dr in ds.Tables[i].Rows) {
+                        if (RangeRow(ds.Tables[cnt - 1], dr) < 0) ds.Tables[cnt - 1].ImportRow(dr);
+                    }
+                }
                 // The template's counts are cleared so the template holds only the sums taken from
                 // the source tables.
                 foreach (DataRow dr in ds.Tables[cnt - 1].Rows) {
@@ -86,7 +93,7 @@ namespace BusinessLayer {
                         }
                         // Only the result of the last call is kept. That is enough because
                         // CalculateEV keeps adding to the same tempDt field.
-                        mySum = CalculateEV(ds.Tables[i], i);
+                        mySum = CalculateEV(Aligned(ds.Tables[i]), i);
                     }
                     DataTable dtb = CalculateTotal(mySum);
                     try {
@@ -97,8 +104,8 @@ namespace BusinessLayer {
                                         // Each range's EV becomes a weighted average: the sum of
                                         // EV times occurrences divided by the summed occurrences.
                                         // For example, EV 2 over 10 occurrences and EV 4 over 30
-                                        // give (20 + 120) / 40 = 3.5. Rows are matched by
-                                        // position, not by range.
+                                        // give (20 + 120) / 40 = 3.5. Aligned has lined every
+                                        // source up with the template's rows, range by range.
                                         ds.Tables[ds.Tables.Count - 1].Rows[i]["Save_EV"] = Convert.ToDouble(dtb.Rows[i]["Total"].ToString()) / Convert.ToDouble(dtb.Rows[i]["TotSO"].ToString());
                                     };
                                 }
@@ -128,6 +135,36 @@ namespace BusinessLayer {
         private string MaxSaveID = "";
         DataTable tempDt = new DataTable();
         DataTable dtFinal = new DataTable();
+
+        /// <summary>The index of the row of table that holds the range of row, or -1.</summary>
+        private static int RangeRow(DataTable table, DataRow row) {
+            for (int k = 0; k < table.Rows.Count; k++) {
+                if (Convert.ToDouble(table.Rows[k]["Save_From"]) == Convert.ToDouble(row["Save_From"]) && Convert.ToDouble(table.Rows[k]["Save_To"]) == Convert.ToDouble(row["Save_To"]))
+                    return k;
+            }
+            return -1;
+        }
+
+        /// <summary>
+        /// The rows of dt lined up with the rows of the template (the last table of ds), range by
+        /// range; a range that dt did not meet gets a row with no occurrences.
+        /// </summary>
+        private DataTable Aligned(DataTable dt) {
+            DataTable lined = dt.Clone();
+            foreach (DataRow range in ds.Tables[cnt - 1].Rows) {
+                int s = RangeRow(dt, range);
+                if (s >= 0) {
+                    lined.ImportRow(dt.Rows[s]);
+                }
+                else {
+                    DataRow none = lined.NewRow();
+                    none["Save_EV"] = 0;
+                    none["Save_Occurs"] = 0;
+                    lined.Rows.Add(none);
+                }
+            }
+            return lined;
+        }
         /// <summary>
         /// Writes one pair of columns per table index into the shared tempDt. Rows are aligned by
         /// position with the rows of dt. When dt is shorter than tempDt, the rows past its end keep

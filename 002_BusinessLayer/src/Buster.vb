@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Sums the bust counts of every saved result of one settings id, range by range, the way
 ''' SummeryCls.CountTheSummery sums the count ranges. The first save that has bust rows gives
-''' the layout; a row of a later save adds to the row with the same Bust_From and Bust_To.
+''' the layout; a row of a later save adds to the row with the same Bust_From and Bust_To, or is
+''' added as a row of its own when no save before it met that range.
 ''' </summary>
 Public Class Buster
 
@@ -17,14 +18,17 @@ Public Class Buster
                 Continue For
             End If
             For Each row As DataRow In busts.Rows
+                Dim met As Boolean = False
                 For Each total As DataRow In summary.Rows
                     If Convert.ToDouble(total("Bust_From")) = Convert.ToDouble(row("Bust_From")) AndAlso
                        Convert.ToDouble(total("Bust_To")) = Convert.ToDouble(row("Bust_To")) Then
                         For Each name As String In SumColumns
                             total(name) = Convert.ToInt64(total(name)) + Convert.ToInt64(row(name))
                         Next
+                        met = True
                     End If
                 Next
+                If Not met Then summary.ImportRow(row)
             Next
         Next
         If summary Is Nothing Then summary = New DataTable()

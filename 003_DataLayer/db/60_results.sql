@@ -126,7 +126,7 @@ END//
 
 CREATE PROCEDURE SP_Blackjack_Simulator_GetRoutineCount(IN Settings_ID BIGINT)
 BEGIN
-  SELECT r.* FROM Blackjack_Simulator_RoutineCount r WHERE r.Settings_ID = Settings_ID ORDER BY r.Routine_Id;
+  SELECT r.* FROM Blackjack_Simulator_RoutineCount r WHERE r.Settings_ID = Settings_ID ORDER BY CAST(r.Save_Cards AS UNSIGNED), r.Routine_Id;
 END//
 
 -- The summed count ranges of a settings id beside the counts of one of its saves.
@@ -136,12 +136,12 @@ BEGIN
     c.Save_Occurs AS Save_Occurs_Of_Save, c.Save_OccursPercent AS Save_OccursPercent_Of_Save, c.Save_EV AS Save_EV_Of_Save
   FROM Blackjack_Simulator_RoutineCount r
   LEFT JOIN Blackjack_Simulator_ResultCount c ON c.Save_ID = Save_Id AND c.Save_From = r.Save_From AND c.Save_To = r.Save_To
-  WHERE r.Settings_ID = Settings_ID ORDER BY r.Routine_Id;
+  WHERE r.Settings_ID = Settings_ID ORDER BY CAST(r.Save_Cards AS UNSIGNED), r.Routine_Id;
 END//
 
 CREATE PROCEDURE SP_Blackjack_Simulator_GetBusterCount(IN Settings_ID BIGINT)
 BEGIN
-  SELECT b.* FROM Blackjack_Simulator_AlternateBusterCount b WHERE b.Settings_ID = Settings_ID ORDER BY b.Buster_Id;
+  SELECT b.* FROM Blackjack_Simulator_AlternateBusterCount b WHERE b.Settings_ID = Settings_ID ORDER BY CAST(b.Save_Cards AS UNSIGNED), b.Buster_Id;
 END//
 
 -- The bet of count range i of a settings row, in units (its G<i>_BetAmount).

@@ -65,29 +65,51 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub SummariesSumEverySaveOfTheSettings()
-        Dim settingsId = Game.SavedRun("summed")
+    Public Sub SummariesSumEverySaveOfTheSettingsRangeByRange()
+        ' Two games of the same rules.
+        CheckSummaries(Game.SavedRun("summed"), 400)
+        ' Saves that met different ranges: with a reshuffle every round the true count stays at its
+        ' start, -20 (below -2) in the first game and 6 (0 to 2) in the next two.
+        Dim rule = Game.Rules()
+        rule("PSimID") = Game.NewSettings("summed apart")
+        rule("PRType") = "Save"
+        rule("PShuffleprc") = 1
+        rule("PCntmethodNameV") = "Hi-Lo,-1.0,1.0,1.0,1.0,1.0,1.0,0.0,0.0,0.0,-1.0,-20"
+        Game.Play(rule)
+        rule("PCntmethodNameV") = "Hi-Lo,-1.0,1.0,1.0,1.0,1.0,1.0,0.0,0.0,0.0,-1.0,6"
+        rule("PCntgame") = 2
+        Game.Play(rule)
+        CheckSummaries(CInt(rule("PSimID")), 600)
+    End Sub
+
+    ''' <summary>
+    ''' Both summaries hold one row per range that any save met, with the counts of the saves that
+    ''' met it summed, and are what page_load stored after its games.
+    ''' </summary>
+    Private Shared Sub CheckSummaries(ByVal settingsId As Integer, ByVal rounds As Double)
         Dim saves = ReportTests.Saves(settingsId)
-        Dim perSave = saves.Select(Function(s) New SaveGameResultLogic().FetchResult_ForUserWithCount_ForSummeryOfCount(s.ToString())).ToArray()
+        Dim perSave = saves.SelectMany(Function(s) New SaveGameResultLogic().FetchResult_ForUserWithCount_ForSummeryOfCount(s.ToString()).Rows.Cast(Of DataRow)()).ToArray()
         Dim summary = New SummeryCls().CountTheSummery(settingsId.ToString())
+        Assert.Equal(perSave.Select(Function(r) Convert.ToDouble(r("Save_From"))).Distinct().Count(), summary.Rows.Count)
         For Each row As DataRow In summary.Rows
             Dim from = Convert.ToDouble(row("Save_From"))
-            Dim matching = perSave.SelectMany(Function(t) t.Rows.Cast(Of DataRow)()).Where(Function(r) Convert.ToDouble(r("Save_From")) = from).ToArray()
+            Dim matching = perSave.Where(Function(r) Convert.ToDouble(r("Save_From")) = from).ToArray()
             Dim occurs = matching.Sum(Function(r) Convert.ToDouble(r("Save_Occurs")))
             Assert.Equal(occurs, Convert.ToDouble(row("Save_Occurs")))
-            Assert.Equal(Math.Round(occurs / 400, 5) * 100, Convert.ToDouble(row("Save_OccursPercent")), 6)
+            Assert.Equal(Math.Round(occurs / rounds, 5) * 100, Convert.ToDouble(row("Save_OccursPercent")), 6)
             ' The EV is weighted by occurrences.
             Dim ev = matching.Sum(Function(r) Convert.ToDouble(r("Save_EV")) * Convert.ToDouble(r("Save_Occurs"))) / occurs
             Assert.Equal(ev, Convert.ToDouble(row("Save_EV")), 6)
         Next
 
         Dim busts = New Buster().BusterSummery(settingsId.ToString())
-        Dim bustsPerSave = saves.Select(Function(s) New SaveGameResultLogic().FetchResult_ForBusterWithCount_ForSummeryOfCount(s.ToString())).ToArray()
-        Assert.NotEmpty(busts.Rows)
+        Dim bustsPerSave = saves.SelectMany(Function(s) New SaveGameResultLogic().FetchResult_ForBusterWithCount_ForSummeryOfCount(s.ToString()).Rows.Cast(Of DataRow)()).ToArray()
+        Assert.Equal(bustsPerSave.Select(Function(r) Convert.ToDouble(r("Bust_From"))).Distinct().Count(), busts.Rows.Count)
         For Each row As DataRow In busts.Rows
             Dim from = Convert.ToDouble(row("Bust_From"))
-            Dim expected = bustsPerSave.SelectMany(Function(t) t.Rows.Cast(Of DataRow)()).Where(Function(r) Convert.ToDouble(r("Bust_From")) = from).Sum(Function(r) Convert.ToInt64(r("No_Bust")))
-            Assert.Equal(expected, Convert.ToInt64(row("No_Bust")))
+            For Each name In {"No_Bust", "Bust_3", "Bust_4", "Bust_5", "Bust_6", "Bust_7", "Bust_8"}
+                Assert.Equal(bustsPerSave.Where(Function(r) Convert.ToDouble(r("Bust_From")) = from).Sum(Function(r) Convert.ToInt64(r(name))), Convert.ToInt64(row(name)))
+            Next
         Next
         ' What page_load stored after its games is the same summary.
         Assert.Equal(busts.Rows.Count, New SaveGameResultLogic().GetBusterCount(settingsId).Rows.Count)
