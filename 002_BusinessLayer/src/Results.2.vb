@@ -1052,6 +1052,7 @@ Partial Public Class Results
                     ' players take 5 and 6, and the hole card is 7. Forced shoe positions map
                     ' onto hands through this order.
                     CardPos = CardPos + 1
+                    If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
                     CntGo = PlayerNo * 10
                     Dealershowcard(CntGo, 1) = ShuffleCards(CardPos)
                     Dealershowcard(CntGo, 10) = Dealershowcard(CntGo, 1)
@@ -1062,6 +1063,7 @@ Partial Public Class Results
                 Next
                 ' Now assign the first card to the dealer
                 CardPos = CardPos + 1
+                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
                 Dealershowcard(100, 1) = ShuffleCards(CardPos)
                 Dealershowcard(100, 10) = Dealershowcard(100, 1)
                 DealerUpCard = Dealershowcard(100, 1)
@@ -1077,6 +1079,7 @@ Partial Public Class Results
                 ' Deal the second card to each player
                 For PlayerNo = 1 To PlayerCnt
                     CardPos = CardPos + 1
+                    If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
                     CntGo = PlayerNo * 10
                     Dealershowcard(CntGo, 2) = ShuffleCards(CardPos)
                     Dealershowcard(CntGo, 10) = Dealershowcard(CntGo, 10) + Dealershowcard(CntGo, 2)
@@ -1086,6 +1089,7 @@ Partial Public Class Results
                     End If
                 Next
                 CardPos = CardPos + 1
+                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
                 Dealershowcard(100, 2) = ShuffleCards(CardPos)
                 Dealershowcard(100, 10) = Dealershowcard(100, 10) + Dealershowcard(100, 2)
                 If CountingFlag <> "N" Then
@@ -1500,6 +1504,7 @@ Partial Public Class Results
                                     ' Take the next card
                                     If Action <> "S" Then
                                         CardPos = CardPos + 1
+                                        If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
                                         CardCnt = CardCnt + 1
                                         Dealershowcard(PlayerNo, CardCnt) = ShuffleCards(CardPos)
                                         Dealershowcard(PlayerNo, 10) = Dealershowcard(PlayerNo, 10) + Dealershowcard(PlayerNo, CardCnt)
@@ -1588,6 +1593,7 @@ Partial Public Class Results
                             If DealerTotal > 16 Then DlrAction = "S"c
                             If DlrAction <> "S" Then
                                 CardPos = CardPos + 1
+                                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
                                 CardCnt = CardCnt + 1
                                 Dealershowcard(100, CardCnt) = ShuffleCards(CardPos)
                                 Dealershowcard(100, 10) = Dealershowcard(100, 10) + Dealershowcard(100, CardCnt)
@@ -3008,50 +3014,10 @@ Partial Public Class Results
                 ' Reshuffle after a round when the shoe has passed the shuffle percentage,
                 ' when that percentage is 1 (every round), or when the true count is at or
                 ' below PTCShuffle. Example: 6 decks at 75% reshuffles once CardPos exceeds
-                ' 234. Running this only between rounds keeps a shuffle from landing mid-hand.
+                ' 234. Only a deal that reaches the shoe's end shuffles mid-hand (ShuffleAgain).
                 If CardPos > CardDivide * 52 * (ShuffleCardprc / 100) Or ShuffleCardprc = 1 Or TrueCount <= ProgCount Then
-                    ' The next seed comes from the shoe just used and is kept small. Seed 28
-                    ' plus a 5 at position 3 gives 33, which is above 30, so the card at
-                    ' position 7 becomes the seed.
-                    ShuffleSeed = ShuffleSeed + ShuffleCards(3)
-                    If ShuffleSeed > 30 Then ShuffleSeed = ShuffleCards(7)
-                    SHUFFLE(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed)
-                    ' After a shuffle the forced cards are placed again, and the running count
-                    ' returns to the method's starting value. The shuffle row is then shown
-                    ' again with the next displayed round.
-                    CardPos = 1
-                    If CardPos < 2 Then
-                        For Idx = 1 To 20
-                            If Forcecode(Idx) = "J" Then
-                                ForcedCard = 10
-                            ElseIf Forcecode(Idx) = "A" Then
-                                ForcedCard = 1
-                            Else
-                                ForceCardStr = CStr(Forcecode(Idx))
-                                ForcedCard = Convert.ToInt32(ForceCardStr)
-                            End If
-                            If ForcedCard > 0 And Not (ShuffleCards(Idx) = ForcedCard) Then
-                                ForcedFlag = "Y"c
-                                For J = CardDivide * 52 To 1 Step -1
-                                    If ShuffleCards(J) = ForcedCard Or ShuffleCards(1) = ForcedCard Then
-                                        If ShuffleCards(J) = ForcedCard Then
-                                            TempInt = J
-                                        Else
-                                            TempInt = 1
-                                        End If
-                                        SwapCard = ShuffleCards(Idx)
-                                        ShuffleCards(Idx) = ForcedCard
-                                        ShuffleCards(TempInt) = SwapCard
-                                    End If
-                                Next
-                            End If
-                        Next
-                        J = 0
-                    End If
-                    If ShowCard = "Y" Then ShuffleCardsText = CStr(showcardsaftershuffle(CardDivide, ShuffleCards))
-                    RunningCount = CDec(cntmethodNameV(11))
+                    ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos)
                     RC = CDec(cntmethodNameV(11))
-                    ShowShuffleFlag = "Y"c
                 End If
             Next
 

@@ -164,6 +164,56 @@ Partial Public Class Results
     End Sub
 
     ''' <summary>
+    ''' Shuffles the shoe again, at the shuffle point between rounds and whenever a deal reaches
+    ''' the shoe's last place, which is not dealt (no true count can be taken with no cards left);
+    ''' the deal then goes on from the top of the new shoe.
+    ''' </summary>
+    Private Sub ShuffleAgain(ByVal ShuffleCards() As Integer, ByVal DisplayRound As Char, ByVal RoundNo As Long, ByVal CardDivide As Integer, ByRef ShuffleSeed As Long, ByVal Forcecode() As Char, ByVal ShowCard As Char, ByRef ShuffleCardsText As String, ByRef RunningCount As Decimal, ByVal cntmethodNameV() As String, ByRef ShowShuffleFlag As Char, ByRef CardPos As Integer)
+        Dim Idx, J, TempInt, ForcedCard, SwapCard As Integer
+        Dim ForceCardStr As String
+        ' The next seed comes from the shoe just used and is kept small. Seed 28
+        ' plus a 5 at position 3 gives 33, which is above 30, so the card at
+        ' position 7 becomes the seed.
+        ShuffleSeed = ShuffleSeed + ShuffleCards(3)
+        If ShuffleSeed > 30 Then ShuffleSeed = ShuffleCards(7)
+        SHUFFLE(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed)
+        ' After a shuffle the forced cards are placed again, and the running count
+        ' returns to the method's starting value. The shuffle row is then shown
+        ' again with the next displayed round.
+        CardPos = 1
+        If CardPos < 2 Then
+            For Idx = 1 To 20
+                If Forcecode(Idx) = "J" Then
+                    ForcedCard = 10
+                ElseIf Forcecode(Idx) = "A" Then
+                    ForcedCard = 1
+                Else
+                    ForceCardStr = CStr(Forcecode(Idx))
+                    ForcedCard = Convert.ToInt32(ForceCardStr)
+                End If
+                If ForcedCard > 0 And Not (ShuffleCards(Idx) = ForcedCard) Then
+                    For J = CardDivide * 52 To 1 Step -1
+                        If ShuffleCards(J) = ForcedCard Or ShuffleCards(1) = ForcedCard Then
+                            If ShuffleCards(J) = ForcedCard Then
+                                TempInt = J
+                            Else
+                                TempInt = 1
+                            End If
+                            SwapCard = ShuffleCards(Idx)
+                            ShuffleCards(Idx) = ForcedCard
+                            ShuffleCards(TempInt) = SwapCard
+                        End If
+                    Next
+                End If
+            Next
+            J = 0
+        End If
+        If ShowCard = "Y" Then ShuffleCardsText = CStr(showcardsaftershuffle(CardDivide, ShuffleCards))
+        RunningCount = CDec(cntmethodNameV(11))
+        ShowShuffleFlag = "Y"c
+    End Sub
+
+    ''' <summary>
     ''' Lists the shoe as comma-separated values, with a "&lt;br&gt;" after every 45th card.
     ''' </summary>
     Function showcardsaftershuffle(ByVal deckno, ByVal cards)

@@ -19,6 +19,25 @@ Public Class SimulationTests
         Assert.Empty(New SaveGameResultLogic().FetchAllResult_BySettingId(CStr(rule("PSimID"))).Rows)
     End Sub
 
+    <Fact>
+    Public Sub AShortShoeServesEveryRoundOfFivePlayers()
+        ' One deck at 75% leaves 13 cards at the shuffle point, fewer than a round of 5 may take.
+        Dim rule = Game.Rules()
+        rule("PSimID") = Game.NewSettings("short shoe")
+        rule("Pdeckno") = 1
+        rule("PPlayerCnt") = 5
+        rule("PRounds") = 100L
+        Dim html = Game.Play(rule)
+        Assert.Equal(100, Text.RegularExpressions.Regex.Matches(html, "Dealer showing").Count)
+        Dim players = Text.RegularExpressions.Regex.Matches(html, "<tr  bgcolor=#F0F8FF><td>\d+</td><td><b>(-?[\d,]+)</b>")
+        Assert.Equal(5, players.Count)
+        Dim sum = 0D
+        For Each m As Text.RegularExpressions.Match In players
+            sum += Money(m.Groups(1).Value)
+        Next
+        Assert.Equal(-sum, Money(Text.RegularExpressions.Regex.Match(html, "<td>Dealer</td><td><b>(-?\$[-\d,]+)</b>").Groups(1).Value))
+    End Sub
+
     Private Shared Function Money(ByVal text As String) As Decimal
         Return Decimal.Parse(text.Replace("$", "").Replace(",", ""))
     End Function
