@@ -6,16 +6,7 @@ Public Class SimulationTests
         rule("PSimID") = Game.NewSettings("shown")
         Dim html = Game.Play(rule)
         Assert.Contains("Final Results 200 Rounds", html)
-        Assert.Equal(200, Text.RegularExpressions.Regex.Matches(html, "Dealer showing").Count)
-        ' The dealer wins what the two players lose.
-        Dim players = Text.RegularExpressions.Regex.Matches(html, "<tr  bgcolor=#F0F8FF><td>\d+</td><td><b>(-?[\d,]+)</b>")
-        Dim dealer = Text.RegularExpressions.Regex.Match(html, "<td>Dealer</td><td><b>(-?\$[-\d,]+)</b>")
-        Assert.Equal(2, players.Count)
-        Dim sum = 0D
-        For Each m As Text.RegularExpressions.Match In players
-            sum += Money(m.Groups(1).Value)
-        Next
-        Assert.Equal(-sum, Money(dealer.Groups(1).Value))
+        RoundsAddUp(html, 200, 2)
         Assert.Empty(New SaveGameResultLogic().FetchAllResult_BySettingId(CStr(rule("PSimID"))).Rows)
     End Sub
 
@@ -27,15 +18,20 @@ Public Class SimulationTests
         rule("Pdeckno") = 1
         rule("PPlayerCnt") = 5
         rule("PRounds") = 100L
-        Dim html = Game.Play(rule)
-        Assert.Equal(100, Text.RegularExpressions.Regex.Matches(html, "Dealer showing").Count)
+        RoundsAddUp(Game.Play(rule), 100, 5)
+    End Sub
+
+    ''' <summary>Every round is shown, and the dealer wins what the players lose.</summary>
+    Private Shared Sub RoundsAddUp(ByVal html As String, ByVal rounds As Integer, ByVal playerCount As Integer)
+        Assert.Equal(rounds, Text.RegularExpressions.Regex.Matches(html, "Dealer showing").Count)
         Dim players = Text.RegularExpressions.Regex.Matches(html, "<tr  bgcolor=#F0F8FF><td>\d+</td><td><b>(-?[\d,]+)</b>")
-        Assert.Equal(5, players.Count)
+        Dim dealer = Text.RegularExpressions.Regex.Match(html, "<td>Dealer</td><td><b>(-?\$[-\d,]+)</b>")
+        Assert.Equal(playerCount, players.Count)
         Dim sum = 0D
         For Each m As Text.RegularExpressions.Match In players
             sum += Money(m.Groups(1).Value)
         Next
-        Assert.Equal(-sum, Money(Text.RegularExpressions.Regex.Match(html, "<td>Dealer</td><td><b>(-?\$[-\d,]+)</b>").Groups(1).Value))
+        Assert.Equal(-sum, Money(dealer.Groups(1).Value))
     End Sub
 
     Private Shared Function Money(ByVal text As String) As Decimal
