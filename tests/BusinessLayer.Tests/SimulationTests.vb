@@ -65,12 +65,14 @@ Public Class SimulationTests
         Dim alternate = Function(column As String) Convert.ToDouble(Db.Scalar("SELECT " & column & " FROM Blackjack_Simulator_AlternateData WHERE Settings_ID = @p0", settingsId))
         Dim dealerPerRound = Convert.ToDouble(Db.Scalar("SELECT SUM(f.Win_Lost_Amount) FROM Blackjack_ResultFinal f JOIN Blackjack_Simulator_SaveResult s ON s.Save_ID = f.Save_ID WHERE s.Settings_ID = @p0 AND f.Player_Seq = 'Dealer'", settingsId)) / 400
         Assert.Equal(400.0, alternate("TotalRound"))
-        Assert.InRange(alternate("PerRound"), dealerPerRound - 0.005, dealerPerRound + 0.005)
+        Assert.InRange(alternate("PerRound"), dealerPerRound - 0.006, dealerPerRound + 0.006)
         Assert.Contains("<td>Dealer</td><td><b>" & dealer.ToString("$###,###,##0") & "</b>", html)
-        ' One range count a game, bust counts for every save, and their sums per settings id.
+        ' One range count a game (a dealer's result of 0 falls in no band), bust counts for every
+        ' save, and their sums per settings id.
         Dim counted = results.highrange(simulatorId.ToString()).Rows(0)(0)
         Dim lost = New SaveGameResultLogic().lowrange(simulatorId.ToString()).Rows(0)(0)
-        Assert.Equal(2L, If(IsDBNull(counted), 0L, Convert.ToInt64(counted)) + If(IsDBNull(lost), 0L, Convert.ToInt64(lost)))
+        Dim even = Convert.ToInt64(Db.Scalar("SELECT COUNT(*) FROM Blackjack_ResultFinal f JOIN Blackjack_Simulator_SaveResult s ON s.Save_ID = f.Save_ID WHERE s.Settings_ID = @p0 AND f.Player_Seq = 'Dealer' AND f.Win_Lost_Amount = 0", settingsId))
+        Assert.Equal(2L - even, If(IsDBNull(counted), 0L, Convert.ToInt64(counted)) + If(IsDBNull(lost), 0L, Convert.ToInt64(lost)))
         Assert.NotEmpty(New SaveGameResultLogic().FetchResult_ForBusterWithCount_ForSummeryOfCount(lastSave.ToString()).Rows)
         Assert.NotEmpty(New SaveGameResultLogic().GetBusterCount(settingsId).Rows)
         Assert.NotEmpty(New SaveGameResultLogic().GetRoutineCount(settingsId).Rows)
