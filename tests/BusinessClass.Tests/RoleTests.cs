@@ -22,7 +22,7 @@ namespace BusinessClass.Tests
             Assert.Equal(4, one.Rows[0]["Priroty"]);
             Assert.Single(logic.Role_Select1((int)id).Rows);
 
-            var simulator = new StrategyObject { Simulator_Id = "77" };
+            var simulator = new StrategyObject { Simulator_Id = StrategyTests.NewStrategy(Db.Unique("map")) };
             logic.Role_MapWithSimulator(new Role { Role_Id = id }, simulator);
             Assert.Equal(id, (long)logic.Role_Select_BySimulator(new Role(), simulator).Rows[0]["Role_Id"]);
             logic.Role_DeleteBySimulator(simulator);
