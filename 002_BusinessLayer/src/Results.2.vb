@@ -427,14 +427,11 @@ Partial Public Class Results
             Dim OtherRows(300) As String
             Dim HitRows(100) As String
             Dim RowNo As Integer = 0, FinalRowNo As Integer = 0, SummaryRowNo As Integer = 0
-            Dim ForcedFlag As Char = "N"c
-            Dim ForcedCard As Integer = 0, SwapCard As Integer = 0
             Dim ShowCard As Char = " "c
             Dim ShuffleCardsText As String = " ", SoftText As String = " "
             Dim Dealer_Text1 As String = " ", Dealer_Text2 As String = " "
             Dim ShowShuffleFlag As Char = "Y"c
             Dim StartTime As String = " ", ResultFileName As String = " "
-            Dim ForceCardStr As String
             Dim Toptentype As String = " "
 
             Toptentype = PUType
@@ -825,44 +822,10 @@ Partial Public Class Results
             ' 100, 200 and so on. The first/last modes leave DisplayInterval at 0 and never
             ' reach the Mod below.
             If DisplayFirst = CBool("false") And DisplayLast = CBool("false") Then DisplayInterval = CInt(RoundsVal / DisplayCnt)
+            ' The game's first shoe, with the forced cards at its top. The new shoe holds no cards
+            ' yet, so the seed stays 1.
             ShuffleSeed = 1
-            SHUFFLE(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed)
-
-            ' Place the forced cards at the top of the shoe
-            If CardPos < 2 Then
-                ' Forced cards. For each of positions 1..20 whose code is not "0", the shoe is
-                ' scanned from the end and a card of that value is swapped into the position.
-                ' "J" forces a ten-value card and "A" an ace. Any other character must be a
-                ' digit, or Convert.ToInt32 throws. The force code therefore needs at least 21
-                ' characters.
-                For Idx = 1 To 20
-                    If Forcecode(Idx) = "J" Then
-                        ForcedCard = 10
-                    ElseIf Forcecode(Idx) = "A" Then
-                        ForcedCard = 1
-                    Else
-                        ForceCardStr = CStr(Forcecode(Idx))
-                        ForcedCard = Convert.ToInt32(ForceCardStr)
-                    End If
-                    If ForcedCard > 0 And Not (ShuffleCards(Idx) = ForcedCard) Then
-                        ForcedFlag = "Y"c
-                        For J = CardDivide * 52 To 1 Step -1
-                            If ShuffleCards(J) = ForcedCard Or ShuffleCards(1) = ForcedCard Then
-                                If ShuffleCards(J) = ForcedCard Then
-                                    TempInt = J
-                                Else
-                                    TempInt = 1
-                                End If
-                                SwapCard = ShuffleCards(Idx)
-                                ShuffleCards(Idx) = ForcedCard
-                                ShuffleCards(TempInt) = SwapCard
-                            End If
-                        Next
-                    End If
-                Next
-                J = 0
-            End If
-            If ShowCard = "Y" Then ShuffleCardsText = CStr(showcardsaftershuffle(CardDivide, ShuffleCards))
+            ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos)
 
             For RoundNo = 1 To RoundsVal
 

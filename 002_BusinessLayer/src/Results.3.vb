@@ -164,9 +164,9 @@ Partial Public Class Results
     End Sub
 
     ''' <summary>
-    ''' Shuffles the shoe again, at the shuffle point between rounds and whenever a deal reaches
-    ''' the shoe's last place, which is not dealt (no true count can be taken with no cards left);
-    ''' the deal then goes on from the top of the new shoe.
+    ''' Shuffles the shoe: for a game's first shoe, at the shuffle point between rounds, and
+    ''' whenever a deal reaches the shoe's last place, which is not dealt (no true count can be
+    ''' taken with no cards left); the deal then goes on from the top of the new shoe.
     ''' </summary>
     Private Sub ShuffleAgain(ByVal ShuffleCards() As Integer, ByVal DisplayRound As Char, ByVal RoundNo As Long, ByVal CardDivide As Integer, ByRef ShuffleSeed As Long, ByVal Forcecode() As Char, ByVal ShowCard As Char, ByRef ShuffleCardsText As String, ByRef RunningCount As Decimal, ByVal cntmethodNameV() As String, ByRef ShowShuffleFlag As Char, ByRef CardPos As Integer)
         Dim Idx, J, TempInt, ForcedCard, SwapCard As Integer
@@ -181,33 +181,35 @@ Partial Public Class Results
         ' returns to the method's starting value. The shuffle row is then shown
         ' again with the next displayed round.
         CardPos = 1
-        If CardPos < 2 Then
-            For Idx = 1 To 20
-                If Forcecode(Idx) = "J" Then
-                    ForcedCard = 10
-                ElseIf Forcecode(Idx) = "A" Then
-                    ForcedCard = 1
-                Else
-                    ForceCardStr = CStr(Forcecode(Idx))
-                    ForcedCard = Convert.ToInt32(ForceCardStr)
-                End If
-                If ForcedCard > 0 And Not (ShuffleCards(Idx) = ForcedCard) Then
-                    For J = CardDivide * 52 To 1 Step -1
-                        If ShuffleCards(J) = ForcedCard Or ShuffleCards(1) = ForcedCard Then
-                            If ShuffleCards(J) = ForcedCard Then
-                                TempInt = J
-                            Else
-                                TempInt = 1
-                            End If
-                            SwapCard = ShuffleCards(Idx)
-                            ShuffleCards(Idx) = ForcedCard
-                            ShuffleCards(TempInt) = SwapCard
+        ' Forced cards. For each of positions 1..20 whose code is not "0", the shoe is
+        ' scanned from the end and a card of that value is swapped into the position.
+        ' "J" forces a ten-value card and "A" an ace. Any other character must be a
+        ' digit, or Convert.ToInt32 throws. The force code therefore needs at least 21
+        ' characters.
+        For Idx = 1 To 20
+            If Forcecode(Idx) = "J" Then
+                ForcedCard = 10
+            ElseIf Forcecode(Idx) = "A" Then
+                ForcedCard = 1
+            Else
+                ForceCardStr = CStr(Forcecode(Idx))
+                ForcedCard = Convert.ToInt32(ForceCardStr)
+            End If
+            If ForcedCard > 0 And Not (ShuffleCards(Idx) = ForcedCard) Then
+                For J = CardDivide * 52 To 1 Step -1
+                    If ShuffleCards(J) = ForcedCard Or ShuffleCards(1) = ForcedCard Then
+                        If ShuffleCards(J) = ForcedCard Then
+                            TempInt = J
+                        Else
+                            TempInt = 1
                         End If
-                    Next
-                End If
-            Next
-            J = 0
-        End If
+                        SwapCard = ShuffleCards(Idx)
+                        ShuffleCards(Idx) = ForcedCard
+                        ShuffleCards(TempInt) = SwapCard
+                    End If
+                Next
+            End If
+        Next
         If ShowCard = "Y" Then ShuffleCardsText = CStr(showcardsaftershuffle(CardDivide, ShuffleCards))
         RunningCount = CDec(cntmethodNameV(11))
         ShowShuffleFlag = "Y"c
