@@ -2418,6 +2418,7 @@ Partial Public Class Results
                             If PlayerNo = 10 Then
                                 If ShowCard = "Y" And ShowShuffleFlag = "Y" Then
                                     RowNo = RowNo + 1
+                                    If RowNo > 5000 Then RowNo = 5000
                                     RoundRows(RowNo, 1) = "<table border=1 cellpadding=1  width=100% > <tr bgcolor=#F5F5DC><td colspan=10> <font size=-1> Shuffle - Cards are :<br> " & ShuffleCardsText & "</font></tr> </table>"
                                     ShowShuffleFlag = "N"c
                                 End If

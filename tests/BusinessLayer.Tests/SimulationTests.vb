@@ -21,6 +21,18 @@ Public Class SimulationTests
         RoundsAddUp(Game.Play(rule), 100, 5)
     End Sub
 
+    <Fact>
+    Public Sub AShownRunPastTheDisplaysRowsStillEndsWithItsFinalResults()
+        ' One deck and 7 players shuffle nearly every round, so 3,000 rounds pass the 5,000 display rows.
+        Dim rule = Game.Rules()
+        rule("PSimID") = Game.NewSettings("long shown run")
+        rule("Pdeckno") = 1
+        rule("PPlayerCnt") = 7
+        rule("PRounds") = 3000L
+        rule("Pshowcards") = "Y"c
+        Assert.Contains("Final Results 3,000 Rounds", Game.Play(rule))
+    End Sub
+
     ''' <summary>Every round is shown, and the dealer wins what the players lose.</summary>
     Private Shared Sub RoundsAddUp(ByVal html As String, ByVal rounds As Integer, ByVal playerCount As Integer)
         Assert.Equal(rounds, Text.RegularExpressions.Regex.Matches(html, "Dealer showing").Count)
