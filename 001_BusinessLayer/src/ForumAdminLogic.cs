@@ -53,6 +53,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -102,6 +103,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {

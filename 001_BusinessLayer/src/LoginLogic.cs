@@ -129,6 +129,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -155,6 +156,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {

@@ -30,6 +30,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -103,6 +104,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -128,6 +130,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -304,6 +307,7 @@ namespace BusinessLayer
             finally
             {
                 cmd.Dispose();
+                con.Close();
             }
         }
         #endregion

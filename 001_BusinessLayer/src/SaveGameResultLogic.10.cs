@@ -32,8 +32,7 @@ namespace BusinessLayer
 
 		/// <summary>
 		/// Runs the lowest-range stored procedure for one simulator. The connection is opened here
-		/// and left open, so a second call on the same instance throws because Open is called on an
-		/// already open connection.
+		/// and closed again once the table is filled.
 		/// </summary>
 		public DataTable GetLowest_Range_Value(long Simulator_ID)
         {
@@ -46,12 +45,12 @@ namespace BusinessLayer
             DataTable dtb = new DataTable();
             SqlDataAdapter adp = new SqlDataAdapter(cmd);
             adp.Fill(dtb);
+            con.Close();
             return dtb;
         }
         
          /// <summary>
-         /// Same as GetLowest_Range_Value against the second procedure variant; it also leaves the
-         /// connection open.
+         /// Same as GetLowest_Range_Value against the second procedure variant.
          /// </summary>
          public DataTable GetLowest_Range_Value2(long Simulator_ID)
         {
@@ -64,11 +63,11 @@ namespace BusinessLayer
             DataTable dtb = new DataTable();
             SqlDataAdapter adp = new SqlDataAdapter(cmd);
             adp.Fill(dtb);
+            con.Close();
             return dtb;
         }
          /// <summary>
-         /// Same as GetLowest_Range_Value against the third procedure variant; it also leaves the
-         /// connection open.
+         /// Same as GetLowest_Range_Value against the third procedure variant.
          /// </summary>
          public DataTable GetLowest_Range_Value3(long Simulator_ID)
         {
@@ -81,6 +80,7 @@ namespace BusinessLayer
             DataTable dtb = new DataTable();
             SqlDataAdapter adp = new SqlDataAdapter(cmd);
             adp.Fill(dtb);
+            con.Close();
             return dtb;
         }
   
@@ -89,7 +89,7 @@ namespace BusinessLayer
 		/// <summary>
 		/// Sums Count_Range over ranges starting at zero or above for one simulator. SUM over no
 		/// rows yields one row holding DBNull, not an empty table, so callers must check for
-		/// DBNull. The connection stays open afterwards.
+		/// DBNull. The connection is closed again afterwards.
 		/// </summary>
 		public DataTable highrange(string simid)
     	{
@@ -101,6 +101,7 @@ namespace BusinessLayer
       	 	con.Open();
           	SqlDataAdapter adp = new SqlDataAdapter(cmd);
         	adp.Fill(dtb);
+        	con.Close();
         	return dtb;
     	}
 		/// <summary>
@@ -116,6 +117,7 @@ namespace BusinessLayer
       	 	con.Open();
           	SqlDataAdapter adp = new SqlDataAdapter(cmd);
         	adp.Fill(dtb);
+        	con.Close();
         	return dtb;
     	}
     	/// <summary>
@@ -131,6 +133,7 @@ namespace BusinessLayer
       	 	con.Open();
           	SqlDataAdapter adp = new SqlDataAdapter(cmd);
         	adp.Fill(dtb);
+        	con.Close();
         	return dtb;
     	}
 
@@ -148,6 +151,7 @@ namespace BusinessLayer
       	 	con.Open();
           	SqlDataAdapter adp = new SqlDataAdapter(cmd);
         	adp.Fill(dtb);
+        	con.Close();
         	return dtb;
     	}
     	
@@ -161,6 +165,7 @@ namespace BusinessLayer
       	 	con.Open();
           	SqlDataAdapter adp = new SqlDataAdapter(cmd);
         	adp.Fill(dtb);
+        	con.Close();
         	return dtb;
     	}
     	public DataTable highrange_highest3(string simid)
@@ -173,6 +178,7 @@ namespace BusinessLayer
       	 	con.Open();
           	SqlDataAdapter adp = new SqlDataAdapter(cmd);
         	adp.Fill(dtb);
+        	con.Close();
         	return dtb;
     	}
 
@@ -227,6 +233,7 @@ namespace BusinessLayer
          	con.Open();
     	    SqlDataAdapter adp = new SqlDataAdapter(cmd);
       	    adp.Fill(dtb);
+       	    con.Close();
        	    return dtb;
         }
         
@@ -240,6 +247,7 @@ namespace BusinessLayer
          	con.Open();
     	    SqlDataAdapter adp = new SqlDataAdapter(cmd);
       	    adp.Fill(dtb);
+       	    con.Close();
        	    return dtb;
         }
         
@@ -253,6 +261,7 @@ namespace BusinessLayer
          	con.Open();
     	    SqlDataAdapter adp = new SqlDataAdapter(cmd);
       	    adp.Fill(dtb);
+       	    con.Close();
        	    return dtb;
         }
 		/// <summary>
@@ -285,7 +294,7 @@ namespace BusinessLayer
         /// <summary>
         /// Writes each bust-count row in one transaction, so either all rows are stored or none.
         /// Each non-empty list must hold at least ten items in the order used below, or indexing
-        /// throws and the whole batch rolls back.
+        /// throws and the whole batch rolls back; the error then reaches the caller.
         /// </summary>
         public void SaveBustCount(ArrayList dt,long SetID)
         {
@@ -295,18 +304,18 @@ namespace BusinessLayer
          try
             {
          	// Each element must be a List<string>; any other element type throws
-         	// InvalidCastException inside the try and rolls back.
+         	// InvalidCastException inside the try, which rolls back and rethrows.
          	foreach (List<string> list in dt)
             {
             	if (list.Count > 0)
                 {
                 	    SqlCommand cmd = new SqlCommand();
                         cmd.Transaction = tran;
-                        // A zero save id is replaced by a fixed id, so rows with no save id all
-                        // land under that one id.
+                        // A zero save id means the result head was not saved: no row may be
+                        // stored under it, nor under another save's id.
                         if (SetID == 0)
                         {
-                        		SetID=373;
+                        		throw new ArgumentException("The result head was not saved: no save id.", "SetID");
                         }
                         cmd.CommandText = "SP_Blackjack_Simulator_BustCount_IU";
                         cmd.CommandType = CommandType.StoredProcedure;
@@ -331,9 +340,8 @@ namespace BusinessLayer
             }
             catch(Exception ex)
             {
-            	// The exception is not rethrown, so callers cannot tell a rolled-back save from a
-            	// successful one.
             	tran.Rollback();
+            	throw;
             }
             finally
             {
@@ -342,9 +350,8 @@ namespace BusinessLayer
         }
         
          /// <summary>
-         /// Returns bust counts for a save. Any error is swallowed and an empty table comes back,
-         /// so an empty result can mean either no rows or a failure. The result is also stored in
-         /// the dt field.
+         /// Returns bust counts for a save; an error reaches the caller after the connection is
+         /// closed. The result is also stored in the dt field.
          /// </summary>
          public DataTable FetchResult_ForBusterWithCount_ForSummeryOfCount(string SaveID)
         {
@@ -363,6 +370,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -401,8 +409,8 @@ namespace BusinessLayer
     }
         /// <summary>
         /// Copies rows of a bust-count table under a settings id. The table must have every column
-        /// named below. There is no transaction, and errors are swallowed, so a failure can leave
-        /// only the rows before it inserted with no sign to the caller.
+        /// named below. There is no transaction: a failure leaves the rows before it inserted, and
+        /// its error reaches the caller.
         /// </summary>
         public void InsertAlternateBusterCount(DataTable dt, long Settings_ID)
          {
@@ -439,7 +447,7 @@ namespace BusinessLayer
                 }
                 catch
                 {
-                  
+                    throw;
                 }
                 finally
                 {
@@ -448,8 +456,8 @@ namespace BusinessLayer
             }
         
          /// <summary>
-         /// Reads bust counts by settings id; it closes a leftover open connection first, then
-         /// leaves its own open.
+         /// Reads bust counts by settings id; it closes a leftover open connection first, and its
+         /// own again once the table is filled.
          /// </summary>
          public DataTable GetBusterCount(long Settings_ID)
         {
@@ -464,6 +472,7 @@ namespace BusinessLayer
             DataTable dtb = new DataTable();
             SqlDataAdapter adp = new SqlDataAdapter(cmd);
                 adp.Fill(dtb);
+            con.Close();
             return dtb;
         }
         /// <summary>

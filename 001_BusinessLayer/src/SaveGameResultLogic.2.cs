@@ -38,7 +38,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -65,7 +65,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -92,7 +92,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -147,7 +147,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -164,8 +164,7 @@ namespace BusinessLayer
         public System.Data.DataTable GetRoutineCount(long Settings_ID)
         {
             
-            // The connection is opened here and is never closed in this method. Fill leaves it
-            // open, so it is still open when the method returns.
+            // The connection is opened here and closed again once the fill is done or has failed.
             SqlCommand cmd = new SqlCommand();
             cmd.CommandText = "SP_Blackjack_Simulator_GetRoutineCount";
             cmd.Parameters.AddWithValue("@Settings_ID", Settings_ID);
@@ -174,7 +173,14 @@ namespace BusinessLayer
             con.Open();
             DataTable dt = new DataTable();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
-            da.Fill(dt);
+            try
+            {
+                da.Fill(dt);
+            }
+            finally
+            {
+                con.Close();
+            }
             return dt;
         }
         /// <summary>
@@ -184,8 +190,8 @@ namespace BusinessLayer
         /// <returns></returns>
         public System.Data.DataTable GetSimulatorName_Desc_RangeDetails_1(long Simulator_Id)
         {
-            // Read methods like GetRoutineCount return with the shared connection still open.
-            // Closing it first lets Open succeed here.
+            // A read method whose fill failed may leave the shared connection open. Closing it
+            // first lets Open succeed here.
             if (con.State==ConnectionState.Open)
                 con.Close(); 
             con.Open();
@@ -196,7 +202,14 @@ namespace BusinessLayer
             cmd.Connection = con;
             DataTable dt = new DataTable();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
-            da.Fill(dt);
+            try
+            {
+                da.Fill(dt);
+            }
+            finally
+            {
+                con.Close();
+            }
             return dt;
         }
         /// <summary>
@@ -219,7 +232,14 @@ namespace BusinessLayer
             cmd.Connection = con;
             DataTable dt = new DataTable();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
-            da.Fill(dt);
+            try
+            {
+                da.Fill(dt);
+            }
+            finally
+            {
+                con.Close();
+            }
             return dt;
         }
         /// <summary>
@@ -241,7 +261,14 @@ namespace BusinessLayer
             cmd.Connection = con;
             DataTable dt = new DataTable();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
-            da.Fill(dt);
+            try
+            {
+                da.Fill(dt);
+            }
+            finally
+            {
+                con.Close();
+            }
             return dt;
         }
         //Retrieve The Data Related to Save_ID , and Settings_Id
@@ -266,6 +293,7 @@ namespace BusinessLayer
             DataTable dt = new DataTable();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             da.Fill(dt);
+            con.Close();
             return dt;
         }
 		//Select the Bet  in unit( ROUTINECOUNT FIELD)
@@ -285,6 +313,7 @@ namespace BusinessLayer
             DataTable dt = new DataTable();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             da.Fill(dt);
+            con.Close();
             return dt;
         }
 
@@ -307,6 +336,7 @@ public DataTable GetSavedSummary(string Settings_ID)
             DataTable dt = new DataTable();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             da.Fill(dt);
+            con.Close();
             return dt;
         }
 
@@ -461,6 +491,7 @@ public DataTable GetSavedSummary(string Settings_ID)
             // AcceptChanges marks the values written into row 0 as original values, so the
             // returned table reports no pending changes.
             dt.AcceptChanges();
+            con.Close();
             return dt;
 
 
@@ -573,6 +604,7 @@ public DataTable GetSavedSummary(string Settings_ID)
                 #endregion
             }
             dt.AcceptChanges();
+            con.Close();
             return dt;
 
 
@@ -648,6 +680,7 @@ public DataTable GetSavedSummary(string Settings_ID)
             }
             catch (Exception ex)
             {
+                throw;
             }
             finally
             {

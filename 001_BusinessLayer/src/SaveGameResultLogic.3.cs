@@ -97,7 +97,7 @@ namespace BusinessLayer
 
                 // The sign is taken from the first character of the text, not from the parsed
                 // number, so "-0" counts as negative here. An empty value throws on Substring, and
-                // the catch skips the rest of the win/loss step.
+                // the catch hands the error on to the caller.
                 LowestWinLoseRangeSign = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // A negative win/loss is only tested against bands whose Start_Range text starts
@@ -169,8 +169,7 @@ namespace BusinessLayer
 
 
                 // This runs only when no band matched in the loop above. It needs dt_Winlose to
-                // have at least 22 rows, or the index throws and the catch skips the rest of this
-                // step, including the TestRange log.
+                // have at least 22 rows, or the index throws and the error reaches the caller.
                 if (RangeWordLose == 0)
                 {
                     // Unlike the loop, this test has the bounds the other way round: the value
@@ -211,6 +210,7 @@ namespace BusinessLayer
             }
             catch (System.Exception exr)
             {
+                throw;
             }
             finally
             {
@@ -224,7 +224,7 @@ namespace BusinessLayer
             {
                 Highest = 0.0;
                 // The highest value is parsed before the band query. If it cannot be parsed, the
-                // band table is never read and nothing is logged for this step.
+                // band table is never read and the error reaches the caller.
                 Highest = Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty));
 
                 if (con.State == ConnectionState.Open)
@@ -301,7 +301,7 @@ namespace BusinessLayer
             }
             catch (System.Exception exc)
             {
-
+                throw;
             }
             finally
             {
@@ -330,7 +330,7 @@ namespace BusinessLayer
                 da.Fill(dt_Lowest);
 
                 // The sign comes from the first character of itemList[8]. An empty string throws
-                // here and the catch skips the rest of the lowest step.
+                // here and the error reaches the caller.
                 LowestWinLoseRangeSign = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
                 // Only a negative lowest value goes through the band loop. A non-negative one
                 // skips straight to the index-21 check.
@@ -360,8 +360,8 @@ namespace BusinessLayer
                         LowestRangeSign = "";
                     }
                 }
-                // This needs at least 22 lowest bands. With fewer, indexing throws and the value
-                // is neither counted nor logged.
+                // This needs at least 22 lowest bands. With fewer, indexing throws and the error
+                // reaches the caller.
                 if (RangeWordLowest == 0)
                 {
                     // Here the value must be at or below Start_Range and at or above End_Range,
@@ -394,8 +394,7 @@ namespace BusinessLayer
             }
             catch
             {
-
-
+                throw;
             }
             finally
             {
@@ -575,6 +574,7 @@ namespace BusinessLayer
             }
             catch (System.Exception exr)
             {
+                throw;
             }
             finally
             {
@@ -651,7 +651,7 @@ namespace BusinessLayer
             }
             catch (System.Exception exc)
             {
-
+                throw;
             }
             finally
             {
@@ -731,8 +731,7 @@ namespace BusinessLayer
             }
             catch
             {
-
-
+                throw;
             }
             finally
             {
@@ -909,6 +908,7 @@ namespace BusinessLayer
             }
             catch (System.Exception exr)
             {
+                throw;
             }
             finally
             {
@@ -988,7 +988,7 @@ namespace BusinessLayer
             }
             catch (System.Exception exc)
             {
-
+                throw;
             }
             finally
             {
@@ -1040,8 +1040,7 @@ namespace BusinessLayer
                         LowestRangeSign = "";
                     }
                 }
-                // With fewer than 22 lowest bands, this throws and the value is neither counted
-                // nor logged.
+                // With fewer than 22 lowest bands, this throws and the error reaches the caller.
                 if (RangeWordLowest == 0)
                 {
                     if (Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)) <= Convert.ToDouble(dt_Lowest.Rows[21]["Start_Range"].ToString()) && Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)) >= Convert.ToDouble(dt_Lowest.Rows[21]["End_Range"].ToString()))
@@ -1069,8 +1068,7 @@ namespace BusinessLayer
             }
             catch
             {
-
-
+                throw;
             }
             finally
             {

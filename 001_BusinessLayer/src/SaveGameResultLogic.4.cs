@@ -58,9 +58,9 @@ namespace BusinessLayer
             simmulatorID = Convert.ToInt64(dtSimID.Rows[0]["Simulator_Id"].ToString());
             #region WinLoss Range
 
-            // Each of the three sections has its own try block, and its catch is empty. A failure
-            // in one section, such as a parse error or too few range rows, ends that section
-            // silently, and the next section still runs.
+            // Each of the three sections has its own try block. A failure in one section, such as
+            // a parse error or too few range rows, ends the method, and its catch hands the error
+            // on to the caller.
             try
             {
                 if (con.State == ConnectionState.Open)
@@ -149,8 +149,7 @@ namespace BusinessLayer
                 {
 
                     // This line needs at least 22 rows for the simulator. With fewer rows, the
-                    // index throws, the catch swallows it, and nothing is written, not even to
-                    // TestRange.
+                    // index throws and the error reaches the caller.
                     if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
                     {
                         a = 0;
@@ -178,7 +177,7 @@ namespace BusinessLayer
             }
             catch (Exception e)
             {
-
+                throw;
             }
             finally
             {
@@ -264,7 +263,7 @@ namespace BusinessLayer
             }
             catch (Exception e)
             {
-
+                throw;
             }
             finally
             {
@@ -331,7 +330,7 @@ namespace BusinessLayer
                 if (a3 == 0)
                 {
                     // This check needs at least 22 rows in the "_4" lowest table. With fewer rows,
-                    // the section ends in the catch and nothing is recorded.
+                    // the index throws and the error reaches the caller.
                     if (utrim <= Convert.ToDouble(dLow.Rows[21]["Start_Range"].ToString()) && utrim >= Convert.ToDouble(dLow.Rows[21]["End_Range"].ToString()))
                     {
                         a = 0;
@@ -357,7 +356,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -485,8 +484,8 @@ namespace BusinessLayer
                 if (a1 == 0)
                 {
 
-                    // Index 21 must exist in the "_5" win/loss rows. Otherwise the catch ends the
-                    // section without writing to TestRange.
+                    // Index 21 must exist in the "_5" win/loss rows. Otherwise the error reaches the
+                    // caller.
                     if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
                     {
                         a = 0;
@@ -510,7 +509,7 @@ namespace BusinessLayer
             }
             catch (Exception e)
             {
-
+                throw;
             }
             finally
             {
@@ -586,7 +585,7 @@ namespace BusinessLayer
             }
             catch (Exception e)
             {
-
+                throw;
             }
             finally
             {
@@ -671,7 +670,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -798,8 +797,8 @@ namespace BusinessLayer
                 if (a1 == 0)
                 {
 
-                    // Index 21 must exist in the "_6" win/loss rows. A shorter table ends this
-                    // section in the catch with nothing recorded.
+                    // Index 21 must exist in the "_6" win/loss rows. With a shorter table the error
+                    // reaches the caller.
                     if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
                     {
                         a = 0;
@@ -823,7 +822,7 @@ namespace BusinessLayer
             }
             catch (Exception e)
             {
-
+                throw;
             }
             finally
             {
@@ -899,7 +898,7 @@ namespace BusinessLayer
             }
             catch (Exception e)
             {
-
+                throw;
             }
             finally
             {
@@ -983,7 +982,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {

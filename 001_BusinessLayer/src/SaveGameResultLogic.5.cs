@@ -14,8 +14,7 @@ namespace BusinessLayer
         /// the _7 bracket tables and passes each matched bracket to UpdateWinloseRange. itemList[1]
         /// holds the win/loss, itemList[8] the lowest balance and itemList[9] the highest balance,
         /// as text that may contain thousands separators. The three sections run one after another,
-        /// each in its own try block, so an exception in one section ends only that section and the
-        /// next one still runs.
+        /// each in its own try block; an exception in one section reaches the caller.
         /// </summary>
         public void InsertIntoRange_7(ArrayList itemList, Int64 SetID, Int16 cntGame, string SessionId)
         {
@@ -68,11 +67,11 @@ namespace BusinessLayer
 
                 WinLossColumn = 0;
                 // Commas are stripped before parsing, so "-1,250.50" becomes -1250.5. A blank or
-                // non-numeric value throws here, and the catch skips the rest of this section.
+                // non-numeric value throws here, and the catch hands the error on to the caller.
                 WinLossColumn = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
                 // The sign is taken from the first character of the text, not from the parsed
                 // number. "0" and "0.00" therefore count as non-negative. An empty string throws
-                // on Substring, and the catch ends this section.
+                // on Substring, and the error reaches the caller.
                 WinLossColumnSign = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // Negative results are compared only with brackets whose stored Start_Range text
@@ -145,7 +144,7 @@ namespace BusinessLayer
                     // bracket stored with Start_Range above End_Range, which the ordinary test
                     // above can never match. The query has no ORDER BY, so which row comes 22nd
                     // depends on the order SQL Server returns. With fewer than 22 rows this
-                    // throws, the catch ends the section, and nothing is written to TestRange.
+                    // throws and the error reaches the caller.
                     if (WinLossColumn <= Convert.ToDouble(dtWinloseRange.Rows[21]["Start_Range"].ToString()) && WinLossColumn >= Convert.ToDouble(dtWinloseRange.Rows[21]["End_Range"].ToString()))
                     {
                         startrange = 0; endrange = 0;
@@ -176,7 +175,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -259,7 +258,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -303,8 +302,8 @@ namespace BusinessLayer
                         if (datasign == "-")
                         {
                             // Bounds are read through ToString() before conversion. A NULL
-                            // End_Range becomes an empty string and throws, and the catch ends
-                            // this section.
+                            // End_Range becomes an empty string and throws, and the error reaches
+                            // the caller.
                             if (Lowest_Range >= Convert.ToDouble(dr["Start_Range"].ToString()) && Lowest_Range <= Convert.ToDouble(dr["End_Range"].ToString()))
                             {
                                 flag2 = 1;
@@ -328,7 +327,7 @@ namespace BusinessLayer
                 {
                     // As in the win/loss section, the 22nd row is tested with reversed bounds: the
                     // value must be at most Start_Range and at least End_Range. With fewer than 22
-                    // rows this throws and nothing is logged.
+                    // rows this throws and the error reaches the caller.
                     if (Lowest_Range <= Convert.ToDouble(dtLowest_Range.Rows[21]["Start_Range"].ToString()) && Lowest_Range >= Convert.ToDouble(dtLowest_Range.Rows[21]["End_Range"].ToString()))
                     {
                         startrange = 0; endrange = 0;
@@ -354,7 +353,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -466,7 +465,7 @@ namespace BusinessLayer
                 {
                     // The row-21 reversed-bounds fallback needs at least 22 rows in
                     // Blackjack_Simulator_WinLose_Range_8 for this simulator. Otherwise this
-                    // throws and nothing is logged.
+                    // throws and the error reaches the caller.
                     if (WinLossColumn <= Convert.ToDouble(dtWinloseRange.Rows[21]["Start_Range"].ToString()) && WinLossColumn >= Convert.ToDouble(dtWinloseRange.Rows[21]["End_Range"].ToString()))
                     {
                         startrange = 0; endrange = 0;
@@ -490,7 +489,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -560,7 +559,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -639,7 +638,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -748,7 +747,7 @@ namespace BusinessLayer
                 {
                     // The row-21 reversed-bounds fallback needs at least 22 rows in
                     // Blackjack_Simulator_WinLose_Range_9 for this simulator. Otherwise this
-                    // throws and nothing is logged.
+                    // throws and the error reaches the caller.
                     if (WinLossColumn <= Convert.ToDouble(dtWinloseRange.Rows[21]["Start_Range"].ToString()) && WinLossColumn >= Convert.ToDouble(dtWinloseRange.Rows[21]["End_Range"].ToString()))
                     {
                         startrange = 0; endrange = 0;
@@ -772,7 +771,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -842,7 +841,7 @@ namespace BusinessLayer
             }
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -921,7 +920,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {

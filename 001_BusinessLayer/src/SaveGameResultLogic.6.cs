@@ -14,7 +14,7 @@ namespace BusinessLayer
         /// Records one saved session against the "_10" range tables for its simulator. The
         /// session's win/loss, lowest and highest balances are read from itemList[1], itemList[8]
         /// and itemList[9] as text, possibly with thousands separators. Each of the three sections
-        /// is in its own try block, so a failure in one still lets the next one run.
+        /// is in its own try block, whose catch hands a failure on to the caller.
         /// </summary>
         public void InsertIntoRange_10(ArrayList itemList, long SetID, Int16 cntGame, string SessionId)
         {
@@ -80,7 +80,7 @@ namespace BusinessLayer
                 Winlosss = 0.0;
                 // Commas are removed before parsing, so "1,250.50" becomes 1250.5. Parsing follows
                 // the current culture. An empty or non-numeric value throws here, and the catch
-                // below then skips this whole section without logging anything.
+                // below hands the error on to the caller.
                 Winlosss = Convert.ToDouble((itemList[1]).ToString().Replace(",", string.Empty));
                 // The sign is taken from the first character of the text, not from the parsed
                 // number. A value of 0 therefore takes the non-negative branch.
@@ -146,8 +146,8 @@ namespace BusinessLayer
                 // returns, since the query has no ORDER BY.
                 if (flag == 0)
                 {
-                    // If fewer than 22 rows are returned, this index throws. The catch below then
-                    // skips the TestRange insert, and the value is neither counted nor logged.
+                    // If fewer than 22 rows are returned, this index throws, and the catch below
+                    // hands the error on to the caller.
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
                     {
                         winvalue = 0.0;
@@ -173,6 +173,7 @@ namespace BusinessLayer
             }
             catch (System.Exception)
             {
+                throw;
             }
             finally
             {
@@ -183,8 +184,8 @@ namespace BusinessLayer
             try
             {
                 Highest_Range = 0.0;
-                // This is parsed before the range query, so a value that cannot be parsed skips
-                // the whole highest-balance section, including the TestRange log.
+                // This is parsed before the range query, so a value that cannot be parsed ends
+                // the method before the range query, and the error reaches the caller.
                 Highest_Range = Convert.ToDouble((itemList[9]).ToString().Replace(",", string.Empty));
 
                 if (con.State == ConnectionState.Open)
@@ -249,6 +250,7 @@ namespace BusinessLayer
             }
             catch (System.Exception)
             {
+                throw;
             }
             finally
             {
@@ -260,7 +262,7 @@ namespace BusinessLayer
             {
                 Lowest_Range = 0.0;
                 // Parsing happens before the query here as well, so a value that cannot be parsed
-                // skips this section completely.
+                // reaches the caller as an error before the query runs.
                 Lowest_Range = Convert.ToDouble((itemList[8]).ToString().Replace(",", string.Empty));
                 if (con.State == ConnectionState.Open)
                 {
@@ -309,7 +311,7 @@ namespace BusinessLayer
                 }
                 // This uses the same reversed-bounds check on row 21 as the win/loss section. For
                 // example, a lowest balance of 5 matches if row 21 has Start 10 and End 0. If
-                // there are fewer than 22 rows, the value is neither counted nor logged.
+                // there are fewer than 22 rows, the error reaches the caller.
                 if (flag2 == 0)
                 {
                     if (Lowest_Range <= Convert.ToDouble((dt_Rang2.Rows[21]["Start_Range"]).ToString()) && Lowest_Range >= Convert.ToDouble((dt_Rang2.Rows[21]["End_Range"]).ToString()))
@@ -338,6 +340,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -454,7 +457,7 @@ namespace BusinessLayer
                     }
                 }
                 // The fallback uses the 22nd returned row, with Start_Range as the upper bound. If
-                // there are fewer rows, the section ends in the catch and nothing is logged.
+                // there are fewer rows, the error reaches the caller.
                 if (flag == 0)
                 {
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
@@ -480,6 +483,7 @@ namespace BusinessLayer
             }
             catch (System.Exception)
             {
+                throw;
             }
             finally
             {
@@ -551,6 +555,7 @@ namespace BusinessLayer
             }
             catch (System.Exception)
             {
+                throw;
             }
             finally
             {
@@ -630,6 +635,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -744,8 +750,7 @@ namespace BusinessLayer
                     }
                 }
                 // The fallback uses the 22nd returned row, with Start_Range as the upper bound.
-                // With fewer rows, the resulting exception is swallowed and TestRange is not
-                // written.
+                // With fewer rows, the resulting exception reaches the caller.
                 if (flag == 0)
                 {
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
@@ -771,6 +776,7 @@ namespace BusinessLayer
             }
             catch (System.Exception)
             {
+                throw;
             }
             finally
             {
@@ -842,6 +848,7 @@ namespace BusinessLayer
             }
             catch (System.Exception)
             {
+                throw;
             }
             finally
             {
@@ -921,6 +928,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {

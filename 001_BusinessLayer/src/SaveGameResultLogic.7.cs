@@ -12,8 +12,8 @@ namespace BusinessLayer
         /// Tallies one saved result into the three range tables with the _13 suffix, for the
         /// simulator that owns the save. itemList[1] holds the win/loss value, itemList[9] the
         /// highest value and itemList[8] the lowest value, each as text that may contain comma
-        /// group separators. Each region is wrapped on its own, so a failure in one still lets the
-        /// next region run.
+        /// group separators. Each region is wrapped on its own, and its catch hands a failure on to
+        /// the caller.
         /// </summary>
         public void InsertIntoRange_13(ArrayList itemList, long SetID, short cntGame, string SessionId)
         {
@@ -49,9 +49,9 @@ namespace BusinessLayer
 
             #region "Win Lose Range."
 
-            // Any exception in this region is swallowed by the empty catch, and the finally closes
-            // the shared connection. A parse error or a missing row means the value is neither
-            // counted nor logged to TestRange.
+            // Any exception in this region reaches the caller through the catch, and the finally
+            // closes the shared connection. A parse error or a missing row means the value is
+            // neither counted nor logged to TestRange.
             try
             {
                 //Update Blackjack_Simulator_WinLose_Range_13 Table
@@ -162,7 +162,7 @@ namespace BusinessLayer
                 // The fallback looks only at the 22nd row, and its test has the bounds reversed:
                 // the value must be at most Start_Range and at least End_Range. For example, a row
                 // with Start_Range -5000 and End_Range -10000 takes the value -7000. With fewer
-                // than 22 rows, the index throws and nothing is logged for this value.
+                // than 22 rows, the index throws and the error reaches the caller.
                 if (WinLoseflag == 0)
                 {
                     if (l_WinLose_Value <= Convert.ToDouble(dtWinLoseRange.Rows[21]["Start_Range"].ToString()) && l_WinLose_Value >= Convert.ToDouble(dtWinLoseRange.Rows[21]["End_Range"].ToString()))
@@ -196,7 +196,7 @@ namespace BusinessLayer
             }//Try Catch Finish.
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -296,7 +296,9 @@ namespace BusinessLayer
                 }
             }//for Main try
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
             finally
             {
                 con.Close();
@@ -337,7 +339,7 @@ namespace BusinessLayer
 
                     string F_Val_L = "";
                     // The same first-character sign test is used here. An empty itemList[8] throws
-                    // and is swallowed by the catch below.
+                    // and the catch below hands the error on to the caller.
                     F_Val_L = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                     if (F_Val_L == "-")
@@ -405,7 +407,9 @@ namespace BusinessLayer
                 }
             }
             catch
-            { }
+            {
+                throw;
+            }
             finally
             {
                 con.Close();
@@ -574,7 +578,7 @@ namespace BusinessLayer
             }//Try Catch Finish.
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -667,7 +671,9 @@ namespace BusinessLayer
                 }
             }//for Main try
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
             finally
             {
                 con.Close();
@@ -769,7 +775,9 @@ namespace BusinessLayer
                 }
             }
             catch
-            { }
+            {
+                throw;
+            }
             finally
             {
                 con.Close();
@@ -797,8 +805,7 @@ namespace BusinessLayer
 
             con.Open();
 
-            // A missing save throws here, before any region runs and outside the swallowing catch
-            // blocks.
+            // A missing save throws here, before any region runs and outside the catch blocks.
             insertCommand.CommandText = "select  US.Simulator_Id from Blackjack_Simulator_SaveResult SR inner join Blackjack_Simulator_UserSettings US on US.Settings_ID = SR.Settings_ID where SR.Save_ID = @Save_ID";
             insertCommand.Parameters.Clear();
             insertCommand.Parameters.AddWithValue("@Save_ID", SetID);
@@ -908,7 +915,7 @@ namespace BusinessLayer
                     }
                 }
                 // The fallback reads row index 21 with reversed bounds. Fewer rows throw, and the
-                // catch drops the value without logging it.
+                // catch hands the error on to the caller.
                 if (WinLoseflag == 0)
                 {
                     if (l_WinLose_Value <= Convert.ToDouble(dtWinLoseRange.Rows[21]["Start_Range"].ToString()) && l_WinLose_Value >= Convert.ToDouble(dtWinLoseRange.Rows[21]["End_Range"].ToString()))
@@ -938,7 +945,7 @@ namespace BusinessLayer
             }//Try Catch Finish.
             catch (Exception ex)
             {
-
+                throw;
             }
             finally
             {
@@ -1030,7 +1037,9 @@ namespace BusinessLayer
                 }
             }//for Main try
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
             finally
             {
                 con.Close();
@@ -1131,7 +1140,9 @@ namespace BusinessLayer
                 }
             }
             catch
-            { }
+            {
+                throw;
+            }
             finally
             {
                 // The shared connection is closed even when the region failed, so the caller

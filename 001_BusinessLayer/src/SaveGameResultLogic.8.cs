@@ -14,7 +14,7 @@ namespace BusinessLayer
         /// may be a string with thousands separators, e.g. "-1,250.50". For each value, every
         /// matching range row is passed to UpdateWinloseRange. A value that matches nothing is
         /// written to TestRange with a label saying which value it was. The three values are
-        /// handled in three separate try blocks, so a failure in one does not stop the others.
+        /// handled in three separate try blocks; a failure in one reaches the caller.
         /// </summary>
         public void InsertIntoRange_16(ArrayList itemList, long SetID, Int16 cntGame, string SessionId)
         {
@@ -78,8 +78,8 @@ namespace BusinessLayer
       
             #region  Winlose Range...
 
-            // Any exception in this block is swallowed by the empty catch. The finally still
-            // closes con, and processing moves on to the Highest block.
+            // Any exception in this block reaches the caller through the catch. The finally still
+            // closes con.
             try
             {
                 if (con.State == ConnectionState.Open)
@@ -102,7 +102,7 @@ namespace BusinessLayer
 
                 winlose = 0.000;
                 // Commas are stripped before parsing, so "1,234.5" parses as 1234.5. A value that
-                // cannot be parsed throws, and the whole win/loss step is skipped silently.
+                // cannot be parsed throws, and the error reaches the caller.
                 winlose = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
 
                 // The sign is taken from the first character of the text rather than from the
@@ -195,8 +195,8 @@ namespace BusinessLayer
 
 
                     // This is a fallback check against the 22nd row, Rows[21], by position. With
-                    // fewer than 22 rows this throws, the catch swallows it, and nothing goes to
-                    // TestRange. The comparison is reversed from the loops above. It matches only
+                    // fewer than 22 rows this throws, and the error reaches the caller. The
+                    // comparison is reversed from the loops above. It matches only
                     // when the value is at most Start_Range and at least End_Range. Row order is
                     // whatever the SELECT returns, because it has no ORDER BY.
                     if (winlose <= Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"].ToString()))
@@ -233,7 +233,9 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {
@@ -340,7 +342,9 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {
@@ -413,7 +417,7 @@ namespace BusinessLayer
 
                 // This fallback follows the same rule as the win/loss one. It uses the 22nd row by
                 // position, with the reversed comparison, and fewer than 22 rows throws into the
-                // empty catch.
+                // catch, which hands the error on.
                 if (Lowest_UpdateFlag == 0)
                 {
 
@@ -449,7 +453,9 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {
@@ -520,8 +526,7 @@ namespace BusinessLayer
          
             #region  Winlose Range...
 
-            // Exceptions here are swallowed. The finally closes con, and the Highest block still
-            // runs.
+            // Exceptions here reach the caller. The finally closes con.
             try
             {
                 if (con.State == ConnectionState.Open)
@@ -658,7 +663,9 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {
@@ -754,7 +761,9 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {
@@ -858,11 +867,13 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {
-                // con is closed at the end of every block, including after a swallowed exception.
+                // con is closed at the end of every block, including after an exception.
                 con.Close();
             }
             #endregion
@@ -929,7 +940,7 @@ namespace BusinessLayer
      
             #region  Winlose Range...
 
-            // Exceptions are swallowed. The finally closes con, and the next block still runs.
+            // Exceptions reach the caller. The finally closes con.
             try
             {
                 if (con.State == ConnectionState.Open)
@@ -1061,7 +1072,9 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {
@@ -1155,7 +1168,9 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {
@@ -1224,7 +1239,7 @@ namespace BusinessLayer
                 if (Lowest_UpdateFlag == 0)
                 {
 
-                    // Same row-21 rule as above. Fewer than 22 rows ends this step silently.
+                    // Same row-21 rule as above. Fewer than 22 rows throws to the caller.
                     if (Lowest <= Convert.ToDouble(DTPlayer.Rows[21]["Start_Range"].ToString()) && Lowest >= Convert.ToDouble(DTPlayer.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
@@ -1256,7 +1271,9 @@ namespace BusinessLayer
 
             }
             catch (Exception ex)
-            { }
+            {
+                throw;
+            }
 
             finally
             {

@@ -13,8 +13,8 @@ namespace BusinessLayer
         /// <summary>
         /// Records one saved simulation result into the "_19" range tables. It first resolves
         /// Simulator_Id from SetID, then runs three independent sections: win/loss, highest bank
-        /// and lowest bank. Each section has its own try/finally, so a failure in one does not stop
-        /// the others. itemList[1] is the net profit, itemList[9] the highest bank and itemList[8]
+        /// and lowest bank. Each section has its own try/finally, and a failure in one reaches the
+        /// caller. itemList[1] is the net profit, itemList[9] the highest bank and itemList[8]
         /// the lowest bank, all as formatted text that may contain thousands separators. A value
         /// that matches no band is written to TestRange instead of raising a counter. cntGame,
         /// SessionId and objsq are not read here.
@@ -80,8 +80,8 @@ namespace BusinessLayer
                 // Commas are stripped before parsing, so "1,250.50" becomes 1250.5. The parse uses
                 // the current culture, so the decimal separator must match it.
                 win_rangevalue = Convert.ToDouble(itemList[1].ToString().Replace(",",string.Empty));
-                // Substring(0, 1) throws on an empty string. The catch then ends this section
-                // without counting or logging the value.
+                // Substring(0, 1) throws on an empty string. The catch then hands the error on to
+                // the caller.
                 Net_Profit = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // The sign comes from the first character of the text, not from the parsed number.
@@ -146,8 +146,7 @@ namespace BusinessLayer
                     // 22nd row returned, and compares with the bounds reversed, so it matches only
                     // when End_Range <= value <= Start_Range. For example, with Start_Range 5000
                     // and End_Range 1000, a value of 3000 matches. If fewer than 22 rows come
-                    // back, the index throws, the catch swallows it, and the TestRange insert
-                    // below is skipped.
+                    // back, the index throws and the error reaches the caller.
                     if (win_rangevalue <= Convert.ToDouble(win_drop.Rows[21]["Start_Range"].ToString()) && win_rangevalue >= Convert.ToDouble(win_drop.Rows[21]["End_Range"].ToString()))
                     {
                         start_range = 0;
@@ -175,7 +174,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
-
+                throw;
             }
             finally
             {
@@ -189,8 +188,8 @@ namespace BusinessLayer
             try
             {
                 highest_rangevalue = 0;
-                // The value is parsed before the range SELECT. A value that cannot be parsed skips
-                // this section entirely, with no log row.
+                // The value is parsed before the range SELECT. A value that cannot be parsed ends
+                // the method with its error, before the SELECT runs.
                 highest_rangevalue = Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty));
                 if (con.State == ConnectionState.Open)
                 {
@@ -259,6 +258,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
+                throw;
             }
             finally
             {
@@ -339,7 +339,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
-
+                throw;
             }
             finally
             {
@@ -482,7 +482,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
-
+                throw;
             }
             finally
             {
@@ -551,6 +551,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
+                throw;
             }
             finally
             {
@@ -625,7 +626,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
-
+                throw;
             }
             finally
             {
@@ -768,7 +769,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
-
+                throw;
             }
             finally
             {
@@ -837,6 +838,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
+                throw;
             }
             finally
             {
@@ -911,7 +913,7 @@ namespace BusinessLayer
             }
             catch (Exception Ex)
             {
-
+                throw;
             }
             finally
             {
@@ -1022,8 +1024,7 @@ namespace BusinessLayer
         #region GetDropData From WinLoss_Range..
         /// <summary>
         /// Returns the win/loss band rows for a simulator from a stored procedure. The connection
-        /// is opened and not closed here. Fill leaves an already-open connection open, so con must
-        /// be closed before the next call that opens it.
+        /// is opened here and closed again once the table is filled.
         /// </summary>
         public DataTable GetWinLose_Range_Value(long Simulator_ID)
         {
@@ -1038,12 +1039,11 @@ namespace BusinessLayer
             DataTable dt = new DataTable();
             SqlDataAdapter ad = new SqlDataAdapter(com);
             ad.Fill(dt);
-
+            con.Close();
             return dt;
         }
         /// <summary>
-        /// This is the same pattern through the "2" stored procedure, and it also leaves con open
-        /// for the caller to close.
+        /// This is the same pattern through the "2" stored procedure.
         /// </summary>
         public DataTable GetWinLose_Range_Value2(long Simulator_ID)
         {
@@ -1058,12 +1058,11 @@ namespace BusinessLayer
             DataTable dt = new DataTable();
             SqlDataAdapter ad = new SqlDataAdapter(com);
             ad.Fill(dt);
-
+            con.Close();
             return dt;
         }
         /// <summary>
-        /// This is the same pattern through the "3" stored procedure, and it also leaves con open
-        /// for the caller to close.
+        /// This is the same pattern through the "3" stored procedure.
         /// </summary>
         public DataTable GetWinLose_Range_Value3(long Simulator_ID)
         {
@@ -1078,14 +1077,14 @@ namespace BusinessLayer
             DataTable dt = new DataTable();
             SqlDataAdapter ad = new SqlDataAdapter(com);
             ad.Fill(dt);
-
+            con.Close();
             return dt;
         }
         #endregion
         #region GetDropData From Highest_Range..
         /// <summary>
-        /// Returns the highest-bank band rows for a simulator. Like the win/loss getters, it leaves
-        /// con open.
+        /// Returns the highest-bank band rows for a simulator. Like the win/loss getters, it closes
+        /// con again.
         /// </summary>
         public DataTable GetHighest_Range_Value(long Simulator_ID)
         {
@@ -1100,11 +1099,11 @@ namespace BusinessLayer
             DataTable dt = new DataTable();
             SqlDataAdapter ad = new SqlDataAdapter(com);
             ad.Fill(dt);
-
+            con.Close();
             return dt;
         }
         /// <summary>
-        /// This is the "2" variant of the highest-bank lookup, and it leaves con open.
+        /// This is the "2" variant of the highest-bank lookup.
         /// </summary>
         public DataTable GetHighest_Range_Value2(long Simulator_ID)
         {
@@ -1119,11 +1118,11 @@ namespace BusinessLayer
             DataTable dt = new DataTable();
             SqlDataAdapter ad = new SqlDataAdapter(com);
             ad.Fill(dt);
-
+            con.Close();
             return dt;
         }
         /// <summary>
-        /// This is the "3" variant of the highest-bank lookup, and it leaves con open.
+        /// This is the "3" variant of the highest-bank lookup.
         /// </summary>
         public DataTable GetHighest_Range_Value3(long Simulator_ID)
         {
@@ -1138,7 +1137,7 @@ namespace BusinessLayer
             DataTable dt = new DataTable();
             SqlDataAdapter ad = new SqlDataAdapter(com);
             ad.Fill(dt);
-
+            con.Close();
             return dt;
         }
 

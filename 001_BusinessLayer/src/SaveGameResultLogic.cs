@@ -599,9 +599,11 @@ namespace BusinessLayer
                     {
                         SqlCommand SqlCmd = new SqlCommand();
                         SqlCmd.Transaction = SqlTrans;
+                        // A zero save id means the result head was not saved: no row may be
+                        // stored under it, nor under another save's id.
                         if (SetID == 0)
                         {
-                            SetID = 373;
+                            throw new ArgumentException("The result head was not saved: no save id.", "SetID");
 
                         }
                         SqlCmd.CommandText = "SP_Blackjack_Simulator_ResultCount_IU";
@@ -623,6 +625,7 @@ namespace BusinessLayer
             catch
             {
                 SqlTrans.Rollback();
+                throw;
             }
             finally
             {

@@ -55,11 +55,13 @@ namespace BusinessLayer
         {
 
             // The connection is closed first in case an earlier call left it open, which would
-            // make Open throw. These check methods never close it themselves.
+            // make Open throw. Each check closes it again when it is done or has failed.
             if (con.State == ConnectionState.Open)
             con.Close();
 
                 con.Open();
+            try
+            {
                 SqlCommand cmd = new SqlCommand("check_security_answers", con);
              
                 cmd.CommandType = CommandType.StoredProcedure;
@@ -79,6 +81,11 @@ namespace BusinessLayer
                 // DBNull.
                 bool value = (bool)cmd.Parameters["@stat"].Value;
                 return value;
+            }
+            finally
+            {
+                con.Close();
+            }
         }
 
 
@@ -90,6 +97,8 @@ namespace BusinessLayer
                 con.Close();
 
                 con.Open();
+            try
+            {
                 SqlCommand cmd = new SqlCommand("check_security_answers", con);
 
                 cmd.CommandType = CommandType.StoredProcedure;
@@ -104,6 +113,11 @@ namespace BusinessLayer
 
                 bool value = (bool)cmd.Parameters["@stat"].Value;
                 return value;
+            }
+            finally
+            {
+                con.Close();
+            }
 
         }
 
@@ -116,6 +130,8 @@ namespace BusinessLayer
                 con.Close();
 
                 con.Open();
+            try
+            {
                   SqlCommand cmd = new SqlCommand("check_security_answers", con);
                 
                 cmd.CommandType = CommandType.StoredProcedure;
@@ -131,6 +147,11 @@ namespace BusinessLayer
 
                 bool value = (bool)cmd.Parameters["@stat"].Value;
                 return value;
+            }
+            finally
+            {
+                con.Close();
+            }
 
         }
 

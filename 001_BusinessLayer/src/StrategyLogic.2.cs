@@ -482,7 +482,7 @@ namespace BusinessLayer
 
         /// <summary>
         /// Looks up simulator rows for one settings id. The long value goes to the procedure as a
-        /// bigint. If no row matches, or the call fails, the caller gets a table with no rows.
+        /// bigint. If no row matches, the caller gets a table with no rows; a failed call throws.
         /// </summary>
         public System.Data.DataTable GetSmulatorIdBySettingsId(long settingid)
         {
@@ -501,7 +501,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -529,7 +529,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -580,12 +580,13 @@ namespace BusinessLayer
                 sc.CommandType = CommandType.StoredProcedure;
                 sc.Connection = con;
                 con.Open();
-                // Nothing is returned and any exception is caught below, so the caller cannot tell
-                // a saved row from a failed call by the result of this method.
+                // Nothing is returned; an exception reaches the caller after the connection is
+                // closed below.
                 sc.ExecuteNonQuery();
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -631,12 +632,12 @@ namespace BusinessLayer
                 sc.CommandType = CommandType.StoredProcedure;
                 sc.Connection = con;
                 con.Open();
-                // As with the save, a failure is caught and not rethrown, so the caller gets no
-                // signal either way.
+                // As with the save, a failure reaches the caller.
                 sc.ExecuteNonQuery();
             }
             catch
             {
+                throw;
             }
             finally
             {

@@ -8,17 +8,16 @@ namespace BusinessLayer
     public partial class StrategyLogic : IStrategyLogic
     {
         /// <summary>
-        /// Writes one user-settings row by calling the stored procedure in insert mode ('I'),
-        /// passing every value held by obj. Nothing is returned, and the caller gets no signal of
-        /// success or failure because every exception is discarded by the empty catch. If obj is
-        /// null, the first property read throws inside the try, so nothing is sent and the
-        /// connection is still closed in finally.
+        /// Writes one user-settings row by calling the stored procedure in insert mode ("I"),
+        /// passing every value held by obj. Nothing is returned; an exception reaches the caller
+        /// after the connection is closed. If obj is null, the first property read throws inside
+        /// the try, so nothing is sent and the connection is still closed in finally.
         /// </summary>
         public void Strategy_Insert_ForUserSettings(StrategyObject obj)
         {
             // Everything up to ExecuteNonQuery sits inside the try, so a failure at any stage has
-            // the same result: the exception is dropped and finally closes con. That covers a null
-            // obj, a failed Open, a missing parameter and any error raised by the procedure.
+            // the same result: finally closes con and the exception reaches the caller. That covers
+            // a null obj, a failed Open, a missing parameter and any error raised by the procedure.
             try
             {
                 // Each call builds a new command, so no parameter list carries over from an
@@ -345,15 +344,15 @@ namespace BusinessLayer
                 userSettings.Parameters.AddWithValue("@Counting_Method_Id", obj.Simulator_Counting_Method_Id);
                 // The mode letter tells the shared procedure to run its insert branch. Changing it
                 // here changes which branch runs for the same parameter set.
-                userSettings.Parameters.AddWithValue("@ModeType", 'I');
+                userSettings.Parameters.AddWithValue("@ModeType", "I");
                 // Setting CommandType after adding the parameters has no effect on binding. It
                 // only needs to be set before ExecuteNonQuery runs.
                 userSettings.CommandType = CommandType.StoredProcedure;
                 // con is a field of this class, not a local, so the class owns its lifetime. This
                 // method opens it and always closes it again in finally.
                 userSettings.Connection = con;
-                // If con is already open, Open throws InvalidOperationException. That exception is
-                // swallowed like any other, and finally then closes con.
+                // If con is already open, Open throws InvalidOperationException. That exception
+                // reaches the caller like any other, and finally then closes con.
                 con.Open();
                 // The affected-row count is discarded, so a call that runs but inserts nothing
                 // looks the same to the caller as one that succeeds.
@@ -361,7 +360,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {

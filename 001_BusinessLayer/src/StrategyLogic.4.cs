@@ -11,9 +11,8 @@ namespace BusinessLayer
         /// <summary>
         /// Loads every saved setting row and then fills in, row by row, the derived figures that
         /// came back as "0.00", along with average EV, casino names, game count, average bet,
-        /// win/loss and total bets, using the Dealer result rows for that setting. Any exception is
-        /// swallowed, so the caller can get a table that is only partly filled, with rows up to the
-        /// failure already changed.
+        /// win/loss and total bets, using the Dealer result rows for that setting. Any exception
+        /// reaches the caller after the connection is closed.
         /// </summary>
         public DataTable Strategy_Fetch_FromUserSetting()
         {
@@ -279,11 +278,12 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
-                // Runs on success and on a swallowed exception alike, so the shared connection is
-                // closed before the table is returned.
+                // Runs on success and on an exception alike, so the shared connection is closed
+                // before the table is returned or the error reaches the caller.
                 con.Close();
             }
 

@@ -361,9 +361,9 @@ namespace BusinessLayer
                 com.Parameters.AddWithValue("@Variation", obj.Simulator_Variation);
                 com.Parameters.AddWithValue("@Counting_Method_Id", obj.Simulator_Counting_Method_Id);
 
-                // ModeType is always 'U' in this method. The same procedure is reached with this
+                // ModeType is always "U" in this method. The same procedure is reached with this
                 // one mode value, whatever the state of obj.
-                com.Parameters.AddWithValue("@ModeType", 'U');
+                com.Parameters.AddWithValue("@ModeType", "U");
                 // CommandType must be StoredProcedure before execution. Otherwise the procedure
                 // name is sent as plain text and the parameter list is not bound as procedure
                 // arguments.
@@ -376,6 +376,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {

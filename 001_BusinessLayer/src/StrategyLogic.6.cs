@@ -280,8 +280,7 @@ namespace BusinessLayer
             }
             catch (Exception)
             {
-
-
+                throw;
             }
             finally
             {
@@ -536,7 +535,7 @@ namespace BusinessLayer
             }
             catch (Exception)
             {
-
+                throw;
             }
             finally
             {

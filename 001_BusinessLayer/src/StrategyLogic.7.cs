@@ -20,8 +20,7 @@ namespace BusinessLayer
         /// <summary>
         /// Lists the user's saved settings through the filter procedure, then fills in dealer
         /// earnings, average EV, casino names, game count, average bets, win/loss and total bets
-        /// for each row. Any exception is caught here, so the caller gets the rows as far as they
-        /// were filled, possibly none.
+        /// for each row. Any exception reaches the caller after the connection is closed.
         /// </summary>
         public DataTable Strategy_Fetch_From_UserSetting_WithUserId_ByPriority(StrategyObject obj)
         {
@@ -307,11 +306,12 @@ namespace BusinessLayer
 
             catch
             {
+                throw;
             }
 
             finally
             {
-
+                con.Close();
             }
             return dt;
         }
@@ -428,8 +428,8 @@ namespace BusinessLayer
 
         #region GetStrategyByUser
         /// <summary>
-        /// Runs the per-simulator strategy procedure. The connection is closed only when an
-        /// exception occurs, so on success it stays open after the call returns.
+        /// Runs the per-simulator strategy procedure. The connection is closed again on every
+        /// path.
         /// </summary>
         public DataTable GetStrategyByUser(StrategyObject obj)
         {
@@ -453,6 +453,7 @@ namespace BusinessLayer
 
             finally
             {
+                con.Close();
             }
             
             return dt;
@@ -462,7 +463,7 @@ namespace BusinessLayer
 
         /// <summary>
         /// Inserts one casino mapping for a simulator. Mode "I" is sent, and a null map id is
-        /// passed for the new row. Errors are swallowed, but the connection is always closed.
+        /// passed for the new row. Errors reach the caller, and the connection is always closed.
         /// </summary>
         public void Casino_MapWithSimulator(StrategyObject obj)
         {
@@ -481,7 +482,7 @@ namespace BusinessLayer
             }
             catch
             {
-                
+                throw;
             }
             finally
             {
@@ -807,11 +808,12 @@ namespace BusinessLayer
 
             catch
             {
+                throw;
             }
 
             finally
             {
-
+                con.Close();
             }
             return dt;
         }

@@ -56,6 +56,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {
@@ -202,8 +203,7 @@ namespace BusinessLayer
 
         /// <summary>
         /// Records one simulation run for a user or admin (UandAid), together with its strategy,
-        /// name, round count and number of games. Failures are caught without a signal to the
-        /// caller.
+        /// name, round count and number of games. A failure reaches the caller.
         /// </summary>
         public void InsertSimulateDetails(long UandAid, string username, string Rolename, long strategy, string simulatorname, long OnOfrounds, string description, int NoofGames)
         {
@@ -227,6 +227,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {
@@ -294,7 +295,7 @@ namespace BusinessLayer
         /// Builds the first win/loss range table for a strategy from Simulator_BetAmount_HL. It
         /// writes 22 rows: one open top band, 20 contiguous bands stepping down by one tenth of the
         /// top value, and one open bottom band. Rows are written one by one, so a failure partway
-        /// through leaves the earlier rows in place.
+        /// through leaves the earlier rows in place, writes no later row and reaches the caller.
         /// </summary>
         public void Insert_Range(StrategyObject obj)
         {
@@ -350,6 +351,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {
@@ -368,7 +370,7 @@ namespace BusinessLayer
                 cmd.Parameters.AddWithValue("@Record_From", Record_From);
                 cmd.Parameters.AddWithValue("@Record_To", Record_To);
                 cmd.Parameters.AddWithValue("@Count_Range", 0);
-                cmd.Parameters.AddWithValue("@ModeType", 'I');
+                cmd.Parameters.AddWithValue("@ModeType", "I");
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.Connection = con;
                 con.Open();
@@ -376,6 +378,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {
@@ -427,6 +430,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {
@@ -445,7 +449,7 @@ namespace BusinessLayer
                 cmd.Parameters.AddWithValue("@Record_From", Record_From);
                 cmd.Parameters.AddWithValue("@Record_To", Record_To);
                 cmd.Parameters.AddWithValue("@Count_Range", 0);
-                cmd.Parameters.AddWithValue("@ModeType", 'I');
+                cmd.Parameters.AddWithValue("@ModeType", "I");
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.Connection = con;
                 con.Open();
@@ -453,6 +457,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {
@@ -507,6 +512,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {
@@ -525,7 +531,7 @@ namespace BusinessLayer
                 cmd.Parameters.AddWithValue("@Record_From", Record_From);
                 cmd.Parameters.AddWithValue("@Record_To", Record_To);
                 cmd.Parameters.AddWithValue("@Count_Range", 0);
-                cmd.Parameters.AddWithValue("@ModeType", 'I');
+                cmd.Parameters.AddWithValue("@ModeType", "I");
                 cmd.CommandType = CommandType.StoredProcedure;
                 cmd.Connection = con;
                 con.Open();
@@ -533,6 +539,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {
@@ -873,6 +880,7 @@ namespace BusinessLayer
             }
             catch 
             {
+                throw;
             }
             finally
             {

@@ -6,6 +6,13 @@ namespace BusinessLayer {
     public class SummeryCls {
         public DataTable CountTheSummery(string id) {
             DataTable mySum = new DataTable();
+            // The fields hold one call's work, so each call starts them afresh.
+            ds = new DataSet();
+            cnt = 0;
+            max = 0;
+            MaxSaveID = "";
+            tempDt = new DataTable();
+            dtFinal = new DataTable();
             try {
                 SaveGameResultLogic lgc = new SaveGameResultLogic();
                 DataTable dtMain = new DataTable();
@@ -15,9 +22,7 @@ namespace BusinessLayer {
                     dtCount = lgc.FetchResult_ForUserWithCount_ForSummeryOfCount(Convert.ToString(dr["Save_ID"]));
                     if (dtCount.Rows.Count > 0) {
                         ds.Tables.Add(dtCount);
-                        // max and MaxSaveID are instance fields, so their values from an earlier
-                        // call on the same object carry into this one. The save with the most
-                        // rows gives the template.
+                        // The save with the most rows gives the template.
                         if (dtCount.Rows.Count > max) {
                             max = dtCount.Rows.Count;
                             MaxSaveID = Convert.ToString(dr["Save_ID"]);
@@ -31,6 +36,8 @@ namespace BusinessLayer {
                     ds.Tables.Add(dts);
                 }
                 cnt = ds.Tables.Count;
+                // With no counted save there is nothing to sum: the summary is an empty table.
+                if (cnt == 0) return mySum;
                 double sum_round = 0;
                 // The last table is the template, so its rounds are left out of the total.
                 for (int i = 0; i < cnt - 1; i++) {
@@ -117,15 +124,15 @@ namespace BusinessLayer {
                     }
                 }
                 catch (Exception e) {
-                    // Failures in the summing stage are swallowed here, so the template is
-                    // returned with whatever sums were finished before the error.
+                    // A failure in the summing stage reaches the caller, so no half-summed
+                    // template is returned.
                     e.Message.ToString();
+                    throw;
                 }
             }
             catch {
+                throw;
             }
-            // If ds holds no tables, cnt is 0 and this index is -1, which throws outside every try
-            // block.
             return ds.Tables[cnt - 1];
         }
 

@@ -91,7 +91,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -285,7 +285,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -333,7 +333,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {
@@ -539,6 +539,7 @@ namespace BusinessLayer
             }
             catch
             {
+                throw;
             }
             finally
             {
@@ -600,7 +601,7 @@ namespace BusinessLayer
             }
             catch
             {
-
+                throw;
             }
             finally
             {

@@ -141,6 +141,8 @@ namespace BusinessClass.Tests
             Assert.False(qa.check_answer1(question, "Elko"));
             Assert.True(qa.check_answer2(question, "Reno"));
             Assert.False(qa.check_answer3(question, "Ely"));
+            // Each check hands the connection back, so the same object lists the questions again.
+            Assert.Contains(qa.SelectSecurityQuestion().Rows.Cast<DataRow>(), r => (string)r["Question"] == question);
         }
 
         [Fact]

@@ -49,17 +49,18 @@ namespace BusinessClass.Tests
             new SaveGameResultLogic().InsertIntoRange(Dealer("1,500", "-100", "2500"), save, 1, "s");
             new SaveGameResultLogic().InsertIntoRange(Dealer("-500", "-2500", "300"), save, 1, "s");
 
-            bands = new SaveGameResultLogic().GetWinLose_Range_Value(simulator);
+            // One object reads every table, as a page's own object does.
+            bands = results.GetWinLose_Range_Value(simulator);
             Assert.Equal(2, Count(bands, 0));
             Assert.Equal(1, Count(bands, -2000));
             Assert.Equal(0, Count(bands, 2000));
-            Assert.Equal(2, Count(new SaveGameResultLogic().GetHighest_Range_Value(simulator), 0));
-            Assert.Equal(1, Count(new SaveGameResultLogic().GetHighest_Range_Value(simulator), 2000));
-            Assert.Equal(2, Count(new SaveGameResultLogic().GetLowest_Range_Value(simulator), -2000));
-            Assert.Equal(2L, Convert.ToInt64(new SaveGameResultLogic().highrange(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange_highest1(simulator.ToString()).Rows[0][0]) - 2);
-            Assert.Equal(3L, Convert.ToInt64(new SaveGameResultLogic().lowrange_lowest1(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(2, Count(results.GetHighest_Range_Value(simulator), 0));
+            Assert.Equal(1, Count(results.GetHighest_Range_Value(simulator), 2000));
+            Assert.Equal(2, Count(results.GetLowest_Range_Value(simulator), -2000));
+            Assert.Equal(2L, Convert.ToInt64(results.highrange(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(results.lowrange(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(results.highrange_highest1(simulator.ToString()).Rows[0][0]) - 2);
+            Assert.Equal(3L, Convert.ToInt64(results.lowrange_lowest1(simulator.ToString()).Rows[0][0]));
 
             new SaveGameResultLogic().DeleteRangeBySimulatorId(simulator);
             Assert.Empty(new SaveGameResultLogic().GetWinLose_Range_Value(simulator).Rows);
@@ -75,29 +76,44 @@ namespace BusinessClass.Tests
             Assert.True(Convert.ToInt64(Db.Scalar("SELECT COUNT(*) FROM TestRange")) > logged);
             Assert.Equal(0L, Convert.ToInt64(new SaveGameResultLogic().highrange(simulator.ToString()).Rows[0][0]));
 
-            new SaveGameResultLogic().InsertIntoRange_2(Dealer("700", "-10", "800"), save, 1, "s");
-            new SaveGameResultLogic().InsertIntoRange_3(Dealer("-700", "-800", "10"), save, 1, "s");
-            Assert.Equal(1, Count(new SaveGameResultLogic().GetWinLose_Range_Value2(simulator), 0));
-            Assert.Equal(1, Count(new SaveGameResultLogic().GetHighest_Range_Value2(simulator), 0));
-            Assert.Equal(1, Count(new SaveGameResultLogic().GetWinLose_Range_Value3(simulator), -4000));
-            Assert.Equal(1, Count(new SaveGameResultLogic().GetLowest_Range_Value3(simulator), -4000));
-            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange2(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange3(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(0L, Convert.ToInt64(new SaveGameResultLogic().lowrange2(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(0L, Convert.ToInt64(new SaveGameResultLogic().highrange3(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange_highest2(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().highrange_highest3(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange_lowest2(simulator.ToString()).Rows[0][0]));
-            Assert.Equal(1L, Convert.ToInt64(new SaveGameResultLogic().lowrange_lowest3(simulator.ToString()).Rows[0][0]));
+            var results = new SaveGameResultLogic();
+            results.InsertIntoRange_2(Dealer("700", "-10", "800"), save, 1, "s");
+            results.InsertIntoRange_3(Dealer("-700", "-800", "10"), save, 1, "s");
+            Assert.Equal(1, Count(results.GetWinLose_Range_Value2(simulator), 0));
+            Assert.Equal(1, Count(results.GetHighest_Range_Value2(simulator), 0));
+            Assert.Equal(1, Count(results.GetWinLose_Range_Value3(simulator), -4000));
+            Assert.Equal(1, Count(results.GetLowest_Range_Value3(simulator), -4000));
+            Assert.Equal(1L, Convert.ToInt64(results.highrange2(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(results.lowrange3(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(0L, Convert.ToInt64(results.lowrange2(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(0L, Convert.ToInt64(results.highrange3(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(results.highrange_highest2(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(results.highrange_highest3(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(results.lowrange_lowest2(simulator.ToString()).Rows[0][0]));
+            Assert.Equal(1L, Convert.ToInt64(results.lowrange_lowest3(simulator.ToString()).Rows[0][0]));
             Assert.Equal(Db.Scalar("SELECT Simulator_Name FROM Blackjack_Simulators WHERE Simulator_Id = @p0", simulator),
-                new SaveGameResultLogic().GetSimulatorName_Desc_RangeDetails_2(simulator).Rows[0]["Simulator_Name"]);
-            Assert.Single(new SaveGameResultLogic().GetSimulatorName_Desc_RangeDetails_1(simulator).Rows);
-            Assert.Single(new SaveGameResultLogic().GetSimulatorName_Desc_RangeDetails_3(simulator).Rows);
+                results.GetSimulatorName_Desc_RangeDetails_2(simulator).Rows[0]["Simulator_Name"]);
+            Assert.Single(results.GetSimulatorName_Desc_RangeDetails_1(simulator).Rows);
+            Assert.Single(results.GetSimulatorName_Desc_RangeDetails_3(simulator).Rows);
 
-            new SaveGameResultLogic().DeleteRangeBySimulatorId_2(simulator);
-            new SaveGameResultLogic().DeleteRangeBySimulatorId_3(simulator);
-            Assert.Empty(new SaveGameResultLogic().GetLowest_Range_Value2(simulator).Rows);
-            Assert.Empty(new SaveGameResultLogic().GetHighest_Range_Value3(simulator).Rows);
+            results.DeleteRangeBySimulatorId_2(simulator);
+            results.DeleteRangeBySimulatorId_3(simulator);
+            Assert.Empty(results.GetLowest_Range_Value2(simulator).Rows);
+            Assert.Empty(results.GetHighest_Range_Value3(simulator).Rows);
+        }
+
+        [Fact]
+        public void AResultThatASetWithoutBandsCannotCountReachesTheCaller()
+        {
+            long settings = SettingsTests.Save(new StrategyObject { Simulator_Id = StrategyTests.NewStrategy(Db.Unique("nob")), Simulator_UserId = 13 });
+            long save = new SaveGameResultLogic().FetchResultOfHead("<table></table>", settings.ToString());
+            for (int set = 1; set <= 21; set++)
+            {
+                var insert = typeof(SaveGameResultLogic).GetMethod(set == 1 ? "InsertIntoRange" : "InsertIntoRange_" + set);
+                var error = Assert.Throws<System.Reflection.TargetInvocationException>(() =>
+                    insert.Invoke(new SaveGameResultLogic(), new object[] { Dealer("500", "-2500", "2500"), save, (short)1, "s" }));
+                Assert.IsType<IndexOutOfRangeException>(error.InnerException);
+            }
         }
 
         [Fact]

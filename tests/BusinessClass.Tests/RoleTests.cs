@@ -30,6 +30,9 @@ namespace BusinessClass.Tests
 
             logic.Role_DeleteByRoleId(new Role { Role_Id = id });
             Assert.Empty(logic.Role_Select_ByRoleID(new Role { Role_Id = id }).Rows);
+
+            // A role with no name is refused, and the caller is told so.
+            Assert.ThrowsAny<System.Data.SqlClient.SqlException>(() => logic.Role_Insert(new Role { Role_Desc = "no name", Priroty = 2 }));
         }
 
         [Fact]
@@ -41,6 +44,8 @@ namespace BusinessClass.Tests
             Assert.Contains("Admin", names);
             Assert.DoesNotContain("SuperAdmin", names);
             Assert.Equal("", logic.GetPriority(-1));
+            // GetPriority hands the connection back, so the same object lists the roles.
+            Assert.NotEmpty(logic.Role_Select().Rows);
         }
     }
 }

@@ -45,7 +45,10 @@ namespace BusinessClass.Tests
             Assert.Equal(userId, row["UserId"]);
             Assert.Equal(simulator, row["Simulator_Id"].ToString());
             Assert.Equal(1, new StrategyLogic().GetUserCount(settings));
-            Assert.Single(new StrategyLogic().GetStrategyByUser(new StrategyObject { Simulator_Id = simulator }).Rows);
+            // GetStrategyByUser hands the connection back, so the same object reads on.
+            var logic = new StrategyLogic();
+            Assert.Single(logic.GetStrategyByUser(new StrategyObject { Simulator_Id = simulator }).Rows);
+            Assert.Single(logic.Strategy_Fetch_FromUserSettingBySettingID(new StrategyObject { Simulator_SettingId = id }).Rows);
         }
 
         [Fact]
@@ -61,14 +64,16 @@ namespace BusinessClass.Tests
             Assert.Equal(new[] { six }, logic.Strategy_Fetch_FromUserSettingForFilter(filter).Rows.Cast<DataRow>().Select(r => Convert.ToInt64(r["Settings_ID"])));
             Assert.Equal(new[] { two, six }.OrderBy(x => x),
                 logic.Strategy_Fetch_From_UserSetting_WithUserId_ByPriority(new StrategyObject { Simulator_UserId = userId }).Rows.Cast<DataRow>().Select(r => Convert.ToInt64(r["Settings_ID"])));
-            Assert.Contains(logic.Strategy_Fetch_From_UserSetting_WithoutUserId(new StrategyObject { Simulator_Decks = "2" }).Rows.Cast<DataRow>(), r => Convert.ToInt64(r["Settings_ID"]) == two);
+            // The listings hand the connection back, so the same object reads on.
             Assert.Contains(logic.Strategy_Fetch_FromUserSetting().Rows.Cast<DataRow>(), r => Convert.ToInt64(r["Settings_ID"]) == six);
+            Assert.Contains(logic.Strategy_Fetch_From_UserSetting_WithoutUserId(new StrategyObject { Simulator_Decks = "2" }).Rows.Cast<DataRow>(), r => Convert.ToInt64(r["Settings_ID"]) == two);
             Assert.Equal(six, Convert.ToInt64(logic.Strategy_Fetch_FromAlternateTable((int)six).Rows[0]["Settings_ID"]));
 
             var user = new UserObject { User_ID = userId, Simulator_Id = long.Parse(simulator), AdStrategyChecked = true };
             logic.Insert_Strategy_Of_Admin(user);
             Assert.Equal(2, logic.Get_Strategy_ByUser_NF(user).Rows.Count);
             Assert.Single(logic.Strategy_Fetch_From_UserSetting_WithUserId_AndAdmin_ByPriority(new StrategyObject { Simulator_UserId = userId, Simulator_Decks = "2" }).Rows);
+            Assert.Single(logic.Strategy_Fetch_FromUserSettingBySettingID(new StrategyObject { Simulator_SettingId = two }).Rows);
         }
 
         [Fact]

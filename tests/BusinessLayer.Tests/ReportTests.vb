@@ -36,10 +36,18 @@ Public Class ReportTests
         Assert.Equal(200.0, rows.Rows.Cast(Of DataRow)().Sum(Function(r) Convert.ToDouble(r("Save_Occurs"))))
         Assert.NotEmpty(New SaveGameResultLogic().GetCombinedRoutineCount(settingsId.ToString(), save).Rows)
 
-        Dim summary = New SaveGameResultLogic().GetSelectedData(settingsId)
+        ' The readers hand the connection back, so one object reads them all, as a page does.
+        Dim reader As New SaveGameResultLogic()
+        Assert.NotEmpty(reader.GetRoutineCount(settingsId).Rows)
+        Assert.NotEmpty(reader.GetBusterCount(settingsId).Rows)
+        Assert.NotEmpty(reader.GetCombinedRoutineCount(settingsId.ToString(), save).Rows)
+        Assert.Equal(2, reader.GetSavedSummary(settingsId.ToString()).Rows.Count)
+        Dim summary = reader.GetSelectedData(settingsId)
         Assert.Equal(settingsId, Convert.ToInt32(summary.Rows(0)("Settings_ID")))
         Assert.True(summary.Columns.Contains("AVERAGEEV"))
-        Assert.Equal(1, New SaveGameResultLogic().GetSelectedDataFor_SummaryofCount(settingsId).Rows.Count)
+        Assert.Equal(1, reader.GetSelectedDataFor_SummaryofCount(settingsId).Rows.Count)
+        Assert.NotEmpty(reader.GetBet_in_Units("3", settingsId.ToString()).Rows)
+        Assert.NotEmpty(reader.GetRoutineCount(settingsId).Rows)
     End Sub
 
     <Fact>
@@ -62,6 +70,13 @@ Public Class ReportTests
         Dim settingsId = Game.NewSettings("units")
         Assert.Equal(2D, Convert.ToDecimal(New SaveGameResultLogic().GetBet_in_Units("3", settingsId.ToString()).Rows(0)("BetAmt")))
         Assert.Equal(4D, Convert.ToDecimal(New SaveGameResultLogic().GetBet_in_Units("4", settingsId.ToString()).Rows(0)("BetAmt")))
+    End Sub
+
+    <Fact>
+    Public Sub SettingsWithNoSavedRunHaveEmptySummaries()
+        Dim settingsId = Game.NewSettings("never saved").ToString()
+        Assert.Empty(New SummeryCls().CountTheSummery(settingsId).Rows)
+        Assert.Empty(New Buster().BusterSummery(settingsId).Rows)
     End Sub
 
     <Fact>
@@ -89,8 +104,13 @@ Public Class ReportTests
     Private Shared Sub CheckSummaries(ByVal settingsId As Integer, ByVal rounds As Double)
         Dim saves = ReportTests.Saves(settingsId)
         Dim perSave = saves.SelectMany(Function(s) New SaveGameResultLogic().FetchResult_ForUserWithCount_ForSummeryOfCount(s.ToString()).Rows.Cast(Of DataRow)()).ToArray()
-        Dim summary = New SummeryCls().CountTheSummery(settingsId.ToString())
+        Dim summer As New SummeryCls()
+        Dim summary = summer.CountTheSummery(settingsId.ToString())
         Assert.Equal(perSave.Select(Function(r) Convert.ToDouble(r("Save_From"))).Distinct().Count(), summary.Rows.Count)
+        ' The same object sums the same again.
+        Dim again = summer.CountTheSummery(settingsId.ToString())
+        Assert.Equal(summary.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray)),
+                     again.Rows.Cast(Of DataRow)().Select(Function(r) String.Join("|", r.ItemArray)))
         For Each row As DataRow In summary.Rows
             Dim from = Convert.ToDouble(row("Save_From"))
             Dim matching = perSave.Where(Function(r) Convert.ToDouble(r("Save_From")) = from).ToArray()

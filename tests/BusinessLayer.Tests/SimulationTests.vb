@@ -46,6 +46,17 @@ Public Class SimulationTests
         Assert.Equal(-sum, Money(dealer.Groups(1).Value))
     End Sub
 
+    <Fact>
+    Public Sub CountsOfARunWhoseResultHeadWasNotSavedAreRefused()
+        ' FetchResultOfHead_Mod answers 0 when the head could not be saved.
+        Dim row As New Collections.Generic.List(Of String) From {"1 ", "-100", "0", "5", "2.5", "1.2", "1", "2", "1", "0", "0", "0", "0"}
+        Dim stored = Function() Convert.ToInt64(Db.Scalar("SELECT (SELECT COUNT(*) FROM Blackjack_Simulator_ResultCount WHERE Save_ID IN (0, 373)) + (SELECT COUNT(*) FROM Blackjack_Simulator_BustCount WHERE Save_ID IN (0, 373))"))
+        Dim before = stored()
+        Assert.Throws(Of ArgumentException)(Sub() Call New SaveGameResultLogic().SaveCountResult(New ArrayList From {row}, 0))
+        Assert.Throws(Of ArgumentException)(Sub() Call New SaveGameResultLogic().SaveBustCount(New ArrayList From {row}, 0))
+        Assert.Equal(before, stored())
+    End Sub
+
     Private Shared Function Money(ByVal text As String) As Decimal
         Return Decimal.Parse(text.Replace("$", "").Replace(",", ""))
     End Function
