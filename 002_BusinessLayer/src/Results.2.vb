@@ -457,6 +457,7 @@ Partial Public Class Results
             Dim savingbusterstr As String = " "
             Dim A23_method As String = ""
             Dim A23OR_Method As String = ""
+            ' Cards of each rank dealt since the last shuffle, for the A23 count.
             Dim TcCntA23(10) As Long
             Dim CardsExpected(10) As Decimal
             Dim CardsDiff(10) As Decimal
@@ -825,7 +826,7 @@ Partial Public Class Results
             ' The game's first shoe, with the forced cards at its top. The new shoe holds no cards
             ' yet, so the seed stays 1.
             ShuffleSeed = 1
-            ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos)
+            ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos, TcCntA23)
 
             For RoundNo = 1 To RoundsVal
 
@@ -894,9 +895,9 @@ Partial Public Class Results
 
                 ' A23 counting
                 DeckPrc = CDec((CardPos - 1) / (CardDivide * 52))
-                ' Share of the shoe already dealt, as a fraction. With 6 decks and 157 cards
-                ' read, (157-1)/312 = 0.5.
-                DeckRemaining = CardDivide - DeckPrc
+                ' Share of the shoe already dealt, as a fraction, and the decks not yet dealt.
+                ' With 6 decks and 157 cards read, (157-1)/312 = 0.5 and 3 decks remain.
+                DeckRemaining = CardDivide * (1 - DeckPrc)
                 ' Expected cards of each rank dealt so far: 4 per deck per rank, and 16 for
                 ' the ten-value rank. With 6 decks half dealt, 12 of each rank and 48 tens are
                 ' expected.
@@ -1015,9 +1016,10 @@ Partial Public Class Results
                     ' players take 5 and 6, and the hole card is 7. Forced shoe positions map
                     ' onto hands through this order.
                     CardPos = CardPos + 1
-                    If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
+                    If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos, TcCntA23) : CardPos = 2
                     CntGo = PlayerNo * 10
                     Dealershowcard(CntGo, 1) = ShuffleCards(CardPos)
+                    TcCntA23(ShuffleCards(CardPos)) = TcCntA23(ShuffleCards(CardPos)) + 1
                     Dealershowcard(CntGo, 10) = Dealershowcard(CntGo, 1)
                     If CountingFlag <> "N" Then
                         CardValue = ShuffleCards(CardPos)
@@ -1026,8 +1028,9 @@ Partial Public Class Results
                 Next
                 ' Now assign the first card to the dealer
                 CardPos = CardPos + 1
-                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
+                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos, TcCntA23) : CardPos = 2
                 Dealershowcard(100, 1) = ShuffleCards(CardPos)
+                TcCntA23(ShuffleCards(CardPos)) = TcCntA23(ShuffleCards(CardPos)) + 1
                 Dealershowcard(100, 10) = Dealershowcard(100, 1)
                 DealerUpCard = Dealershowcard(100, 1)
                 If DealerUpCard = 1 Then
@@ -1042,9 +1045,10 @@ Partial Public Class Results
                 ' Deal the second card to each player
                 For PlayerNo = 1 To PlayerCnt
                     CardPos = CardPos + 1
-                    If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
+                    If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos, TcCntA23) : CardPos = 2
                     CntGo = PlayerNo * 10
                     Dealershowcard(CntGo, 2) = ShuffleCards(CardPos)
+                    TcCntA23(ShuffleCards(CardPos)) = TcCntA23(ShuffleCards(CardPos)) + 1
                     Dealershowcard(CntGo, 10) = Dealershowcard(CntGo, 10) + Dealershowcard(CntGo, 2)
                     If CountingFlag <> "N" Then
                         CardValue = ShuffleCards(CardPos)
@@ -1052,8 +1056,9 @@ Partial Public Class Results
                     End If
                 Next
                 CardPos = CardPos + 1
-                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
+                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos, TcCntA23) : CardPos = 2
                 Dealershowcard(100, 2) = ShuffleCards(CardPos)
+                TcCntA23(ShuffleCards(CardPos)) = TcCntA23(ShuffleCards(CardPos)) + 1
                 Dealershowcard(100, 10) = Dealershowcard(100, 10) + Dealershowcard(100, 2)
                 If CountingFlag <> "N" Then
                     CardValue = ShuffleCards(CardPos)
@@ -1159,7 +1164,7 @@ Partial Public Class Results
                                     If PlayerTotal > 11 And SoftFlag = "Y" Then SoftFlag = "N"c
                                     HitFlag = "N"c
                                     SplitIdxVal = 0
-                                    SplitIdxVal = 0
+                                    DoubleIdxVal = 0
                                     ' Split and double are only considered on a two-card hand
                                     ' at the start of a decision. After a split, Action is
                                     ' "H", so the current hand takes its second card first.
@@ -1467,9 +1472,10 @@ Partial Public Class Results
                                     ' Take the next card
                                     If Action <> "S" Then
                                         CardPos = CardPos + 1
-                                        If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
+                                        If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos, TcCntA23) : CardPos = 2
                                         CardCnt = CardCnt + 1
                                         Dealershowcard(PlayerNo, CardCnt) = ShuffleCards(CardPos)
+                                        TcCntA23(ShuffleCards(CardPos)) = TcCntA23(ShuffleCards(CardPos)) + 1
                                         Dealershowcard(PlayerNo, 10) = Dealershowcard(PlayerNo, 10) + Dealershowcard(PlayerNo, CardCnt)
                                         PlayerTotal = Dealershowcard(PlayerNo, 10)
                                         If CountingFlag <> "N" Then
@@ -1556,9 +1562,10 @@ Partial Public Class Results
                             If DealerTotal > 16 Then DlrAction = "S"c
                             If DlrAction <> "S" Then
                                 CardPos = CardPos + 1
-                                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos) : CardPos = 2
+                                If CardPos >= CardDivide * 52 Then ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos, TcCntA23) : CardPos = 2
                                 CardCnt = CardCnt + 1
                                 Dealershowcard(100, CardCnt) = ShuffleCards(CardPos)
+                                TcCntA23(ShuffleCards(CardPos)) = TcCntA23(ShuffleCards(CardPos)) + 1
                                 Dealershowcard(100, 10) = Dealershowcard(100, 10) + Dealershowcard(100, CardCnt)
                                 If CountingFlag <> "N" Then
                                     CardValue = ShuffleCards(CardPos)
@@ -2123,9 +2130,9 @@ Partial Public Class Results
                                 ' Otherwise it starts one at -1, except under progressive
                                 ' betting, where a loss after a win streak first resets the
                                 ' streak to 0. Example progressive: 3, loss gives 0, next loss
-                                ' gives -1. Only Streak(BaseHand) is written, so split slots
-                                ' read 0 in this test.
-                                If Streak(PlayerNo) < 0 Then
+                                ' gives -1. The streak is the base hand's, so a split hand
+                                ' extends or breaks it like the base hand itself.
+                                If Streak(BaseHand) < 0 Then
                                     Streak(BaseHand) = Streak(BaseHand) - 1
                                 Else
                                     If Local_Strategy_type = "Progressive betting" And Streak(BaseHand) <> 0 Then
@@ -2196,7 +2203,7 @@ Partial Public Class Results
                                 ' Mirror of the losing rule. Under progressive betting, a win
                                 ' after a losing streak first resets to 0; otherwise the win
                                 ' starts or extends the streak at +1.
-                                If Streak(PlayerNo) > 0 Then
+                                If Streak(BaseHand) > 0 Then
                                     Streak(BaseHand) = Streak(BaseHand) + 1
                                 Else
                                     If Local_Strategy_type = "Progressive betting" And Streak(BaseHand) <> 0 Then
@@ -2980,7 +2987,7 @@ Partial Public Class Results
                 ' below PTCShuffle. Example: 6 decks at 75% reshuffles once CardPos exceeds
                 ' 234. Only a deal that reaches the shoe's end shuffles mid-hand (ShuffleAgain).
                 If CardPos > CardDivide * 52 * (ShuffleCardprc / 100) Or ShuffleCardprc = 1 Or TrueCount <= ProgCount Then
-                    ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos)
+                    ShuffleAgain(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed, Forcecode, ShowCard, ShuffleCardsText, RunningCount, cntmethodNameV, ShowShuffleFlag, CardPos, TcCntA23)
                     RC = CDec(cntmethodNameV(11))
                 End If
             Next
@@ -3616,6 +3623,8 @@ Partial Public Class Results
                             ToptenTable = SummeryObj.CountTheSummery(Convert.ToString(prfilid))
                             BusterTable = BusterObj.BusterSummery(Convert.ToString(prfilid))
                         Catch ex As Exception
+                            ' The stored counts stay as they are: the failure reaches the caller.
+                            Throw
                         End Try
                         SaveGObj.DeleteRoutineCount(Convert.ToInt64(prfilid))
                         SaveGObj.DeleteBusterCount(Convert.ToInt64(prfilid))
@@ -3637,6 +3646,8 @@ Partial Public Class Results
                         ToptenTable = SummeryObj.CountTheSummery(Convert.ToString(prfilid))
                         BusterTable = BusterObj.BusterSummery(Convert.ToString(prfilid))
                     Catch ex As Exception
+                        ' The stored counts stay as they are: the failure reaches the caller.
+                        Throw
                     End Try
                     SaveGObj.DeleteRoutineCount(Convert.ToInt64(prfilid))
                     SaveGObj.DeleteBusterCount(Convert.ToInt64(prfilid))

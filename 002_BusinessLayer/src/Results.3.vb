@@ -168,7 +168,7 @@ Partial Public Class Results
     ''' whenever a deal reaches the shoe's last place, which is not dealt (no true count can be
     ''' taken with no cards left); the deal then goes on from the top of the new shoe.
     ''' </summary>
-    Private Sub ShuffleAgain(ByVal ShuffleCards() As Integer, ByVal DisplayRound As Char, ByVal RoundNo As Long, ByVal CardDivide As Integer, ByRef ShuffleSeed As Long, ByVal Forcecode() As Char, ByVal ShowCard As Char, ByRef ShuffleCardsText As String, ByRef RunningCount As Decimal, ByVal cntmethodNameV() As String, ByRef ShowShuffleFlag As Char, ByRef CardPos As Integer)
+    Private Sub ShuffleAgain(ByVal ShuffleCards() As Integer, ByVal DisplayRound As Char, ByVal RoundNo As Long, ByVal CardDivide As Integer, ByRef ShuffleSeed As Long, ByVal Forcecode() As Char, ByVal ShowCard As Char, ByRef ShuffleCardsText As String, ByRef RunningCount As Decimal, ByVal cntmethodNameV() As String, ByRef ShowShuffleFlag As Char, ByRef CardPos As Integer, ByVal TcCntA23() As Long)
         Dim Idx, J, TempInt, ForcedCard, SwapCard As Integer
         Dim ForceCardStr As String
         ' The next seed comes from the shoe just used and is kept small. Seed 28
@@ -177,10 +177,11 @@ Partial Public Class Results
         ShuffleSeed = ShuffleSeed + ShuffleCards(3)
         If ShuffleSeed > 30 Then ShuffleSeed = ShuffleCards(7)
         SHUFFLE(ShuffleCards, DisplayRound, RoundNo, CardDivide, ShuffleSeed)
-        ' After a shuffle the forced cards are placed again, and the running count
-        ' returns to the method's starting value. The shuffle row is then shown
-        ' again with the next displayed round.
+        ' After a shuffle the forced cards are placed again, the running count
+        ' returns to the method's starting value and no card counts as dealt for A23.
+        ' The shuffle row is then shown again with the next displayed round.
         CardPos = 1
+        Array.Clear(TcCntA23, 0, TcCntA23.Length)
         ' Forced cards. For each of positions 1..20 whose code is not "0", the shoe is
         ' scanned from the end and a card of that value is swapped into the position.
         ' "J" forces a ten-value card and "A" an ace. Any other character must be a

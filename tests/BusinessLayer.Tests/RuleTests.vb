@@ -64,6 +64,22 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub TheHandsOfASplitExtendOneStreak()
+        ' Eights split against the dealer's 19 both lose; against a 6 that busts both win.
+        Assert.Contains("<td>L2</td>", Round("8J89JJ").Html)
+        Assert.Contains("<td>W2</td>", Round("868JJJJ").Html)
+    End Sub
+
+    <Fact>
+    Public Sub TheA23CountTakesTheCardsDealtSinceTheShuffle()
+        ' Round 1 deals an ace and three other cards of 6 decks; round 2 then expects
+        ' 4 * 6 * 4 / 312 aces, has seen 1, and has 6 * 308 / 312 decks left.
+        Dim html = Round("A9J8", "PRounds", 2L, "PCodeCnt", "T"c, "PAOr23", "A").Html
+        Assert.Contains("<b>A23:</b>-0.12&nbsp;", html)
+        Assert.Contains("<b>Deck remaining:<b>5.92<", html)
+    End Sub
+
+    <Fact>
     Public Sub SurrenderLosesHalf()
         ' Hard 16 against a ten; the next card would bust it.
         Assert.Equal(-5D, Round("JJ67J", "PSrndOptions", "T"c).Result)
