@@ -6,7 +6,7 @@ namespace BusinessLayer
     public partial class StrategyLogic : IStrategyLogic
     {
         /// <summary>
-        /// Loads the option list for even money on an ace. Like the other loaders in this class, it
+        /// Loads the option list for even money on an ace. Like the other option lists here, it
         /// returns a table that is new on each call and has no rows if the query fails. The
         /// exception is swallowed by the empty catch.
         /// </summary>
