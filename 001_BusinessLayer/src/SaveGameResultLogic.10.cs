@@ -408,12 +408,13 @@ namespace BusinessLayer
 
     }
         /// <summary>
-        /// Copies rows of a bust-count table under a settings id. The table must have every column
-        /// named below. There is no transaction: a failure leaves the rows before it inserted, and
-        /// its error reaches the caller.
+        /// Copies rows of a bust-count table under a settings id in one transaction. The table must
+        /// have every column named below. A failure rolls back the rows before it, and its error
+        /// reaches the caller.
         /// </summary>
         public void InsertAlternateBusterCount(DataTable dt, long Settings_ID)
          {
+                SqlTransaction tran = null;
                 try
                 {
                    // Closes a connection left open by an earlier read so Open does not throw.
@@ -422,9 +423,11 @@ namespace BusinessLayer
                                 con.Close();
                             }
                     con.Open();
+                    tran = con.BeginTransaction();
                 for (int x = 0; x < dt.Rows.Count; x++)
                     {
                         SqlCommand cmd = new SqlCommand();
+                        cmd.Transaction = tran;
                         cmd.CommandText = "SP_Blackjack_Simulator_InsertAlternateBusterCount";
                         cmd.Parameters.AddWithValue("@Settings_ID", Settings_ID);
                         cmd.Parameters.AddWithValue("@Save_Id", dt.Rows[x]["Save_Id"]);
@@ -444,9 +447,11 @@ namespace BusinessLayer
                         cmd.ExecuteNonQuery();
                         cmd.Dispose();
                     }
+                    tran.Commit();
                 }
                 catch
                 {
+                    if (tran != null) tran.Rollback();
                     throw;
                 }
                 finally

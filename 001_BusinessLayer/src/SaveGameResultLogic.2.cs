@@ -102,10 +102,12 @@ namespace BusinessLayer
         }
 
         /// <summary>
-        /// This inserts one count-range row per DataTable row for a single settings id.
+        /// This inserts one count-range row per DataTable row for a single settings id, in one
+        /// transaction: a failed row rolls back the rows before it.
         /// </summary>
         public void InsertAlternateRoutineCount(DataTable dt, long Settings_ID)
         {
+            SqlTransaction tran = null;
             try
             {
                 // If an earlier call left the shared connection open, it is closed first, because
@@ -117,9 +119,11 @@ namespace BusinessLayer
                 // The connection is opened once and every row reuses it, with one stored-procedure
                 // call per row. An empty table inserts nothing.
                 con.Open();
+                tran = con.BeginTransaction();
                 for (int i = 0; i < dt.Rows.Count; i++)
                 {
                    SqlCommand cmd = new SqlCommand();
+                    cmd.Transaction = tran;
                     cmd.CommandText = "SP_Blackjack_Simulator_InsertRoutineCount";
                     // Every row is stored under the one Settings_ID passed in, whatever the table
                     // itself holds.
@@ -144,9 +148,11 @@ namespace BusinessLayer
                     // open until the finally block.
                     cmd.Dispose();
                 }
+                tran.Commit();
             }
             catch (Exception ex)
             {
+                if (tran != null) tran.Rollback();
                 throw;
             }
             finally

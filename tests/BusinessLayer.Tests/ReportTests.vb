@@ -172,4 +172,21 @@ Public Class ReportTests
         Assert.Equal(2, ReportTests.Saves(other).Length)
     End Sub
 
+    <Fact>
+    Public Sub ACountCopyThatFailsPartwayStoresNoRow()
+        ' A saved run's stored bust counts and its count summary, each with its second row deleted,
+        ' so that the copy fails after its first row was sent.
+        Dim saved = Game.SavedRun("copied")
+        Dim settingsId = Game.NewSettings("copy")
+        Dim busts = New SaveGameResultLogic().GetBusterCount(saved)
+        busts.Rows(1).Delete()
+        Assert.Throws(Of DeletedRowInaccessibleException)(Sub() Call New SaveGameResultLogic().InsertAlternateBusterCount(busts, settingsId))
+        Assert.Empty(New SaveGameResultLogic().GetBusterCount(settingsId).Rows)
+
+        Dim counts = New SummeryCls().CountTheSummery(saved.ToString())
+        counts.Rows(1).Delete()
+        Assert.Throws(Of DeletedRowInaccessibleException)(Sub() Call New SaveGameResultLogic().InsertAlternateRoutineCount(counts, settingsId))
+        Assert.Empty(New SaveGameResultLogic().GetRoutineCount(settingsId).Rows)
+    End Sub
+
 End Class
