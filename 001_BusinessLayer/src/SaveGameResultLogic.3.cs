@@ -168,8 +168,8 @@ namespace BusinessLayer
 
 
 
-                // This runs only when no band matched in the loop above. It needs dt_Winlose to
-                // have at least 22 rows, or the index throws and the error reaches the caller.
+                // This runs only when no band matched in the loop above. With fewer than 22
+                // rows in dt_Winlose, the index throws and this step counts nothing.
                 if (RangeWordLose == 0)
                 {
                     // Unlike the loop, this test has the bounds the other way round: the value
@@ -208,6 +208,7 @@ namespace BusinessLayer
 
                 //////End
             }
+            catch (IndexOutOfRangeException) { }
             catch (System.Exception exr)
             {
                 throw;
@@ -360,8 +361,8 @@ namespace BusinessLayer
                         LowestRangeSign = "";
                     }
                 }
-                // This needs at least 22 lowest bands. With fewer, indexing throws and the error
-                // reaches the caller.
+                // This needs at least 22 lowest bands. With fewer, indexing throws and this step
+                // counts nothing.
                 if (RangeWordLowest == 0)
                 {
                     // Here the value must be at or below Start_Range and at or above End_Range,
@@ -392,6 +393,7 @@ namespace BusinessLayer
                 ////End
                 
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -572,6 +574,7 @@ namespace BusinessLayer
 
                 //////End
             }
+            catch (IndexOutOfRangeException) { }
             catch (System.Exception exr)
             {
                 throw;
@@ -729,6 +732,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -906,6 +910,7 @@ namespace BusinessLayer
 
                 //////End
             }
+            catch (IndexOutOfRangeException) { }
             catch (System.Exception exr)
             {
                 throw;
@@ -1040,7 +1045,7 @@ namespace BusinessLayer
                         LowestRangeSign = "";
                     }
                 }
-                // With fewer than 22 lowest bands, this throws and the error reaches the caller.
+                // With fewer than 22 lowest bands, this throws and the step counts nothing.
                 if (RangeWordLowest == 0)
                 {
                     if (Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)) <= Convert.ToDouble(dt_Lowest.Rows[21]["Start_Range"].ToString()) && Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)) >= Convert.ToDouble(dt_Lowest.Rows[21]["End_Range"].ToString()))
@@ -1066,6 +1071,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;

@@ -59,8 +59,8 @@ namespace BusinessLayer
             #region WinLoss Range
 
             // Each of the three sections has its own try block. A failure in one section, such as
-            // a parse error or too few range rows, ends the method, and its catch hands the error
-            // on to the caller.
+            // a parse error, ends the method, and its catch hands the error on to the caller. Too
+            // few range rows end only that section.
             try
             {
                 if (con.State == ConnectionState.Open)
@@ -149,7 +149,7 @@ namespace BusinessLayer
                 {
 
                     // This line needs at least 22 rows for the simulator. With fewer rows, the
-                    // index throws and the error reaches the caller.
+                    // index throws and this section counts nothing.
                     if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
                     {
                         a = 0;
@@ -175,6 +175,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception e)
             {
                 throw;
@@ -330,7 +331,7 @@ namespace BusinessLayer
                 if (a3 == 0)
                 {
                     // This check needs at least 22 rows in the "_4" lowest table. With fewer rows,
-                    // the index throws and the error reaches the caller.
+                    // the index throws and this section counts nothing.
                     if (utrim <= Convert.ToDouble(dLow.Rows[21]["Start_Range"].ToString()) && utrim >= Convert.ToDouble(dLow.Rows[21]["End_Range"].ToString()))
                     {
                         a = 0;
@@ -354,6 +355,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -484,8 +486,8 @@ namespace BusinessLayer
                 if (a1 == 0)
                 {
 
-                    // Index 21 must exist in the "_5" win/loss rows. Otherwise the error reaches the
-                    // caller.
+                    // Index 21 must exist in the "_5" win/loss rows. Otherwise this section counts
+                    // nothing.
                     if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
                     {
                         a = 0;
@@ -507,6 +509,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception e)
             {
                 throw;
@@ -668,6 +671,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -797,8 +801,8 @@ namespace BusinessLayer
                 if (a1 == 0)
                 {
 
-                    // Index 21 must exist in the "_6" win/loss rows. With a shorter table the error
-                    // reaches the caller.
+                    // Index 21 must exist in the "_6" win/loss rows. With a shorter table this section
+                    // counts nothing.
                     if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
                     {
                         a = 0;
@@ -820,6 +824,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception e)
             {
                 throw;
@@ -980,6 +985,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;

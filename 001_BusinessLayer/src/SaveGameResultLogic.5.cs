@@ -144,7 +144,7 @@ namespace BusinessLayer
                     // bracket stored with Start_Range above End_Range, which the ordinary test
                     // above can never match. The query has no ORDER BY, so which row comes 22nd
                     // depends on the order SQL Server returns. With fewer than 22 rows this
-                    // throws and the error reaches the caller.
+                    // throws and the section counts nothing.
                     if (WinLossColumn <= Convert.ToDouble(dtWinloseRange.Rows[21]["Start_Range"].ToString()) && WinLossColumn >= Convert.ToDouble(dtWinloseRange.Rows[21]["End_Range"].ToString()))
                     {
                         startrange = 0; endrange = 0;
@@ -173,6 +173,7 @@ namespace BusinessLayer
                 }
                 #endregion
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -327,7 +328,7 @@ namespace BusinessLayer
                 {
                     // As in the win/loss section, the 22nd row is tested with reversed bounds: the
                     // value must be at most Start_Range and at least End_Range. With fewer than 22
-                    // rows this throws and the error reaches the caller.
+                    // rows this throws and the section counts nothing.
                     if (Lowest_Range <= Convert.ToDouble(dtLowest_Range.Rows[21]["Start_Range"].ToString()) && Lowest_Range >= Convert.ToDouble(dtLowest_Range.Rows[21]["End_Range"].ToString()))
                     {
                         startrange = 0; endrange = 0;
@@ -351,6 +352,7 @@ namespace BusinessLayer
                 }
                 #endregion
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -465,7 +467,7 @@ namespace BusinessLayer
                 {
                     // The row-21 reversed-bounds fallback needs at least 22 rows in
                     // Blackjack_Simulator_WinLose_Range_8 for this simulator. Otherwise this
-                    // throws and the error reaches the caller.
+                    // throws and the section counts nothing.
                     if (WinLossColumn <= Convert.ToDouble(dtWinloseRange.Rows[21]["Start_Range"].ToString()) && WinLossColumn >= Convert.ToDouble(dtWinloseRange.Rows[21]["End_Range"].ToString()))
                     {
                         startrange = 0; endrange = 0;
@@ -487,6 +489,7 @@ namespace BusinessLayer
                 }
                 #endregion
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -636,6 +639,7 @@ namespace BusinessLayer
                 }
                 #endregion
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -747,7 +751,7 @@ namespace BusinessLayer
                 {
                     // The row-21 reversed-bounds fallback needs at least 22 rows in
                     // Blackjack_Simulator_WinLose_Range_9 for this simulator. Otherwise this
-                    // throws and the error reaches the caller.
+                    // throws and the section counts nothing.
                     if (WinLossColumn <= Convert.ToDouble(dtWinloseRange.Rows[21]["Start_Range"].ToString()) && WinLossColumn >= Convert.ToDouble(dtWinloseRange.Rows[21]["End_Range"].ToString()))
                     {
                         startrange = 0; endrange = 0;
@@ -769,6 +773,7 @@ namespace BusinessLayer
                 }
                 #endregion
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -918,6 +923,7 @@ namespace BusinessLayer
                 }
                 #endregion
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;

@@ -146,8 +146,8 @@ namespace BusinessLayer
                 // returns, since the query has no ORDER BY.
                 if (flag == 0)
                 {
-                    // If fewer than 22 rows are returned, this index throws, and the catch below
-                    // hands the error on to the caller.
+                    // If fewer than 22 rows are returned, this index throws, and the section
+                    // counts nothing.
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
                     {
                         winvalue = 0.0;
@@ -171,6 +171,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch (System.Exception)
             {
                 throw;
@@ -311,7 +312,7 @@ namespace BusinessLayer
                 }
                 // This uses the same reversed-bounds check on row 21 as the win/loss section. For
                 // example, a lowest balance of 5 matches if row 21 has Start 10 and End 0. If
-                // there are fewer than 22 rows, the error reaches the caller.
+                // there are fewer than 22 rows, the section counts nothing.
                 if (flag2 == 0)
                 {
                     if (Lowest_Range <= Convert.ToDouble((dt_Rang2.Rows[21]["Start_Range"]).ToString()) && Lowest_Range >= Convert.ToDouble((dt_Rang2.Rows[21]["End_Range"]).ToString()))
@@ -338,6 +339,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -457,7 +459,7 @@ namespace BusinessLayer
                     }
                 }
                 // The fallback uses the 22nd returned row, with Start_Range as the upper bound. If
-                // there are fewer rows, the error reaches the caller.
+                // there are fewer rows, the section counts nothing.
                 if (flag == 0)
                 {
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
@@ -481,6 +483,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch (System.Exception)
             {
                 throw;
@@ -633,6 +636,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -750,7 +754,7 @@ namespace BusinessLayer
                     }
                 }
                 // The fallback uses the 22nd returned row, with Start_Range as the upper bound.
-                // With fewer rows, the resulting exception reaches the caller.
+                // With fewer rows, the section counts nothing.
                 if (flag == 0)
                 {
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
@@ -774,6 +778,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch (System.Exception)
             {
                 throw;
@@ -926,6 +931,7 @@ namespace BusinessLayer
                     }
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;

@@ -49,8 +49,8 @@ namespace BusinessLayer
 
             #region "Win Lose Range."
 
-            // Any exception in this region reaches the caller through the catch, and the finally
-            // closes the shared connection. A parse error or a missing row means the value is
+            // Any exception but a missing band row reaches the caller through the catch, and the
+            // finally closes the shared connection. A parse error or a missing row means the value is
             // neither counted nor logged to TestRange.
             try
             {
@@ -162,7 +162,7 @@ namespace BusinessLayer
                 // The fallback looks only at the 22nd row, and its test has the bounds reversed:
                 // the value must be at most Start_Range and at least End_Range. For example, a row
                 // with Start_Range -5000 and End_Range -10000 takes the value -7000. With fewer
-                // than 22 rows, the index throws and the error reaches the caller.
+                // than 22 rows, the index throws and the region counts nothing.
                 if (WinLoseflag == 0)
                 {
                     if (l_WinLose_Value <= Convert.ToDouble(dtWinLoseRange.Rows[21]["Start_Range"].ToString()) && l_WinLose_Value >= Convert.ToDouble(dtWinLoseRange.Rows[21]["End_Range"].ToString()))
@@ -194,6 +194,7 @@ namespace BusinessLayer
                     }
                 }
             }//Try Catch Finish.
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -406,6 +407,7 @@ namespace BusinessLayer
 
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -576,6 +578,7 @@ namespace BusinessLayer
                     }
                 }
             }//Try Catch Finish.
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -774,6 +777,7 @@ namespace BusinessLayer
 
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;
@@ -914,8 +918,8 @@ namespace BusinessLayer
                         First_WL = "";
                     }
                 }
-                // The fallback reads row index 21 with reversed bounds. Fewer rows throw, and the
-                // catch hands the error on to the caller.
+                // The fallback reads row index 21 with reversed bounds. With fewer rows the region
+                // counts nothing.
                 if (WinLoseflag == 0)
                 {
                     if (l_WinLose_Value <= Convert.ToDouble(dtWinLoseRange.Rows[21]["Start_Range"].ToString()) && l_WinLose_Value >= Convert.ToDouble(dtWinLoseRange.Rows[21]["End_Range"].ToString()))
@@ -943,6 +947,7 @@ namespace BusinessLayer
                     }
                 }
             }//Try Catch Finish.
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -1139,6 +1144,7 @@ namespace BusinessLayer
 
                 }
             }
+            catch (IndexOutOfRangeException) { }
             catch
             {
                 throw;

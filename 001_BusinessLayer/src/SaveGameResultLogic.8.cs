@@ -78,8 +78,8 @@ namespace BusinessLayer
       
             #region  Winlose Range...
 
-            // Any exception in this block reaches the caller through the catch. The finally still
-            // closes con.
+            // Any exception but a missing band row reaches the caller through the catch. The
+            // finally still closes con.
             try
             {
                 if (con.State == ConnectionState.Open)
@@ -195,7 +195,7 @@ namespace BusinessLayer
 
 
                     // This is a fallback check against the 22nd row, Rows[21], by position. With
-                    // fewer than 22 rows this throws, and the error reaches the caller. The
+                    // fewer than 22 rows this throws, and the section counts nothing. The
                     // comparison is reversed from the loops above. It matches only
                     // when the value is at most Start_Range and at least End_Range. Row order is
                     // whatever the SELECT returns, because it has no ORDER BY.
@@ -232,6 +232,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -416,8 +417,8 @@ namespace BusinessLayer
 
 
                 // This fallback follows the same rule as the win/loss one. It uses the 22nd row by
-                // position, with the reversed comparison, and fewer than 22 rows throws into the
-                // catch, which hands the error on.
+                // position, with the reversed comparison, and with fewer than 22 rows the section
+                // counts nothing.
                 if (Lowest_UpdateFlag == 0)
                 {
 
@@ -452,6 +453,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -526,7 +528,7 @@ namespace BusinessLayer
          
             #region  Winlose Range...
 
-            // Exceptions here reach the caller. The finally closes con.
+            // Exceptions but a missing band row reach the caller. The finally closes con.
             try
             {
                 if (con.State == ConnectionState.Open)
@@ -631,8 +633,8 @@ namespace BusinessLayer
 
 
                     // Rows[21] is picked by position, from a SELECT with no ORDER BY. The
-                    // comparison is reversed (value <= Start_Range and >= End_Range). Fewer than
-                    // 22 rows throws into the catch.
+                    // comparison is reversed (value <= Start_Range and >= End_Range). With fewer than
+                    // 22 rows the section counts nothing.
                     if (winlose <= Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
@@ -662,6 +664,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -866,6 +869,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -940,7 +944,7 @@ namespace BusinessLayer
      
             #region  Winlose Range...
 
-            // Exceptions reach the caller. The finally closes con.
+            // Exceptions but a missing band row reach the caller. The finally closes con.
             try
             {
                 if (con.State == ConnectionState.Open)
@@ -1040,8 +1044,8 @@ namespace BusinessLayer
                 {
 
 
-                    // The fallback uses the 22nd row by position, with the reversed comparison. It
-                    // needs at least 22 rows, or it throws into the catch.
+                    // The fallback uses the 22nd row by position, with the reversed comparison. With
+                    // fewer than 22 rows the section counts nothing.
                     if (winlose <= Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
@@ -1071,6 +1075,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;
@@ -1239,7 +1244,7 @@ namespace BusinessLayer
                 if (Lowest_UpdateFlag == 0)
                 {
 
-                    // Same row-21 rule as above. Fewer than 22 rows throws to the caller.
+                    // Same row-21 rule as above. With fewer than 22 rows the section counts nothing.
                     if (Lowest <= Convert.ToDouble(DTPlayer.Rows[21]["Start_Range"].ToString()) && Lowest >= Convert.ToDouble(DTPlayer.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
@@ -1270,6 +1275,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception ex)
             {
                 throw;

@@ -146,7 +146,7 @@ namespace BusinessLayer
                     // 22nd row returned, and compares with the bounds reversed, so it matches only
                     // when End_Range <= value <= Start_Range. For example, with Start_Range 5000
                     // and End_Range 1000, a value of 3000 matches. If fewer than 22 rows come
-                    // back, the index throws and the error reaches the caller.
+                    // back, the index throws and the section counts nothing.
                     if (win_rangevalue <= Convert.ToDouble(win_drop.Rows[21]["Start_Range"].ToString()) && win_rangevalue >= Convert.ToDouble(win_drop.Rows[21]["End_Range"].ToString()))
                     {
                         start_range = 0;
@@ -172,6 +172,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception Ex)
             {
                 throw;
@@ -337,6 +338,7 @@ namespace BusinessLayer
                 #endregion
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception Ex)
             {
                 throw;
@@ -480,6 +482,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception Ex)
             {
                 throw;
@@ -624,6 +627,7 @@ namespace BusinessLayer
                 #endregion
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception Ex)
             {
                 throw;
@@ -767,6 +771,7 @@ namespace BusinessLayer
                 }
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception Ex)
             {
                 throw;
@@ -911,6 +916,7 @@ namespace BusinessLayer
                 #endregion
 
             }
+            catch (IndexOutOfRangeException) { }
             catch (Exception Ex)
             {
                 throw;

@@ -103,17 +103,13 @@ namespace BusinessClass.Tests
         }
 
         [Fact]
-        public void AResultThatASetWithoutBandsCannotCountReachesTheCaller()
+        public void ASetWithoutBandsLetsTheSaveGoOn()
         {
             long settings = SettingsTests.Save(new StrategyObject { Simulator_Id = StrategyTests.NewStrategy(Db.Unique("nob")), Simulator_UserId = 13 });
             long save = new SaveGameResultLogic().FetchResultOfHead("<table></table>", settings.ToString());
             for (int set = 1; set <= 21; set++)
-            {
-                var insert = typeof(SaveGameResultLogic).GetMethod(set == 1 ? "InsertIntoRange" : "InsertIntoRange_" + set);
-                var error = Assert.Throws<System.Reflection.TargetInvocationException>(() =>
-                    insert.Invoke(new SaveGameResultLogic(), new object[] { Dealer("500", "-2500", "2500"), save, (short)1, "s" }));
-                Assert.IsType<IndexOutOfRangeException>(error.InnerException);
-            }
+                typeof(SaveGameResultLogic).GetMethod(set == 1 ? "InsertIntoRange" : "InsertIntoRange_" + set)
+                    .Invoke(new SaveGameResultLogic(), new object[] { Dealer("500", "-2500", "2500"), save, (short)1, "s" });
         }
 
         [Fact]

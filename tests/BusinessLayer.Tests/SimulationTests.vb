@@ -62,6 +62,18 @@ Public Class SimulationTests
     End Function
 
     <Fact>
+    Public Sub ASavedRunWithRangeFlagsStoresEveryGameWhenItsStrategyHasNoBands()
+        Dim rule = Game.Rules()
+        rule("PSimID") = Game.NewSettings("no bands")
+        rule("PRType") = "Save"
+        rule("PRange1") = 1
+        rule("PRange2") = 1
+        rule("PCntgame") = 3
+        Game.Play(rule)
+        Assert.Equal(3, New SaveGameResultLogic().FetchAllResult_BySettingId(CStr(rule("PSimID"))).Rows.Count)
+    End Sub
+
+    <Fact>
     Public Sub SavedRunStoresWhatItReturned()
         Dim rule = Game.Rules()
         Dim settingsId = Game.NewSettings("saved")
