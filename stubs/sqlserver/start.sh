@@ -1,6 +1,6 @@
 #!/usr/bin/env bash
 # SQL Server's stand-in (not SQL Server): starts a private MariaDB on loopback, loads the schema
-# from 003_DataLayer/db/*.sql into a fresh BlackJack database, then starts the TDS stand-in in
+# from DataLayer/db/*.sql into a fresh BlackJack database, then starts the TDS stand-in in
 # front of it and waits until both answer. stop.sh ends both.
 set -euo pipefail
 export PATH="$PATH:/usr/sbin:/sbin"
@@ -35,7 +35,7 @@ CREATE USER IF NOT EXISTS 'blackjack'@'localhost' IDENTIFIED BY 'blackjack';
 GRANT ALL ON BlackJack.* TO 'blackjack'@'127.0.0.1';
 GRANT ALL ON BlackJack.* TO 'blackjack'@'localhost';
 SQL
-for f in "$root"/003_DataLayer/db/*.sql; do
+for f in "$root"/DataLayer/db/*.sql; do
   "${sql[@]}" BlackJack <"$f"
 done
 
