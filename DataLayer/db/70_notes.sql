@@ -1,4 +1,4 @@
--- Stored procedures of the notes (StrategyLogic.8.cs). A role may post, read or reply under a
+-- Stored procedures of the notes (StrategyLogic.Notes.cs). A role may post, read or reply under a
 -- note type when its priority lies within that type's minimum and maximum (a maximum of 0 sets
 -- no upper bound).
 DELIMITER //
