@@ -2,8 +2,6 @@ Option Strict Off
 Imports System
 Imports System.Data
 Imports System.Data.SqlClient
-Imports DAC = DataLayer.DataAccessComponent
-Imports BC = BusinessClass.BusinessComponents
 
 Partial Public Class Results
 

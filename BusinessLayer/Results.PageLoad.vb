@@ -439,15 +439,15 @@ Partial Public Class Results
             ProgCount = 0
             ProgCount = PTCShuffle
 
-            Dim SSPP As New CommonModel()
+            Dim UserPriority As New CommonModel()
             If (Toptentype = "User") Then
-                SSPP.RolePriority = 1
+                UserPriority.RolePriority = 1
             ElseIf (Toptentype = "Admin") Then
-                SSPP.RolePriority = 5
+                UserPriority.RolePriority = 5
             ElseIf (Toptentype = "SuperAdmin") Then
-                SSPP.RolePriority = 9
+                UserPriority.RolePriority = 9
             ElseIf (Toptentype Is Nothing) Then
-                SSPP.RolePriority = 1
+                UserPriority.RolePriority = 1
             End If
 
             Dim returnresultlist As New System.Collections.ArrayList()
@@ -2511,7 +2511,7 @@ Partial Public Class Results
                                         For HeadNo As Integer = 0 To returnresultlist.Count - 1
                                             HeadHtml = CStr(HeadHtml + returnresultlist(HeadNo))
                                         Next
-                                        ResultHeadId = saveGameResult.FetchResultOfHead_Mod(HeadHtml, prfilid, CLng(RoundsVal.ToString()), PSimName, PSimDesc)
+                                        ResultHeadId = saveGameResult.FetchResultOfHead_Mod(HeadHtml, prfilid, RoundsVal, PSimName, PSimDesc)
                                         HeadHtml = ""
                                     End If
                                 End If
@@ -3543,10 +3543,10 @@ Partial Public Class Results
 
             'Insert data into simulator setting table
             Dim alternateresults As New DataTable
-            Dim oStragegy As New StrategyLogic
+            Dim oStrategy As New StrategyLogic
             Dim oStrategyObject As New DataLayer.StrategyObject
             Dim SaveGresult As New SaveGameResultLogic
-            alternateresults = oStragegy.Strategy_Fetch_FromAlternateTable(Convert.ToInt32(prfilid))
+            alternateresults = oStrategy.Strategy_Fetch_FromAlternateTable(Convert.ToInt32(prfilid))
             ' The first row of the alternate strategy record for this simulation is required.
             ' Blank columns fall back to 60 hands per round and 0 elsewhere.
             oStrategyObject.Simulator_SettingId = Convert.ToInt64(alternateresults.Rows(0)("Settings_ID").ToString())
@@ -3588,11 +3588,7 @@ Partial Public Class Results
             If alternateresults.Rows(0)("TotalRound").ToString() = "" Then
                 oStrategyObject.Simulator_TotalRound = 0
             Else
-                Dim x As Double
-                x = Convert.ToDouble(alternateresults.Rows(0)("TotalRound").ToString())
-                Dim y As Double
-                y = x
-                oStrategyObject.Simulator_TotalRound = y
+                oStrategyObject.Simulator_TotalRound = Convert.ToDouble(alternateresults.Rows(0)("TotalRound").ToString())
             End If
             If alternateresults.Rows(0)("Simulatednewdealerearningperhour").ToString() = "" Then
                 oStrategyObject.Simulator_Simulated_New_Dealer_Earning_Per_Hour = 0
@@ -3620,8 +3616,8 @@ Partial Public Class Results
                         Dim ToptenTable As New DataTable
                         Dim BusterTable As New DataTable
                         Try
-                            ToptenTable = SummeryObj.CountTheSummery(Convert.ToString(prfilid))
-                            BusterTable = BusterObj.BusterSummery(Convert.ToString(prfilid))
+                            ToptenTable = SummeryObj.CountTheSummery(prfilid)
+                            BusterTable = BusterObj.BusterSummery(prfilid)
                         Catch ex As Exception
                             ' The stored counts stay as they are: the failure reaches the caller.
                             Throw
@@ -3629,10 +3625,10 @@ Partial Public Class Results
                         SaveGObj.DeleteRoutineCount(Convert.ToInt64(prfilid))
                         SaveGObj.DeleteBusterCount(Convert.ToInt64(prfilid))
                         If Not (UpdateValues = 3) Then
-                            SaveGObj.InsertAlternateRoutineCount(ToptenTable, CLng(Convert.ToString(prfilid)))
-                            SaveGObj.InsertAlternateBusterCount(BusterTable, CLng(Convert.ToString(prfilid)))
+                            SaveGObj.InsertAlternateRoutineCount(ToptenTable, CLng(prfilid))
+                            SaveGObj.InsertAlternateBusterCount(BusterTable, CLng(prfilid))
                         End If
-                        SaveGObj.UpdateNoofGames(CLng(Convert.ToString(prfilid)))
+                        SaveGObj.UpdateNoofGames(CLng(prfilid))
                     End If
                 End If
             Else
@@ -3643,8 +3639,8 @@ Partial Public Class Results
                     Dim ToptenTable As New DataTable
                     Dim BusterTable As New DataTable
                     Try
-                        ToptenTable = SummeryObj.CountTheSummery(Convert.ToString(prfilid))
-                        BusterTable = BusterObj.BusterSummery(Convert.ToString(prfilid))
+                        ToptenTable = SummeryObj.CountTheSummery(prfilid)
+                        BusterTable = BusterObj.BusterSummery(prfilid)
                     Catch ex As Exception
                         ' The stored counts stay as they are: the failure reaches the caller.
                         Throw
@@ -3652,10 +3648,10 @@ Partial Public Class Results
                     SaveGObj.DeleteRoutineCount(Convert.ToInt64(prfilid))
                     SaveGObj.DeleteBusterCount(Convert.ToInt64(prfilid))
                     If Not (UpdateValues = 3) Then
-                        SaveGObj.InsertAlternateRoutineCount(ToptenTable, CLng(Convert.ToString(prfilid)))
+                        SaveGObj.InsertAlternateRoutineCount(ToptenTable, CLng(prfilid))
                         SaveGObj.InsertAlternateBusterCount(BusterTable, Convert.ToInt64(prfilid))
                     End If
-                    SaveGObj.UpdateNoofGames(CLng(Convert.ToString(prfilid)))
+                    SaveGObj.UpdateNoofGames(CLng(prfilid))
                 End If
             End If
         Next

@@ -3,7 +3,6 @@ Imports DataLayer
 Imports System.Text
 Imports System.Collections
 Imports System.Data
-Imports BusinessClass.NudgeConstants
 
 Partial Public Class Results
 

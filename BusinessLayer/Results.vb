@@ -1,6 +1,6 @@
 #Region "Usings"
 
-Imports BusinessClass
+Imports BusinessLayer
 Imports DataLayer
 
 #End Region
