@@ -23,10 +23,10 @@ namespace BusinessLayer
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             StrategyObject objSR = new StrategyObject();
             DataTable dt_WinLoseRange = new DataTable();
-            DataTable dt_Rang = new DataTable();
-            DataTable dt_Rang1 = new DataTable();
-            DataTable dt_Rang2 = new DataTable();
-            double winvalue, winvalue1;
+            DataTable dt_SimulatorId = new DataTable();
+            DataTable dt_HighestRange = new DataTable();
+            DataTable dt_LowestRange = new DataTable();
+            double startValue, endValue;
             double Highest_Range = 0.0;
             double Lowest_Range = 0.0;
             double Winlosss = 0.0;
@@ -54,8 +54,8 @@ namespace BusinessLayer
             // The adapter was built on cmd, so Fill always runs whatever CommandText and
             // parameters cmd holds at that moment. Because of this, every section must reset both
             // before calling Fill.
-            da.Fill(dt_Rang);
-            SimulatorId = Convert.ToInt64(dt_Rang.Rows[0]["Simulator_Id"].ToString());
+            da.Fill(dt_SimulatorId);
+            SimulatorId = Convert.ToInt64(dt_SimulatorId.Rows[0]["Simulator_Id"].ToString());
 
             //Get the max and min range from the Database for update..
             try
@@ -106,11 +106,11 @@ namespace BusinessLayer
                                     if (Winlosss >= Convert.ToDouble(dr["Start_Range"]) && Winlosss <= Convert.ToDouble(dr["End_Range"]))
                                     {
                                         flag = 1;
-                                        winvalue = 0.0;
-                                        winvalue1 = 0.0;
-                                        winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                        winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                        UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_10", SimulatorId);
+                                        startValue = 0.0;
+                                        endValue = 0.0;
+                                        startValue = Convert.ToDouble(dr["Start_Range"]);
+                                        endValue = Convert.ToDouble(dr["End_Range"]);
+                                        UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_10", SimulatorId);
                                     }
                                 }
                             }
@@ -129,11 +129,11 @@ namespace BusinessLayer
                             if (Winlosss >= Convert.ToDouble(dr["Start_Range"]) && Winlosss <= Convert.ToDouble(dr["End_Range"]))
                             {
                                 flag = 1;
-                                winvalue = 0.0;
-                                winvalue1 = 0.0;
-                                winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_10", SimulatorId);
+                                startValue = 0.0;
+                                endValue = 0.0;
+                                startValue = Convert.ToDouble(dr["Start_Range"]);
+                                endValue = Convert.ToDouble(dr["End_Range"]);
+                                UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_10", SimulatorId);
                             }
                         }
                         negativeString = "";
@@ -150,11 +150,11 @@ namespace BusinessLayer
                     // counts nothing.
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
                     {
-                        winvalue = 0.0;
-                        winvalue1 = 0.0;
-                        winvalue = Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString());
-                        winvalue1 = Convert.ToDouble(dt_WinLoseRange.Rows[21]["End_Range"]);
-                        UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_10", SimulatorId);
+                        startValue = 0.0;
+                        endValue = 0.0;
+                        startValue = Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString());
+                        endValue = Convert.ToDouble(dt_WinLoseRange.Rows[21]["End_Range"]);
+                        UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_10", SimulatorId);
                         flag = 1;
                     }
                     // A value that fits no bucket is written to TestRange, tagged 'Winlose_Range',
@@ -201,14 +201,14 @@ namespace BusinessLayer
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt_Rang1);
+                da.Fill(dt_HighestRange);
                 str_Highest = Convert.ToString((itemList[9]).ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // Only a non-negative highest balance is matched against buckets. A negative one
                 // skips the loop, leaves flag1 at 0, and is always logged to TestRange.
                 if (str_Highest != "-")
                 {
-                    foreach (DataRow dr in dt_Rang1.Rows)
+                    foreach (DataRow dr in dt_HighestRange.Rows)
                     {
                         str_Highest1 = Convert.ToString(dr["Start_Range"]).Substring(0, 1);
 
@@ -221,11 +221,11 @@ namespace BusinessLayer
                                 if (Highest_Range >= Convert.ToDouble(dr["Start_Range"]) && Highest_Range <= Convert.ToDouble(dr["End_Range"]))
                                 {
                                     flag1 = 1;
-                                    winvalue = 0.0;
-                                    winvalue1 = 0.0;
-                                    winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                    winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                    UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Highest_Range_10", SimulatorId);
+                                    startValue = 0.0;
+                                    endValue = 0.0;
+                                    startValue = Convert.ToDouble(dr["Start_Range"]);
+                                    endValue = Convert.ToDouble(dr["End_Range"]);
+                                    UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Highest_Range_10", SimulatorId);
                                 }
                             }
                         }
@@ -277,7 +277,7 @@ namespace BusinessLayer
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt_Rang2);
+                da.Fill(dt_LowestRange);
 
                 str_Lowest = Convert.ToString((itemList[8]).ToString().Replace(",", string.Empty)).Substring(0, 1);
 
@@ -285,7 +285,7 @@ namespace BusinessLayer
                 // balance of 0 or above skips the loop and goes straight to the row 21 check.
                 if (str_Lowest == "-")
                 {
-                    foreach (DataRow dr in dt_Rang2.Rows)
+                    foreach (DataRow dr in dt_LowestRange.Rows)
                     {
                         str_Lowest1 = Convert.ToString(dr["Start_Range"]).Substring(0, 1);
 
@@ -296,11 +296,11 @@ namespace BusinessLayer
                             if (Lowest_Range >= Convert.ToDouble(dr["Start_Range"].ToString()) && Lowest_Range <= Convert.ToDouble(dr["End_Range"].ToString()))
                             {
                                 flag2 = 1;
-                                winvalue = 0.0;
-                                winvalue1 = 0.0;
-                                winvalue = Convert.ToDouble(dr["Start_Range"].ToString());
-                                winvalue1 = Convert.ToDouble(dr["End_Range"].ToString());
-                                UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Lowest_Range_10", SimulatorId);
+                                startValue = 0.0;
+                                endValue = 0.0;
+                                startValue = Convert.ToDouble(dr["Start_Range"].ToString());
+                                endValue = Convert.ToDouble(dr["End_Range"].ToString());
+                                UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Lowest_Range_10", SimulatorId);
                             }
                         }
 
@@ -315,13 +315,13 @@ namespace BusinessLayer
                 // there are fewer than 22 rows, the section counts nothing.
                 if (flag2 == 0)
                 {
-                    if (Lowest_Range <= Convert.ToDouble((dt_Rang2.Rows[21]["Start_Range"]).ToString()) && Lowest_Range >= Convert.ToDouble((dt_Rang2.Rows[21]["End_Range"]).ToString()))
+                    if (Lowest_Range <= Convert.ToDouble((dt_LowestRange.Rows[21]["Start_Range"]).ToString()) && Lowest_Range >= Convert.ToDouble((dt_LowestRange.Rows[21]["End_Range"]).ToString()))
                     {
-                        winvalue = 0.0;
-                        winvalue1 = 0.0;
-                        winvalue = Convert.ToDouble((dt_Rang2.Rows[21]["Start_Range"]).ToString());
-                        winvalue1 = Convert.ToDouble((dt_Rang2.Rows[21]["End_Range"]).ToString());
-                        UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Lowest_Range_10", SimulatorId);
+                        startValue = 0.0;
+                        endValue = 0.0;
+                        startValue = Convert.ToDouble((dt_LowestRange.Rows[21]["Start_Range"]).ToString());
+                        endValue = Convert.ToDouble((dt_LowestRange.Rows[21]["End_Range"]).ToString());
+                        UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Lowest_Range_10", SimulatorId);
                         flag2 = 1;
                     }
 
@@ -361,10 +361,10 @@ namespace BusinessLayer
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             StrategyObject objSR = new StrategyObject();
             DataTable dt_WinLoseRange = new DataTable();
-            DataTable dt_Rang = new DataTable();
-            DataTable dt_Rang1 = new DataTable();
-            DataTable dt_Rang2 = new DataTable();
-            double winvalue, winvalue1;
+            DataTable dt_SimulatorId = new DataTable();
+            DataTable dt_HighestRange = new DataTable();
+            DataTable dt_LowestRange = new DataTable();
+            double startValue, endValue;
             double Highest_Range = 0.0;
             double Lowest_Range = 0.0;
             double Winlosss = 0.0;
@@ -386,10 +386,10 @@ namespace BusinessLayer
             cmd.Connection = con;
             con.Close();
             con.Open();
-            da.Fill(dt_Rang);
+            da.Fill(dt_SimulatorId);
             // A Save_ID with no row throws here, outside any try block, so no range table is
             // touched.
-            SimulatorId = Convert.ToInt64(dt_Rang.Rows[0]["Simulator_Id"].ToString());
+            SimulatorId = Convert.ToInt64(dt_SimulatorId.Rows[0]["Simulator_Id"].ToString());
 
             //Get the max and min range from the Database for update..
             try
@@ -427,11 +427,11 @@ namespace BusinessLayer
                                 if (Winlosss >= Convert.ToDouble(dr["Start_Range"]) && Winlosss <= Convert.ToDouble(dr["End_Range"]))
                                 {
                                     flag = 1;
-                                    winvalue = 0.0;
-                                    winvalue1 = 0.0;
-                                    winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                    winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                    UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_11", SimulatorId);
+                                    startValue = 0.0;
+                                    endValue = 0.0;
+                                    startValue = Convert.ToDouble(dr["Start_Range"]);
+                                    endValue = Convert.ToDouble(dr["End_Range"]);
+                                    UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_11", SimulatorId);
                                 }
                             }
                         }
@@ -448,11 +448,11 @@ namespace BusinessLayer
                             if (Winlosss >= Convert.ToDouble(dr["Start_Range"]) && Winlosss <= Convert.ToDouble(dr["End_Range"]))
                             {
                                 flag = 1;
-                                winvalue = 0.0;
-                                winvalue1 = 0.0;
-                                winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_11", SimulatorId);
+                                startValue = 0.0;
+                                endValue = 0.0;
+                                startValue = Convert.ToDouble(dr["Start_Range"]);
+                                endValue = Convert.ToDouble(dr["End_Range"]);
+                                UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_11", SimulatorId);
                             }
                         }
                         negativeString = "";
@@ -464,11 +464,11 @@ namespace BusinessLayer
                 {
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
                     {
-                        winvalue = 0.0;
-                        winvalue1 = 0.0;
-                        winvalue = Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString());
-                        winvalue1 = Convert.ToDouble(dt_WinLoseRange.Rows[21]["End_Range"]);
-                        UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_11", SimulatorId);
+                        startValue = 0.0;
+                        endValue = 0.0;
+                        startValue = Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString());
+                        endValue = Convert.ToDouble(dt_WinLoseRange.Rows[21]["End_Range"]);
+                        UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_11", SimulatorId);
                         flag = 1;
                     }
                     if (flag == 0)
@@ -511,14 +511,14 @@ namespace BusinessLayer
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt_Rang1);
+                da.Fill(dt_HighestRange);
                 str_Highest = Convert.ToString((itemList[9]).ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // Negative or zero highest balances are never counted and are always written to
                 // TestRange.
                 if (str_Highest != "-")
                 {
-                    foreach (DataRow dr in dt_Rang1.Rows)
+                    foreach (DataRow dr in dt_HighestRange.Rows)
                     {
                         str_Highest1 = Convert.ToString(dr["Start_Range"]).Substring(0, 1);
 
@@ -529,11 +529,11 @@ namespace BusinessLayer
                                 if (Highest_Range >= Convert.ToDouble(dr["Start_Range"]) && Highest_Range <= Convert.ToDouble(dr["End_Range"]))
                                 {
                                     flag1 = 1;
-                                    winvalue = 0.0;
-                                    winvalue1 = 0.0;
-                                    winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                    winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                    UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Highest_Range_11", SimulatorId);
+                                    startValue = 0.0;
+                                    endValue = 0.0;
+                                    startValue = Convert.ToDouble(dr["Start_Range"]);
+                                    endValue = Convert.ToDouble(dr["End_Range"]);
+                                    UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Highest_Range_11", SimulatorId);
 
                                 }
                             }
@@ -582,14 +582,14 @@ namespace BusinessLayer
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt_Rang2);
+                da.Fill(dt_LowestRange);
 
                 str_Lowest = Convert.ToString((itemList[8]).ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // Lowest balances of 0 or above are only considered through the row 21 fallback.
                 if (str_Lowest == "-")
                 {
-                    foreach (DataRow dr in dt_Rang2.Rows)
+                    foreach (DataRow dr in dt_LowestRange.Rows)
                     {
                         str_Lowest1 = Convert.ToString(dr["Start_Range"]).Substring(0, 1);
 
@@ -598,11 +598,11 @@ namespace BusinessLayer
                             if (Lowest_Range >= Convert.ToDouble(dr["Start_Range"].ToString()) && Lowest_Range <= Convert.ToDouble(dr["End_Range"].ToString()))
                             {
                                 flag2 = 1;
-                                winvalue = 0.0;
-                                winvalue1 = 0.0;
-                                winvalue = Convert.ToDouble(dr["Start_Range"].ToString());
-                                winvalue1 = Convert.ToDouble(dr["End_Range"].ToString());
-                                UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Lowest_Range_11", SimulatorId);
+                                startValue = 0.0;
+                                endValue = 0.0;
+                                startValue = Convert.ToDouble(dr["Start_Range"].ToString());
+                                endValue = Convert.ToDouble(dr["End_Range"].ToString());
+                                UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Lowest_Range_11", SimulatorId);
                             }
                         }
 
@@ -614,13 +614,13 @@ namespace BusinessLayer
                 }
                 if (flag2 == 0)
                 {
-                    if (Lowest_Range <= Convert.ToDouble((dt_Rang2.Rows[21]["Start_Range"]).ToString()) && Lowest_Range >= Convert.ToDouble((dt_Rang2.Rows[21]["End_Range"]).ToString()))
+                    if (Lowest_Range <= Convert.ToDouble((dt_LowestRange.Rows[21]["Start_Range"]).ToString()) && Lowest_Range >= Convert.ToDouble((dt_LowestRange.Rows[21]["End_Range"]).ToString()))
                     {
-                        winvalue = 0.0;
-                        winvalue1 = 0.0;
-                        winvalue = Convert.ToDouble((dt_Rang2.Rows[21]["Start_Range"]).ToString());
-                        winvalue1 = Convert.ToDouble((dt_Rang2.Rows[21]["End_Range"]).ToString());
-                        UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Lowest_Range_11", SimulatorId);
+                        startValue = 0.0;
+                        endValue = 0.0;
+                        startValue = Convert.ToDouble((dt_LowestRange.Rows[21]["Start_Range"]).ToString());
+                        endValue = Convert.ToDouble((dt_LowestRange.Rows[21]["End_Range"]).ToString());
+                        UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Lowest_Range_11", SimulatorId);
                         flag2 = 1;
                     }
 
@@ -657,10 +657,10 @@ namespace BusinessLayer
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             StrategyObject objSR = new StrategyObject();
             DataTable dt_WinLoseRange = new DataTable();
-            DataTable dt_Rang = new DataTable();
-            DataTable dt_Rang1 = new DataTable();
-            DataTable dt_Rang2 = new DataTable();
-            double winvalue, winvalue1;
+            DataTable dt_SimulatorId = new DataTable();
+            DataTable dt_HighestRange = new DataTable();
+            DataTable dt_LowestRange = new DataTable();
+            double startValue, endValue;
             double Highest_Range = 0.0;
             double Lowest_Range = 0.0;
             double Winlosss = 0.0;
@@ -682,10 +682,10 @@ namespace BusinessLayer
             cmd.Connection = con;
             con.Close();
             con.Open();
-            da.Fill(dt_Rang);
+            da.Fill(dt_SimulatorId);
             // This lookup sits outside any try block. A missing Save_ID row throws to the caller
             // before any bucket changes.
-            SimulatorId = Convert.ToInt64(dt_Rang.Rows[0]["Simulator_Id"].ToString());
+            SimulatorId = Convert.ToInt64(dt_SimulatorId.Rows[0]["Simulator_Id"].ToString());
 
             //Get the max and min range from the Database for update..
             try
@@ -722,11 +722,11 @@ namespace BusinessLayer
                                 if (Winlosss >= Convert.ToDouble(dr["Start_Range"]) && Winlosss <= Convert.ToDouble(dr["End_Range"]))
                                 {
                                     flag = 1;
-                                    winvalue = 0.0;
-                                    winvalue1 = 0.0;
-                                    winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                    winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                    UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_12", SimulatorId);
+                                    startValue = 0.0;
+                                    endValue = 0.0;
+                                    startValue = Convert.ToDouble(dr["Start_Range"]);
+                                    endValue = Convert.ToDouble(dr["End_Range"]);
+                                    UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_12", SimulatorId);
                                 }
                             }
                         }
@@ -743,11 +743,11 @@ namespace BusinessLayer
                             if (Winlosss >= Convert.ToDouble(dr["Start_Range"]) && Winlosss <= Convert.ToDouble(dr["End_Range"]))
                             {
                                 flag = 1;
-                                winvalue = 0.0;
-                                winvalue1 = 0.0;
-                                winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_12", SimulatorId);
+                                startValue = 0.0;
+                                endValue = 0.0;
+                                startValue = Convert.ToDouble(dr["Start_Range"]);
+                                endValue = Convert.ToDouble(dr["End_Range"]);
+                                UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_12", SimulatorId);
                             }
                         }
                         negativeString = "";
@@ -759,11 +759,11 @@ namespace BusinessLayer
                 {
                     if (Winlosss <= Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString()) && Winlosss >= Convert.ToDouble((dt_WinLoseRange.Rows[21]["End_Range"]).ToString()))
                     {
-                        winvalue = 0.0;
-                        winvalue1 = 0.0;
-                        winvalue = Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString());
-                        winvalue1 = Convert.ToDouble(dt_WinLoseRange.Rows[21]["End_Range"]);
-                        UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_WinLose_Range_12", SimulatorId);
+                        startValue = 0.0;
+                        endValue = 0.0;
+                        startValue = Convert.ToDouble((dt_WinLoseRange.Rows[21]["Start_Range"]).ToString());
+                        endValue = Convert.ToDouble(dt_WinLoseRange.Rows[21]["End_Range"]);
+                        UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_WinLose_Range_12", SimulatorId);
                         flag = 1;
                     }
                     if (flag == 0)
@@ -806,14 +806,14 @@ namespace BusinessLayer
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt_Rang1);
+                da.Fill(dt_HighestRange);
                 str_Highest = Convert.ToString((itemList[9]).ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // A highest balance that is negative or exactly 0 bypasses the buckets and is
                 // logged.
                 if (str_Highest != "-")
                 {
-                    foreach (DataRow dr in dt_Rang1.Rows)
+                    foreach (DataRow dr in dt_HighestRange.Rows)
                     {
                         str_Highest1 = Convert.ToString(dr["Start_Range"]).Substring(0, 1);
 
@@ -824,11 +824,11 @@ namespace BusinessLayer
                                 if (Highest_Range >= Convert.ToDouble(dr["Start_Range"]) && Highest_Range <= Convert.ToDouble(dr["End_Range"]))
                                 {
                                     flag1 = 1;
-                                    winvalue = 0.0;
-                                    winvalue1 = 0.0;
-                                    winvalue = Convert.ToDouble(dr["Start_Range"]);
-                                    winvalue1 = Convert.ToDouble(dr["End_Range"]);
-                                    UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Highest_Range_12", SimulatorId);
+                                    startValue = 0.0;
+                                    endValue = 0.0;
+                                    startValue = Convert.ToDouble(dr["Start_Range"]);
+                                    endValue = Convert.ToDouble(dr["End_Range"]);
+                                    UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Highest_Range_12", SimulatorId);
 
                                 }
                             }
@@ -877,14 +877,14 @@ namespace BusinessLayer
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt_Rang2);
+                da.Fill(dt_LowestRange);
 
                 str_Lowest = Convert.ToString((itemList[8]).ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // A lowest balance of 0 or above skips straight to the row 21 check.
                 if (str_Lowest == "-")
                 {
-                    foreach (DataRow dr in dt_Rang2.Rows)
+                    foreach (DataRow dr in dt_LowestRange.Rows)
                     {
                         str_Lowest1 = Convert.ToString(dr["Start_Range"]).Substring(0, 1);
 
@@ -893,11 +893,11 @@ namespace BusinessLayer
                             if (Lowest_Range >= Convert.ToDouble(dr["Start_Range"].ToString()) && Lowest_Range <= Convert.ToDouble(dr["End_Range"].ToString()))
                             {
                                 flag2 = 1;
-                                winvalue = 0.0;
-                                winvalue1 = 0.0;
-                                winvalue = Convert.ToDouble(dr["Start_Range"].ToString());
-                                winvalue1 = Convert.ToDouble(dr["End_Range"].ToString());
-                                UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Lowest_Range_12", SimulatorId);
+                                startValue = 0.0;
+                                endValue = 0.0;
+                                startValue = Convert.ToDouble(dr["Start_Range"].ToString());
+                                endValue = Convert.ToDouble(dr["End_Range"].ToString());
+                                UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Lowest_Range_12", SimulatorId);
                             }
                         }
 
@@ -909,13 +909,13 @@ namespace BusinessLayer
                 }
                 if (flag2 == 0)
                 {
-                    if (Lowest_Range <= Convert.ToDouble((dt_Rang2.Rows[21]["Start_Range"]).ToString()) && Lowest_Range >= Convert.ToDouble((dt_Rang2.Rows[21]["End_Range"]).ToString()))
+                    if (Lowest_Range <= Convert.ToDouble((dt_LowestRange.Rows[21]["Start_Range"]).ToString()) && Lowest_Range >= Convert.ToDouble((dt_LowestRange.Rows[21]["End_Range"]).ToString()))
                     {
-                        winvalue = 0.0;
-                        winvalue1 = 0.0;
-                        winvalue = Convert.ToDouble((dt_Rang2.Rows[21]["Start_Range"]).ToString());
-                        winvalue1 = Convert.ToDouble((dt_Rang2.Rows[21]["End_Range"]).ToString());
-                        UpdateWinloseRange(winvalue, winvalue1, "Blackjack_Simulator_Lowest_Range_12", SimulatorId);
+                        startValue = 0.0;
+                        endValue = 0.0;
+                        startValue = Convert.ToDouble((dt_LowestRange.Rows[21]["Start_Range"]).ToString());
+                        endValue = Convert.ToDouble((dt_LowestRange.Rows[21]["End_Range"]).ToString());
+                        UpdateWinloseRange(startValue, endValue, "Blackjack_Simulator_Lowest_Range_12", SimulatorId);
                         flag2 = 1;
                     }
 

@@ -18,14 +18,14 @@ namespace BusinessLayer
         /// </summary>
         public void InsertIntoRange_16(ArrayList itemList, long SetID, Int16 cntGame, string SessionId)
         {
-            int temp = 0;
-            SqlCommand downloadlist = new SqlCommand();
-            SqlDataAdapter da1 = new SqlDataAdapter(downloadlist);
+            int Winlose_UpdateFlag = 0;
+            SqlCommand rangeCommand = new SqlCommand();
+            SqlDataAdapter da1 = new SqlDataAdapter(rangeCommand);
             StrategyObject stratobj = new StrategyObject();
-            DataTable DTDealerCards = new DataTable();
+            DataTable DTWinLose = new DataTable();
             DataTable DTSimulatorID = new DataTable();
-            DataTable DTPlayertotal = new DataTable();
-            DataTable DTPlayer = new DataTable();
+            DataTable DTHighest = new DataTable();
+            DataTable DTLowest = new DataTable();
             double StartRange, EndRange;
 
 
@@ -57,14 +57,14 @@ namespace BusinessLayer
 
             // One settings row is expected per Save_ID. Its Simulator_Id selects which range rows
             // in the three tables below belong to this simulator.
-            downloadlist.CommandText = " select  US.Simulator_Id from " +
+            rangeCommand.CommandText = " select  US.Simulator_Id from " +
                                              "Blackjack_Simulator_SaveResult SR inner join " +
                                              "Blackjack_Simulator_UserSettings US " +
                                              "on US.Settings_ID = SR.Settings_ID " +
                                              "where SR.Save_ID = @SetID";
-            downloadlist.Parameters.Clear();
-            downloadlist.Parameters.AddWithValue("@SetID", SetID);
-            downloadlist.Connection = con;
+            rangeCommand.Parameters.Clear();
+            rangeCommand.Parameters.AddWithValue("@SetID", SetID);
+            rangeCommand.Connection = con;
             // The close and reopen leave con open for the Fill. The adapter uses the connection as
             // it finds it.
             con.Close();
@@ -87,15 +87,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                 + " FROM Blackjack_Simulator_WinLose_Range_16 WHERE"
                 + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTDealerCards);
+                da1.Fill(DTWinLose);
 
 
                 //Winlose
@@ -120,7 +120,7 @@ namespace BusinessLayer
                     // No break follows a match, so every row whose closed interval contains the
                     // value is updated. Where stored ranges overlap, one result counts in several
                     // rows.
-                    foreach (DataRow dr1 in DTDealerCards.Rows)
+                    foreach (DataRow dr1 in DTWinLose.Rows)
                     {
 
                         Winlose_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -135,7 +135,7 @@ namespace BusinessLayer
                                 // Start_Range -100 and End_Range -50.
                                 if (winlose >= Convert.ToDouble(dr1["Start_Range"]) && winlose <= Convert.ToDouble(dr1["End_Range"]))
                                 {
-                                    temp = 1;
+                                    Winlose_UpdateFlag = 1;
 
                                     StartRange = 0.000;
                                     EndRange = 0.000;
@@ -160,7 +160,7 @@ namespace BusinessLayer
 
                     // Zero and positive values take this branch. Zero has no exclusion here,
                     // unlike the negative branch, so 0 can match a row that starts at 0.
-                    foreach (DataRow dr1 in DTDealerCards.Rows)
+                    foreach (DataRow dr1 in DTWinLose.Rows)
                     {
 
 
@@ -169,7 +169,7 @@ namespace BusinessLayer
                         {
                             if (winlose >= Convert.ToDouble(dr1["Start_Range"]) && winlose <= Convert.ToDouble(dr1["End_Range"]))
                             {
-                                temp = 1;
+                                Winlose_UpdateFlag = 1;
 
                                 StartRange = 0.000;
                                 EndRange = 0.000;
@@ -189,8 +189,8 @@ namespace BusinessLayer
                     }
                 }
 
-                // temp stays 0 only when no row matched in either loop.
-                if (temp == 0)
+                // Winlose_UpdateFlag stays 0 only when no row matched in either loop.
+                if (Winlose_UpdateFlag == 0)
                 {
 
 
@@ -199,33 +199,33 @@ namespace BusinessLayer
                     // comparison is reversed from the loops above. It matches only
                     // when the value is at most Start_Range and at least End_Range. Row order is
                     // whatever the SELECT returns, because it has no ORDER BY.
-                    if (winlose <= Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"].ToString()))
+                    if (winlose <= Convert.ToDouble(DTWinLose.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTWinLose.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
                         EndRange = 0.000;
 
-                        StartRange = Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString());
-                        EndRange = Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"]);
+                        StartRange = Convert.ToDouble(DTWinLose.Rows[21]["Start_Range"].ToString());
+                        EndRange = Convert.ToDouble(DTWinLose.Rows[21]["End_Range"]);
 
                         UpdateWinloseRange(StartRange, EndRange, "Blackjack_Simulator_WinLose_Range_16", SimulatorID);
 
-                        temp = 1;
+                        Winlose_UpdateFlag = 1;
                     }
 
                     // This is reached only when neither the loops nor the row-21 check matched.
-                    if (temp == 0)
+                    if (Winlose_UpdateFlag == 0)
                     {
                         con.Close();
                         // The label 'Winlose_Range' tells the win/loss misses apart from the
                         // Highest and Lowest misses in the same table.
-                        downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
-                        downloadlist.Parameters.Clear();
+                        rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
+                        rangeCommand.Parameters.Clear();
                         // The value is stored as text using Convert.ToString with the current
                         // culture. The comma-stripped number is written, not the original input.
-                        downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(winlose));
-                        downloadlist.Connection = con;
+                        rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(winlose));
+                        rangeCommand.Connection = con;
                         con.Open();
-                        downloadlist.ExecuteNonQuery();
+                        rangeCommand.ExecuteNonQuery();
                     }
 
 
@@ -248,7 +248,7 @@ namespace BusinessLayer
 
             #region  Highest Range...
 
-            // This block uses DTPlayertotal, its own table. Rows from the win/loss step therefore
+            // This block uses DTHighest, its own table. Rows from the win/loss step therefore
             // cannot mix in.
             try
             {
@@ -261,15 +261,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                     + " FROM Blackjack_Simulator_Highest_Range_16 WHERE"
                     + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTPlayertotal);
+                da1.Fill(DTHighest);
 
                 Highest_Escape = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
@@ -281,7 +281,7 @@ namespace BusinessLayer
                 {
 
 
-                    foreach (DataRow dr1 in DTPlayertotal.Rows)
+                    foreach (DataRow dr1 in DTHighest.Rows)
                     {
 
                         Highest_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -332,12 +332,12 @@ namespace BusinessLayer
                     con.Close();
                     // This label is spelled 'Highest_range', with a lower-case r. Anything that
                     // filters TestRange by Forwhich has to use this exact text.
-                    downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
-                    downloadlist.Parameters.Clear();
-                    downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(Highest));
-                    downloadlist.Connection = con;
+                    rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
+                    rangeCommand.Parameters.Clear();
+                    rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(Highest));
+                    rangeCommand.Connection = con;
                     con.Open();
-                    downloadlist.ExecuteNonQuery();
+                    rangeCommand.ExecuteNonQuery();
                 }
 
 
@@ -357,7 +357,7 @@ namespace BusinessLayer
             #region Lowest Range...
 
             // This block has the same structure as the win/loss block, but reads itemList[8] into
-            // DTPlayer.
+            // DTLowest.
             try
             {
                 Lowest = 0.000;
@@ -367,15 +367,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                 + " FROM Blackjack_Simulator_Lowest_Range_16 WHERE"
                 + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTPlayer);
+                da1.Fill(DTLowest);
 
 
                 Lowest_Escape = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
@@ -386,7 +386,7 @@ namespace BusinessLayer
                 if (Lowest_Escape == "-")
                 {
 
-                    foreach (DataRow dr1 in DTPlayer.Rows)
+                    foreach (DataRow dr1 in DTLowest.Rows)
                     {
 
                         Lowest_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -422,13 +422,13 @@ namespace BusinessLayer
                 if (Lowest_UpdateFlag == 0)
                 {
 
-                    if (Lowest <= Convert.ToDouble(DTPlayer.Rows[21]["Start_Range"].ToString()) && Lowest >= Convert.ToDouble(DTPlayer.Rows[21]["End_Range"].ToString()))
+                    if (Lowest <= Convert.ToDouble(DTLowest.Rows[21]["Start_Range"].ToString()) && Lowest >= Convert.ToDouble(DTLowest.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
                         EndRange = 0.000;
 
-                        StartRange = Convert.ToDouble(DTPlayer.Rows[21]["Start_Range"].ToString());
-                        EndRange = Convert.ToDouble(DTPlayer.Rows[21]["End_Range"].ToString());
+                        StartRange = Convert.ToDouble(DTLowest.Rows[21]["Start_Range"].ToString());
+                        EndRange = Convert.ToDouble(DTLowest.Rows[21]["End_Range"].ToString());
 
                         UpdateWinloseRange(StartRange, EndRange, "Blackjack_Simulator_Lowest_Range_16", SimulatorID);
 
@@ -442,12 +442,12 @@ namespace BusinessLayer
 
                         con.Close();
                         // The label here is 'Lowest_Range'.
-                        downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
-                        downloadlist.Parameters.Clear();
-                        downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(Lowest));
-                        downloadlist.Connection = con;
+                        rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
+                        rangeCommand.Parameters.Clear();
+                        rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(Lowest));
+                        rangeCommand.Connection = con;
                         con.Open();
-                        downloadlist.ExecuteNonQuery();
+                        rangeCommand.ExecuteNonQuery();
                     }
 
                 }
@@ -474,14 +474,14 @@ namespace BusinessLayer
         /// </summary>
         public void InsertIntoRange_17(ArrayList itemList, long SetID, Int16 cntGame, string SessionId)
         {
-            int temp = 0;
-            SqlCommand downloadlist = new SqlCommand();
-            SqlDataAdapter da1 = new SqlDataAdapter(downloadlist);
+            int Winlose_UpdateFlag = 0;
+            SqlCommand rangeCommand = new SqlCommand();
+            SqlDataAdapter da1 = new SqlDataAdapter(rangeCommand);
             StrategyObject stratobj = new StrategyObject();
-            DataTable DTDealerCards = new DataTable();
+            DataTable DTWinLose = new DataTable();
             DataTable DTSimulatorID = new DataTable();
-            DataTable DTPlayertotal = new DataTable();
-            DataTable DTPlayer = new DataTable();
+            DataTable DTHighest = new DataTable();
+            DataTable DTLowest = new DataTable();
             double StartRange, EndRange;
 
 
@@ -509,14 +509,14 @@ namespace BusinessLayer
             con.Open(); 
 
 
-            downloadlist.CommandText = " select  US.Simulator_Id from " +
+            rangeCommand.CommandText = " select  US.Simulator_Id from " +
                                              "Blackjack_Simulator_SaveResult SR inner join " +
                                              "Blackjack_Simulator_UserSettings US " +
                                              "on US.Settings_ID = SR.Settings_ID " +
                                              "where SR.Save_ID = @SetID";
-            downloadlist.Parameters.Clear();
-            downloadlist.Parameters.AddWithValue("@SetID", SetID);
-            downloadlist.Connection = con;
+            rangeCommand.Parameters.Clear();
+            rangeCommand.Parameters.AddWithValue("@SetID", SetID);
+            rangeCommand.Connection = con;
             con.Close();
             con.Open();
             da1.Fill(DTSimulatorID);
@@ -536,15 +536,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                 + " FROM Blackjack_Simulator_WinLose_Range_17 WHERE"
                 + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTDealerCards);
+                da1.Fill(DTWinLose);
 
 
                 //Winlose
@@ -562,7 +562,7 @@ namespace BusinessLayer
                 if (Winlose_Escape == "-")
                 {
 
-                    foreach (DataRow dr1 in DTDealerCards.Rows)
+                    foreach (DataRow dr1 in DTWinLose.Rows)
                     {
 
                         Winlose_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -575,7 +575,7 @@ namespace BusinessLayer
                                 // all updated.
                                 if (winlose >= Convert.ToDouble(dr1["Start_Range"]) && winlose <= Convert.ToDouble(dr1["End_Range"]))
                                 {
-                                    temp = 1;
+                                    Winlose_UpdateFlag = 1;
 
                                     StartRange = 0.000;
                                     EndRange = 0.000;
@@ -598,7 +598,7 @@ namespace BusinessLayer
                 else
                 {
 
-                    foreach (DataRow dr1 in DTDealerCards.Rows)
+                    foreach (DataRow dr1 in DTWinLose.Rows)
                     {
 
 
@@ -607,7 +607,7 @@ namespace BusinessLayer
                         {
                             if (winlose >= Convert.ToDouble(dr1["Start_Range"]) && winlose <= Convert.ToDouble(dr1["End_Range"]))
                             {
-                                temp = 1;
+                                Winlose_UpdateFlag = 1;
 
                                 StartRange = 0.000;
                                 EndRange = 0.000;
@@ -628,36 +628,36 @@ namespace BusinessLayer
                 }
 
                 // This is the fallback when nothing matched in the loops.
-                if (temp == 0)
+                if (Winlose_UpdateFlag == 0)
                 {
 
 
                     // Rows[21] is picked by position, from a SELECT with no ORDER BY. The
                     // comparison is reversed (value <= Start_Range and >= End_Range). With fewer than
                     // 22 rows the section counts nothing.
-                    if (winlose <= Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"].ToString()))
+                    if (winlose <= Convert.ToDouble(DTWinLose.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTWinLose.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
                         EndRange = 0.000;
 
-                        StartRange = Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString());
-                        EndRange = Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"]);
+                        StartRange = Convert.ToDouble(DTWinLose.Rows[21]["Start_Range"].ToString());
+                        EndRange = Convert.ToDouble(DTWinLose.Rows[21]["End_Range"]);
 
                         UpdateWinloseRange(StartRange, EndRange, "Blackjack_Simulator_WinLose_Range_17", SimulatorID);
 
-                        temp = 1;
+                        Winlose_UpdateFlag = 1;
                     }
 
-                    if (temp == 0)
+                    if (Winlose_UpdateFlag == 0)
                     {
                         con.Close();
                         // This insert is reached only when the row-21 check also failed.
-                        downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
-                        downloadlist.Parameters.Clear();
-                        downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(winlose));
-                        downloadlist.Connection = con;
+                        rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
+                        rangeCommand.Parameters.Clear();
+                        rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(winlose));
+                        rangeCommand.Connection = con;
                         con.Open();
-                        downloadlist.ExecuteNonQuery();
+                        rangeCommand.ExecuteNonQuery();
                     }
 
 
@@ -688,15 +688,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                     + " FROM Blackjack_Simulator_Highest_Range_17 WHERE"
                     + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTPlayertotal);
+                da1.Fill(DTHighest);
 
                 Highest_Escape = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
@@ -707,7 +707,7 @@ namespace BusinessLayer
                 {
 
 
-                    foreach (DataRow dr1 in DTPlayertotal.Rows)
+                    foreach (DataRow dr1 in DTHighest.Rows)
                     {
 
                         Highest_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -753,12 +753,12 @@ namespace BusinessLayer
                 {
                     con.Close();
                     // The label is 'Highest_range', with a lower-case r, as in the _16 method.
-                    downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
-                    downloadlist.Parameters.Clear();
-                    downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(Highest));
-                    downloadlist.Connection = con;
+                    rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
+                    rangeCommand.Parameters.Clear();
+                    rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(Highest));
+                    rangeCommand.Connection = con;
                     con.Open();
-                    downloadlist.ExecuteNonQuery();
+                    rangeCommand.ExecuteNonQuery();
                 }
 
 
@@ -787,15 +787,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                 + " FROM Blackjack_Simulator_Lowest_Range_17 WHERE"
                 + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTPlayer);
+                da1.Fill(DTLowest);
 
 
                 Lowest_Escape = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
@@ -805,7 +805,7 @@ namespace BusinessLayer
                 if (Lowest_Escape == "-")
                 {
 
-                    foreach (DataRow dr1 in DTPlayer.Rows)
+                    foreach (DataRow dr1 in DTLowest.Rows)
                     {
 
                         Lowest_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -839,13 +839,13 @@ namespace BusinessLayer
                 if (Lowest_UpdateFlag == 0)
                 {
 
-                    if (Lowest <= Convert.ToDouble(DTPlayer.Rows[21]["Start_Range"].ToString()) && Lowest >= Convert.ToDouble(DTPlayer.Rows[21]["End_Range"].ToString()))
+                    if (Lowest <= Convert.ToDouble(DTLowest.Rows[21]["Start_Range"].ToString()) && Lowest >= Convert.ToDouble(DTLowest.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
                         EndRange = 0.000;
 
-                        StartRange = Convert.ToDouble(DTPlayer.Rows[21]["Start_Range"].ToString());
-                        EndRange = Convert.ToDouble(DTPlayer.Rows[21]["End_Range"].ToString());
+                        StartRange = Convert.ToDouble(DTLowest.Rows[21]["Start_Range"].ToString());
+                        EndRange = Convert.ToDouble(DTLowest.Rows[21]["End_Range"].ToString());
 
                         UpdateWinloseRange(StartRange, EndRange, "Blackjack_Simulator_Lowest_Range_17", SimulatorID);
 
@@ -858,12 +858,12 @@ namespace BusinessLayer
 
 
                         con.Close();
-                        downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
-                        downloadlist.Parameters.Clear();
-                        downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(Lowest));
-                        downloadlist.Connection = con;
+                        rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
+                        rangeCommand.Parameters.Clear();
+                        rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(Lowest));
+                        rangeCommand.Connection = con;
                         con.Open();
-                        downloadlist.ExecuteNonQuery();
+                        rangeCommand.ExecuteNonQuery();
                     }
 
                 }
@@ -891,14 +891,14 @@ namespace BusinessLayer
         /// </summary>
         public void InsertIntoRange_18(ArrayList itemList, long SetID, Int16 cntGame, string SessionId)
         {
-            int temp = 0;
-            SqlCommand downloadlist = new SqlCommand();
-            SqlDataAdapter da1 = new SqlDataAdapter(downloadlist);
+            int Winlose_UpdateFlag = 0;
+            SqlCommand rangeCommand = new SqlCommand();
+            SqlDataAdapter da1 = new SqlDataAdapter(rangeCommand);
             StrategyObject stratobj = new StrategyObject();
-            DataTable DTDealerCards = new DataTable();
+            DataTable DTWinLose = new DataTable();
             DataTable DTSimulatorID = new DataTable();
-            DataTable DTPlayertotal = new DataTable();
-            DataTable DTPlayer = new DataTable();
+            DataTable DTHighest = new DataTable();
+            DataTable DTLowest = new DataTable();
             double StartRange, EndRange;
 
 
@@ -926,14 +926,14 @@ namespace BusinessLayer
             con.Open();
 
 
-            downloadlist.CommandText = " select  US.Simulator_Id from " +
+            rangeCommand.CommandText = " select  US.Simulator_Id from " +
                                              "Blackjack_Simulator_SaveResult SR inner join " +
                                              "Blackjack_Simulator_UserSettings US " +
                                              "on US.Settings_ID = SR.Settings_ID " +
                                              "where SR.Save_ID = @SetID";
-            downloadlist.Parameters.Clear();
-            downloadlist.Parameters.AddWithValue("@SetID", SetID);
-            downloadlist.Connection = con;
+            rangeCommand.Parameters.Clear();
+            rangeCommand.Parameters.AddWithValue("@SetID", SetID);
+            rangeCommand.Connection = con;
             con.Close();
             con.Open();
             da1.Fill(DTSimulatorID);
@@ -952,15 +952,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                 + " FROM Blackjack_Simulator_WinLose_Range_18 WHERE"
                 + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTDealerCards);
+                da1.Fill(DTWinLose);
 
 
                 //Winlose
@@ -976,7 +976,7 @@ namespace BusinessLayer
                 if (Winlose_Escape == "-")
                 {
 
-                    foreach (DataRow dr1 in DTDealerCards.Rows)
+                    foreach (DataRow dr1 in DTWinLose.Rows)
                     {
 
                         Winlose_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -988,7 +988,7 @@ namespace BusinessLayer
                                 // Bounds are inclusive, and every containing row is updated.
                                 if (winlose >= Convert.ToDouble(dr1["Start_Range"]) && winlose <= Convert.ToDouble(dr1["End_Range"]))
                                 {
-                                    temp = 1;
+                                    Winlose_UpdateFlag = 1;
 
                                     StartRange = 0.000;
                                     EndRange = 0.000;
@@ -1011,7 +1011,7 @@ namespace BusinessLayer
                 else
                 {
 
-                    foreach (DataRow dr1 in DTDealerCards.Rows)
+                    foreach (DataRow dr1 in DTWinLose.Rows)
                     {
 
 
@@ -1020,7 +1020,7 @@ namespace BusinessLayer
                         {
                             if (winlose >= Convert.ToDouble(dr1["Start_Range"]) && winlose <= Convert.ToDouble(dr1["End_Range"]))
                             {
-                                temp = 1;
+                                Winlose_UpdateFlag = 1;
 
                                 StartRange = 0.000;
                                 EndRange = 0.000;
@@ -1040,35 +1040,35 @@ namespace BusinessLayer
                     }
                 }
 
-                if (temp == 0)
+                if (Winlose_UpdateFlag == 0)
                 {
 
 
                     // The fallback uses the 22nd row by position, with the reversed comparison. With
                     // fewer than 22 rows the section counts nothing.
-                    if (winlose <= Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"].ToString()))
+                    if (winlose <= Convert.ToDouble(DTWinLose.Rows[21]["Start_Range"].ToString()) && winlose >= Convert.ToDouble(DTWinLose.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
                         EndRange = 0.000;
 
-                        StartRange = Convert.ToDouble(DTDealerCards.Rows[21]["Start_Range"].ToString());
-                        EndRange = Convert.ToDouble(DTDealerCards.Rows[21]["End_Range"]);
+                        StartRange = Convert.ToDouble(DTWinLose.Rows[21]["Start_Range"].ToString());
+                        EndRange = Convert.ToDouble(DTWinLose.Rows[21]["End_Range"]);
 
                         UpdateWinloseRange(StartRange, EndRange, "Blackjack_Simulator_WinLose_Range_18", SimulatorID);
 
-                        temp = 1;
+                        Winlose_UpdateFlag = 1;
                     }
 
-                    if (temp == 0)
+                    if (Winlose_UpdateFlag == 0)
                     {
                         con.Close();
                         // This logs a win/loss value that fit no range.
-                        downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
-                        downloadlist.Parameters.Clear();
-                        downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(winlose));
-                        downloadlist.Connection = con;
+                        rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
+                        rangeCommand.Parameters.Clear();
+                        rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(winlose));
+                        rangeCommand.Connection = con;
                         con.Open();
-                        downloadlist.ExecuteNonQuery();
+                        rangeCommand.ExecuteNonQuery();
                     }
 
 
@@ -1098,15 +1098,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                     + " FROM Blackjack_Simulator_Highest_Range_18 WHERE"
                     + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTPlayertotal);
+                da1.Fill(DTHighest);
 
                 Highest_Escape = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
@@ -1117,7 +1117,7 @@ namespace BusinessLayer
                 {
 
 
-                    foreach (DataRow dr1 in DTPlayertotal.Rows)
+                    foreach (DataRow dr1 in DTHighest.Rows)
                     {
 
                         Highest_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -1162,12 +1162,12 @@ namespace BusinessLayer
                 if (Highest_UpdateFlag == 0)
                 {
                     con.Close();
-                    downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
-                    downloadlist.Parameters.Clear();
-                    downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(Highest));
-                    downloadlist.Connection = con;
+                    rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
+                    rangeCommand.Parameters.Clear();
+                    rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(Highest));
+                    rangeCommand.Connection = con;
                     con.Open();
-                    downloadlist.ExecuteNonQuery();
+                    rangeCommand.ExecuteNonQuery();
                 }
 
 
@@ -1194,15 +1194,15 @@ namespace BusinessLayer
                     con.Close();
                 }
                 con.Open();//db connection state open
-                downloadlist.CommandText = "SELECT Start_Range,End_Range"
+                rangeCommand.CommandText = "SELECT Start_Range,End_Range"
                 + " FROM Blackjack_Simulator_Lowest_Range_18 WHERE"
                 + " Simulator_Id = @SimulatorID";
-                downloadlist.Parameters.Clear();
-                downloadlist.Parameters.AddWithValue("@SimulatorID", SimulatorID);
-                downloadlist.Connection = con;
+                rangeCommand.Parameters.Clear();
+                rangeCommand.Parameters.AddWithValue("@SimulatorID", SimulatorID);
+                rangeCommand.Connection = con;
                 con.Close();
                 con.Open();//db connection state open
-                da1.Fill(DTPlayer);
+                da1.Fill(DTLowest);
 
 
                 Lowest_Escape = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
@@ -1212,7 +1212,7 @@ namespace BusinessLayer
                 if (Lowest_Escape == "-")
                 {
 
-                    foreach (DataRow dr1 in DTPlayer.Rows)
+                    foreach (DataRow dr1 in DTLowest.Rows)
                     {
 
                         Lowest_temp = Convert.ToString(dr1["Start_Range"]).Substring(0, 1);
@@ -1245,13 +1245,13 @@ namespace BusinessLayer
                 {
 
                     // Same row-21 rule as above. With fewer than 22 rows the section counts nothing.
-                    if (Lowest <= Convert.ToDouble(DTPlayer.Rows[21]["Start_Range"].ToString()) && Lowest >= Convert.ToDouble(DTPlayer.Rows[21]["End_Range"].ToString()))
+                    if (Lowest <= Convert.ToDouble(DTLowest.Rows[21]["Start_Range"].ToString()) && Lowest >= Convert.ToDouble(DTLowest.Rows[21]["End_Range"].ToString()))
                     {
                         StartRange = 0.000;
                         EndRange = 0.000;
 
-                        StartRange = Convert.ToDouble(DTPlayer.Rows[21]["Start_Range"].ToString());
-                        EndRange = Convert.ToDouble(DTPlayer.Rows[21]["End_Range"].ToString());
+                        StartRange = Convert.ToDouble(DTLowest.Rows[21]["Start_Range"].ToString());
+                        EndRange = Convert.ToDouble(DTLowest.Rows[21]["End_Range"].ToString());
 
                         UpdateWinloseRange(StartRange, EndRange, "Blackjack_Simulator_Lowest_Range_18", SimulatorID);
 
@@ -1264,12 +1264,12 @@ namespace BusinessLayer
 
 
                         con.Close();
-                        downloadlist.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
-                        downloadlist.Parameters.Clear();
-                        downloadlist.Parameters.AddWithValue("@Value", Convert.ToString(Lowest));
-                        downloadlist.Connection = con;
+                        rangeCommand.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
+                        rangeCommand.Parameters.Clear();
+                        rangeCommand.Parameters.AddWithValue("@Value", Convert.ToString(Lowest));
+                        rangeCommand.Connection = con;
                         con.Open();
-                        downloadlist.ExecuteNonQuery();
+                        rangeCommand.ExecuteNonQuery();
                     }
 
                 }

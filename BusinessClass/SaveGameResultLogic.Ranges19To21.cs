@@ -26,10 +26,10 @@ namespace BusinessLayer
                 SqlCommand com = new SqlCommand();
                 SqlDataAdapter da = new SqlDataAdapter(com);
                 StrategyObject objsq = new StrategyObject();
-                DataTable win_drop = new DataTable();
+                DataTable win_bands = new DataTable();
                 DataTable sim_Id = new DataTable();
-                DataTable higest_drop = new DataTable();
-                DataTable lowest_drop = new DataTable();
+                DataTable highest_bands = new DataTable();
+                DataTable lowest_bands = new DataTable();
 
             double start_range, end_range;
             double highest_rangevalue = 0;
@@ -44,7 +44,7 @@ namespace BusinessLayer
             string LRvalue = "";
 
             int win = 0;
-            int higest = 0;
+            int highest = 0;
             int lowest = 0;
             if (con.State == ConnectionState.Open)
                 con.Close();
@@ -75,7 +75,7 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(win_drop);
+                da.Fill(win_bands);
                 win_rangevalue = 0;
                 // Commas are stripped before parsing, so "1,250.50" becomes 1250.5. The parse uses
                 // the current culture, so the decimal separator must match it.
@@ -90,7 +90,7 @@ namespace BusinessLayer
                 // remaining bands.
                 if (Net_Profit == "-")
                 {
-                    foreach (DataRow row in win_drop.Rows)
+                    foreach (DataRow row in win_bands.Rows)
                     {
                         startvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (startvalue == "-")
@@ -115,7 +115,7 @@ namespace BusinessLayer
                 }
                 else
                 {
-                        foreach (DataRow row in win_drop.Rows)
+                        foreach (DataRow row in win_bands.Rows)
                         {
                             startvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                             if (startvalue != "-")
@@ -147,12 +147,12 @@ namespace BusinessLayer
                     // when End_Range <= value <= Start_Range. For example, with Start_Range 5000
                     // and End_Range 1000, a value of 3000 matches. If fewer than 22 rows come
                     // back, the index throws and the section counts nothing.
-                    if (win_rangevalue <= Convert.ToDouble(win_drop.Rows[21]["Start_Range"].ToString()) && win_rangevalue >= Convert.ToDouble(win_drop.Rows[21]["End_Range"].ToString()))
+                    if (win_rangevalue <= Convert.ToDouble(win_bands.Rows[21]["Start_Range"].ToString()) && win_rangevalue >= Convert.ToDouble(win_bands.Rows[21]["End_Range"].ToString()))
                     {
                         start_range = 0;
                         end_range = 0;
-                        start_range = Convert.ToDouble(win_drop.Rows[21]["Start_Range"].ToString());
-                        end_range = Convert.ToDouble(win_drop.Rows[21]["End_Range"]);
+                        start_range = Convert.ToDouble(win_bands.Rows[21]["Start_Range"].ToString());
+                        end_range = Convert.ToDouble(win_bands.Rows[21]["End_Range"]);
                         UpdateWinloseRange(start_range, end_range, "Blackjack_Simulator_WinLose_Range_19", Simulator_id);
                         win = 1;
                     }
@@ -201,7 +201,7 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(higest_drop);
+                da.Fill(highest_bands);
                 HRvalue = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 // Only a value without a leading "-" is searched, and only against non-negative
@@ -209,7 +209,7 @@ namespace BusinessLayer
                 // TestRange.
                 if (HRvalue != "-")
                 {
-                    foreach (DataRow row in higest_drop.Rows)
+                    foreach (DataRow row in highest_bands.Rows)
                     {
                         highestvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (highestvalue != "-")
@@ -220,7 +220,7 @@ namespace BusinessLayer
                             if (highest_rangevalue >= Convert.ToDouble(row["Start_Range"]) && highest_rangevalue <= Convert.ToDouble(row["End_Range"]))
                             {
 
-                                higest = 1;
+                                highest = 1;
 
                                 start_range = 0;
                                 end_range = 0;
@@ -244,7 +244,7 @@ namespace BusinessLayer
                 #region Insert into Highest_Range_ID
                 // The highest section has no row-21 fallback, unlike win/loss and lowest. Every
                 // unmatched value is logged directly.
-                if (higest == 0)
+                if (highest == 0)
                 {
                     con.Close();
                     com.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@HighestValue,'Highest_range')";
@@ -282,14 +282,14 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(lowest_drop);
+                da.Fill(lowest_bands);
                 LRvalue = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
                 // Only a negative lowest value is searched, and only against bands that start with
                 // "-". A non-negative value, including 0, goes straight to the row-21 fallback and
                 // then to the log.
                 if (LRvalue == "-")
                 {
-                    foreach (DataRow row in lowest_drop.Rows)
+                    foreach (DataRow row in lowest_bands.Rows)
                     {
                         lowestvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (lowestvalue == "-")
@@ -316,12 +316,12 @@ namespace BusinessLayer
                 {
                     // This uses the same reversed-bound rule at index 21 as the win/loss fallback,
                     // and it needs at least 22 rows in the lowest table for this simulator.
-                    if (lowest_rangevalue <= Convert.ToDouble(lowest_drop.Rows[21]["Start_Range"].ToString()) && lowest_rangevalue >= Convert.ToDouble(lowest_drop.Rows[21]["End_Range"].ToString()))
+                    if (lowest_rangevalue <= Convert.ToDouble(lowest_bands.Rows[21]["Start_Range"].ToString()) && lowest_rangevalue >= Convert.ToDouble(lowest_bands.Rows[21]["End_Range"].ToString()))
                     {
                         start_range = 0;
                         end_range = 0;
-                        start_range = Convert.ToDouble(lowest_drop.Rows[21]["Start_Range"].ToString());
-                        end_range = Convert.ToDouble(lowest_drop.Rows[21]["End_Range"].ToString());
+                        start_range = Convert.ToDouble(lowest_bands.Rows[21]["Start_Range"].ToString());
+                        end_range = Convert.ToDouble(lowest_bands.Rows[21]["End_Range"].ToString());
                         UpdateWinloseRange(start_range, end_range, "Blackjack_Simulator_Lowest_Range_19", Simulator_id);
                         lowest = 1;
                     }
@@ -361,10 +361,10 @@ namespace BusinessLayer
                 SqlCommand com = new SqlCommand();
                 SqlDataAdapter da = new SqlDataAdapter(com);
                 StrategyObject objsq = new StrategyObject();
-                DataTable win_drop = new DataTable();
+                DataTable win_bands = new DataTable();
                 DataTable sim_Id = new DataTable();
-                DataTable higest_drop = new DataTable();
-                DataTable lowest_drop = new DataTable();
+                DataTable highest_bands = new DataTable();
+                DataTable lowest_bands = new DataTable();
 
             double start_range, end_range;
             double highest_rangevalue = 0;
@@ -379,7 +379,7 @@ namespace BusinessLayer
             string LRvalue = "";
 
             int win = 0;
-            int higest = 0;
+            int highest = 0;
             int lowest = 0;
             if (con.State == ConnectionState.Open)
                 con.Close();
@@ -405,14 +405,14 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(win_drop);
+                da.Fill(win_bands);
                 win_rangevalue = 0;
                 win_rangevalue = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
                 Net_Profit = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 if (Net_Profit == "-")
                 {
-                    foreach (DataRow row in win_drop.Rows)
+                    foreach (DataRow row in win_bands.Rows)
                     {
                         startvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (startvalue == "-")
@@ -435,7 +435,7 @@ namespace BusinessLayer
                 }
                 else
                 {
-                        foreach (DataRow row in win_drop.Rows)
+                        foreach (DataRow row in win_bands.Rows)
                         {
                             startvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                             if (startvalue != "-")
@@ -461,12 +461,12 @@ namespace BusinessLayer
                 {
                     // Index 21 and the reversed bound comparison apply to the "_20" win/loss
                     // table, which must therefore hold at least 22 rows per simulator.
-                    if (win_rangevalue <= Convert.ToDouble(win_drop.Rows[21]["Start_Range"].ToString()) && win_rangevalue >= Convert.ToDouble(win_drop.Rows[21]["End_Range"].ToString()))
+                    if (win_rangevalue <= Convert.ToDouble(win_bands.Rows[21]["Start_Range"].ToString()) && win_rangevalue >= Convert.ToDouble(win_bands.Rows[21]["End_Range"].ToString()))
                     {
                         start_range = 0;
                         end_range = 0;
-                        start_range = Convert.ToDouble(win_drop.Rows[21]["Start_Range"].ToString());
-                        end_range = Convert.ToDouble(win_drop.Rows[21]["End_Range"]);
+                        start_range = Convert.ToDouble(win_bands.Rows[21]["Start_Range"].ToString());
+                        end_range = Convert.ToDouble(win_bands.Rows[21]["End_Range"]);
                         UpdateWinloseRange(start_range, end_range, "Blackjack_Simulator_WinLose_Range_20", Simulator_id);
                         win = 1;
                     }
@@ -507,12 +507,12 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(higest_drop);
+                da.Fill(highest_bands);
                 HRvalue = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 if (HRvalue != "-")
                 {
-                    foreach (DataRow row in higest_drop.Rows)
+                    foreach (DataRow row in highest_bands.Rows)
                     {
                         highestvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (highestvalue != "-")
@@ -521,7 +521,7 @@ namespace BusinessLayer
                             if (highest_rangevalue >= Convert.ToDouble(row["Start_Range"]) && highest_rangevalue <= Convert.ToDouble(row["End_Range"]))
                             {
 
-                                higest = 1;
+                                highest = 1;
 
                                 start_range = 0;
                                 end_range = 0;
@@ -541,7 +541,7 @@ namespace BusinessLayer
                 }
 
                 #region Insert into Highest_Range_ID
-                if (higest == 0)
+                if (highest == 0)
                 {
                     con.Close();
                     com.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@HighestValue,'Highest_range')";
@@ -577,11 +577,11 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(lowest_drop);
+                da.Fill(lowest_bands);
                 LRvalue = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
                 if (LRvalue == "-")
                 {
-                    foreach (DataRow row in lowest_drop.Rows)
+                    foreach (DataRow row in lowest_bands.Rows)
                     {
                         lowestvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (lowestvalue == "-")
@@ -605,12 +605,12 @@ namespace BusinessLayer
                 if (lowest == 0)
                 {
                     // This uses the same row-21 fallback for the "_20" lowest table.
-                    if (lowest_rangevalue <= Convert.ToDouble(lowest_drop.Rows[21]["Start_Range"].ToString()) && lowest_rangevalue >= Convert.ToDouble(lowest_drop.Rows[21]["End_Range"].ToString()))
+                    if (lowest_rangevalue <= Convert.ToDouble(lowest_bands.Rows[21]["Start_Range"].ToString()) && lowest_rangevalue >= Convert.ToDouble(lowest_bands.Rows[21]["End_Range"].ToString()))
                     {
                         start_range = 0;
                         end_range = 0;
-                        start_range = Convert.ToDouble(lowest_drop.Rows[21]["Start_Range"].ToString());
-                        end_range = Convert.ToDouble(lowest_drop.Rows[21]["End_Range"].ToString());
+                        start_range = Convert.ToDouble(lowest_bands.Rows[21]["Start_Range"].ToString());
+                        end_range = Convert.ToDouble(lowest_bands.Rows[21]["End_Range"].ToString());
                         UpdateWinloseRange(start_range, end_range, "Blackjack_Simulator_Lowest_Range_20", Simulator_id);
                         lowest = 1;
                     }
@@ -650,10 +650,10 @@ namespace BusinessLayer
                 SqlCommand com = new SqlCommand();
                 SqlDataAdapter da = new SqlDataAdapter(com);
                 StrategyObject objsq = new StrategyObject();
-                DataTable win_drop = new DataTable();
+                DataTable win_bands = new DataTable();
                 DataTable sim_Id = new DataTable();
-                DataTable higest_drop = new DataTable();
-                DataTable lowest_drop = new DataTable();
+                DataTable highest_bands = new DataTable();
+                DataTable lowest_bands = new DataTable();
 
             double start_range, end_range;
             double highest_rangevalue = 0;
@@ -668,7 +668,7 @@ namespace BusinessLayer
             string LRvalue = "";
 
             int win = 0;
-            int higest = 0;
+            int highest = 0;
             int lowest = 0;
             if (con.State == ConnectionState.Open)
                 con.Close();
@@ -694,14 +694,14 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(win_drop);
+                da.Fill(win_bands);
                 win_rangevalue = 0;
                 win_rangevalue = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
                 Net_Profit = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 if (Net_Profit == "-")
                 {
-                    foreach (DataRow row in win_drop.Rows)
+                    foreach (DataRow row in win_bands.Rows)
                     {
                         startvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (startvalue == "-")
@@ -724,7 +724,7 @@ namespace BusinessLayer
                 }
                 else
                 {
-                        foreach (DataRow row in win_drop.Rows)
+                        foreach (DataRow row in win_bands.Rows)
                         {
                             startvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                             if (startvalue != "-")
@@ -750,12 +750,12 @@ namespace BusinessLayer
                 {
                     // Index 21 and the reversed bound comparison apply to the "_21" win/loss
                     // table.
-                    if (win_rangevalue <= Convert.ToDouble(win_drop.Rows[21]["Start_Range"].ToString()) && win_rangevalue >= Convert.ToDouble(win_drop.Rows[21]["End_Range"].ToString()))
+                    if (win_rangevalue <= Convert.ToDouble(win_bands.Rows[21]["Start_Range"].ToString()) && win_rangevalue >= Convert.ToDouble(win_bands.Rows[21]["End_Range"].ToString()))
                     {
                         start_range = 0;
                         end_range = 0;
-                        start_range = Convert.ToDouble(win_drop.Rows[21]["Start_Range"].ToString());
-                        end_range = Convert.ToDouble(win_drop.Rows[21]["End_Range"]);
+                        start_range = Convert.ToDouble(win_bands.Rows[21]["Start_Range"].ToString());
+                        end_range = Convert.ToDouble(win_bands.Rows[21]["End_Range"]);
                         UpdateWinloseRange(start_range, end_range, "Blackjack_Simulator_WinLose_Range_21", Simulator_id);
                         win = 1;
                     }
@@ -796,12 +796,12 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(higest_drop);
+                da.Fill(highest_bands);
                 HRvalue = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
 
                 if (HRvalue != "-")
                 {
-                    foreach (DataRow row in higest_drop.Rows)
+                    foreach (DataRow row in highest_bands.Rows)
                     {
                         highestvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (highestvalue != "-")
@@ -810,7 +810,7 @@ namespace BusinessLayer
                             if (highest_rangevalue >= Convert.ToDouble(row["Start_Range"]) && highest_rangevalue <= Convert.ToDouble(row["End_Range"]))
                             {
 
-                                higest = 1;
+                                highest = 1;
 
                                 start_range = 0;
                                 end_range = 0;
@@ -830,7 +830,7 @@ namespace BusinessLayer
                 }
 
                 #region Insert into Highest_Range_ID
-                if (higest == 0)
+                if (highest == 0)
                 {
                     con.Close();
                     com.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@HighestValue,'Highest_range')";
@@ -866,11 +866,11 @@ namespace BusinessLayer
                 com.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(lowest_drop);
+                da.Fill(lowest_bands);
                 LRvalue = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
                 if (LRvalue == "-")
                 {
-                    foreach (DataRow row in lowest_drop.Rows)
+                    foreach (DataRow row in lowest_bands.Rows)
                     {
                         lowestvalue = Convert.ToString(row["Start_Range"]).Substring(0, 1);
                         if (lowestvalue == "-")
@@ -894,12 +894,12 @@ namespace BusinessLayer
                 if (lowest == 0)
                 {
                     // This uses the same row-21 fallback for the "_21" lowest table.
-                    if (lowest_rangevalue <= Convert.ToDouble(lowest_drop.Rows[21]["Start_Range"].ToString()) && lowest_rangevalue >= Convert.ToDouble(lowest_drop.Rows[21]["End_Range"].ToString()))
+                    if (lowest_rangevalue <= Convert.ToDouble(lowest_bands.Rows[21]["Start_Range"].ToString()) && lowest_rangevalue >= Convert.ToDouble(lowest_bands.Rows[21]["End_Range"].ToString()))
                     {
                         start_range = 0;
                         end_range = 0;
-                        start_range = Convert.ToDouble(lowest_drop.Rows[21]["Start_Range"].ToString());
-                        end_range = Convert.ToDouble(lowest_drop.Rows[21]["End_Range"].ToString());
+                        start_range = Convert.ToDouble(lowest_bands.Rows[21]["Start_Range"].ToString());
+                        end_range = Convert.ToDouble(lowest_bands.Rows[21]["End_Range"].ToString());
                         UpdateWinloseRange(start_range, end_range, "Blackjack_Simulator_Lowest_Range_21", Simulator_id);
                         lowest = 1;
                     }

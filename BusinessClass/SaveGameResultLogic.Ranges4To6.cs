@@ -19,22 +19,22 @@ namespace BusinessLayer
         public void InsertIntoRange_4(ArrayList itemList, long SetID, short cntGame, String SessionId)
         {
         
-            Int64 simmulatorID;
+            Int64 simulatorID;
             SqlCommand cmd = new SqlCommand();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             StrategyObject strategyobj = new StrategyObject();
-            DataTable dt = new DataTable();
+            DataTable dtWinLose = new DataTable();
             DataTable dtSimID = new DataTable();
-            DataTable dHigh = new DataTable();
-            DataTable dLow = new DataTable();
-            double a, b;
-            double utrim = 0;
-            double ltrim = 0;
-            double wltrim = 0;
-            string wl = "", wlfinal = "";
-            string hi = "", hifinal = "";
-            string li = "", lifinal = "";
-            int a1 = 0, a2 = 0, a3 = 0;//hanling perfect amount values
+            DataTable dtHighest = new DataTable();
+            DataTable dtLowest = new DataTable();
+            double startRange, endRange;
+            double lowest = 0;
+            double highest = 0;
+            double winLose = 0;
+            string winLoseSign = "", winLoseBandSign = "";
+            string highestSign = "", highestBandSign = "";
+            string lowestSign = "", lowestBandSign = "";
+            int winLoseMatched = 0, highestMatched = 0, lowestMatched = 0;
 
             #region Execution
 
@@ -55,7 +55,7 @@ namespace BusinessLayer
             da.Fill(dtSimID);
             // Only the first row is read. If the join returns more than one simulator, the others
             // are ignored.
-            simmulatorID = Convert.ToInt64(dtSimID.Rows[0]["Simulator_Id"].ToString());
+            simulatorID = Convert.ToInt64(dtSimID.Rows[0]["Simulator_Id"].ToString());
             #region WinLoss Range
 
             // Each of the three sections has its own try block. A failure in one section, such as
@@ -70,51 +70,51 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_WinLose_Range_4 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
 
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt);
+                da.Fill(dtWinLose);
 
-                wltrim = 0;
+                winLose = 0;
                 // Commas are stripped before parsing, so "1,250" becomes 1250 and "-3,400" becomes
                 // -3400.
-                wltrim = (Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty)));
+                winLose = (Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty)));
                 // The sign is read from the first character of the text, not from the parsed
                 // number. This choice decides whether only negative ranges or only non-negative
                 // ranges are searched.
-                wl = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                winLoseSign = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
 
                 // A range counts as negative when its Start_Range text begins with "-". A negative
                 // amount is compared only with those rows.
-                if (wl == "-")
+                if (winLoseSign == "-")
                 {
-                    foreach (DataRow dr1 in dt.Rows)
+                    foreach (DataRow dr1 in dtWinLose.Rows)
                     {
-                        wlfinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (wlfinal == "-")
+                        winLoseBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (winLoseBandSign == "-")
                         {
 
                             // This guard stops the negative search from counting a value that
                             // parses to zero, such as "-0".
-                            if (wltrim != 0)
+                            if (winLose != 0)
                             {
                                 // Both bounds are inclusive, and the loop does not stop at the
                                 // first hit. A value sitting on a shared edge, such as 100 with
                                 // rows 0–100 and 100–200, raises both counts.
-                                if (wltrim >= Convert.ToDouble(dr1["Start_Range"]) && wltrim <= Convert.ToDouble(dr1["End_Range"]))
+                                if (winLose >= Convert.ToDouble(dr1["Start_Range"]) && winLose <= Convert.ToDouble(dr1["End_Range"]))
                                 {
-                                    a1 = 1;
-                                    a = 0;
-                                    b = 0;
-                                    a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                    b = Convert.ToDouble(dr1["End_Range"]);
-                                    UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_4", simmulatorID);
+                                    winLoseMatched = 1;
+                                    startRange = 0;
+                                    endRange = 0;
+                                    startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                    endRange = Convert.ToDouble(dr1["End_Range"]);
+                                    UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_4", simulatorID);
                                 }
                             }
                         }
-                        wlfinal = "";
+                        winLoseBandSign = "";
 
                     }
                 }
@@ -123,52 +123,52 @@ namespace BusinessLayer
                     // Non-negative amounts, zero included, are compared only with rows whose
                     // Start_Range does not begin with "-". Zero is counted when a range starts at
                     // 0.
-                    foreach (DataRow dr1 in dt.Rows)
+                    foreach (DataRow dr1 in dtWinLose.Rows)
                     {
-                        wlfinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (wlfinal != "-")
+                        winLoseBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (winLoseBandSign != "-")
                         {
-                            if (wltrim >= Convert.ToDouble(dr1["Start_Range"]) && wltrim <= Convert.ToDouble(dr1["End_Range"]))
+                            if (winLose >= Convert.ToDouble(dr1["Start_Range"]) && winLose <= Convert.ToDouble(dr1["End_Range"]))
                             {
-                                a1 = 1;
-                                a = 0;
-                                b = 0;
-                                a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                b = Convert.ToDouble(dr1["End_Range"]);
-                                UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_4", simmulatorID);
+                                winLoseMatched = 1;
+                                startRange = 0;
+                                endRange = 0;
+                                startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                endRange = Convert.ToDouble(dr1["End_Range"]);
+                                UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_4", simulatorID);
                             }
                         }
-                        wlfinal = "";
+                        winLoseBandSign = "";
 
                     }
                 }
                 // When no ordinary row matched, the 22nd row (index 21) is tried with its bounds
                 // reversed. It matches when Start_Range is the larger bound. For example, Start
                 // 5000, End 1000 and value 3000 match.
-                if (a1 == 0)
+                if (winLoseMatched == 0)
                 {
 
                     // This line needs at least 22 rows for the simulator. With fewer rows, the
                     // index throws and this section counts nothing.
-                    if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
+                    if (winLose <= Convert.ToDouble(dtWinLose.Rows[21]["Start_Range"].ToString()) && winLose >= Convert.ToDouble(dtWinLose.Rows[21]["End_Range"].ToString()))
                     {
-                        a = 0;
-                        b = 0;
-                        a = Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()); ;
-                        b = Convert.ToDouble(dt.Rows[21]["End_Range"]);
-                        UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_4", simmulatorID);
-                        a1 = 1;
+                        startRange = 0;
+                        endRange = 0;
+                        startRange = Convert.ToDouble(dtWinLose.Rows[21]["Start_Range"].ToString());
+                        endRange = Convert.ToDouble(dtWinLose.Rows[21]["End_Range"]);
+                        UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_4", simulatorID);
+                        winLoseMatched = 1;
                     }
                     // An amount that fits neither an ordinary row nor row 21 is recorded in
                     // TestRange, tagged 'Winlose_Range'. The range counts stay as they were.
-                    if (a1 == 0)
+                    if (winLoseMatched == 0)
                     {
                         con.Close();
                         cmd.Parameters.Clear();
                         cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
                         // The amount is stored as text, formatted by the current culture's double
                         // formatting, not the original input string.
-                        cmd.Parameters.AddWithValue("@Value", wltrim.ToString());
+                        cmd.Parameters.AddWithValue("@Value", winLose.ToString());
                         cmd.Connection = con;
                         con.Open();
                         cmd.ExecuteNonQuery();
@@ -193,8 +193,8 @@ namespace BusinessLayer
             // database work in this section.
             try
             {
-                ltrim = 0;
-                ltrim = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
+                highest = 0;
+                highest = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
                 if (con.State == ConnectionState.Open)
                 {
                     con.Close();
@@ -202,61 +202,61 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_Highest_Range_4 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dHigh);
+                da.Fill(dtHighest);
 
 
-                hi = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                highestSign = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
                 // Only non-negative highest amounts are matched. There is no row 21 fallback in
                 // this section.
-                if (hi != "-")
+                if (highestSign != "-")
                 {
-                    foreach (DataRow dr1 in dHigh.Rows)
+                    foreach (DataRow dr1 in dtHighest.Rows)
                     {
 
-                        hifinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (hifinal != "-")
+                        highestBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (highestBandSign != "-")
                         {
                             // A highest amount of exactly zero is never matched, so it always ends
                             // up in TestRange.
-                            if (ltrim != 0)
+                            if (highest != 0)
                             {
-                                if (ltrim >= Convert.ToDouble(dr1["Start_Range"]) && ltrim <= Convert.ToDouble(dr1["End_Range"]))
+                                if (highest >= Convert.ToDouble(dr1["Start_Range"]) && highest <= Convert.ToDouble(dr1["End_Range"]))
                                 {
 
-                                    a2 = 1;
-                                    a = 0;
-                                    b = 0;
-                                    a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                    b = Convert.ToDouble(dr1["End_Range"]);
-                                    UpdateWinloseRange(a, b, "Blackjack_Simulator_Highest_Range_4", simmulatorID);
+                                    highestMatched = 1;
+                                    startRange = 0;
+                                    endRange = 0;
+                                    startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                    endRange = Convert.ToDouble(dr1["End_Range"]);
+                                    UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Highest_Range_4", simulatorID);
                                 }
                             }
                         }
-                        hifinal = "";
+                        highestBandSign = "";
 
 
                     }
                 }
                 else
                 {
-                    // Negative highest amounts are not matched against any range. a2 stays 0, so
-                    // they always go to TestRange.
-                    ltrim = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
+                    // Negative highest amounts are not matched against any range. highestMatched
+                    // stays 0, so they always go to TestRange.
+                    highest = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
                 }
                 // Unlike the other two sections, this insert runs directly whenever nothing
                 // matched.
-                if (a2 == 0)
+                if (highestMatched == 0)
                 {
                     con.Close();
                     cmd.Parameters.Clear();
                     // The tag text here is 'Highest_range', with a lowercase r. Queries that
                     // filter on Forwhich must use this exact text.
                     cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
-                    cmd.Parameters.AddWithValue("@Value", ltrim.ToString());
+                    cmd.Parameters.AddWithValue("@Value", highest.ToString());
                     cmd.Connection = con;
                     con.Open();
                     cmd.ExecuteNonQuery();
@@ -277,9 +277,9 @@ namespace BusinessLayer
 
             try
             {
-                utrim = 0;
-                // In this section, utrim holds itemList[8], the lowest amount.
-                utrim = (Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)));
+                lowest = 0;
+                // In this section, lowest holds itemList[8], the lowest amount.
+                lowest = (Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)));
                 if (con.State == ConnectionState.Open)
                 {
                     con.Close();
@@ -287,39 +287,39 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_Lowest_Range_4 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dLow);
+                da.Fill(dtLowest);
 
 
-                li = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                lowestSign = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
                 // Only negative lowest amounts are searched in the loop, against rows whose
                 // Start_Range begins with "-". Unlike the win/loss section, zero is not excluded
                 // here.
-                if (li == "-")
+                if (lowestSign == "-")
                 {
-                    foreach (DataRow dr1 in dLow.Rows)
+                    foreach (DataRow dr1 in dtLowest.Rows)
                     {
 
-                        lifinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        lowestBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
 
-                        if (lifinal == "-")
+                        if (lowestBandSign == "-")
                         {
                             // Bounds are inclusive, so a value on a shared edge raises every row
                             // that contains it.
-                            if (utrim >= Convert.ToDouble(dr1["Start_Range"].ToString()) && utrim <= Convert.ToDouble(dr1["End_Range"].ToString()))
+                            if (lowest >= Convert.ToDouble(dr1["Start_Range"].ToString()) && lowest <= Convert.ToDouble(dr1["End_Range"].ToString()))
                             {
-                                a3 = 1;
-                                a = 0;
-                                b = 0;
-                                a = Convert.ToDouble(dr1["Start_Range"].ToString()); ;
-                                b = Convert.ToDouble(dr1["End_Range"].ToString());
-                                UpdateWinloseRange(a, b, "Blackjack_Simulator_Lowest_Range_4", simmulatorID);
+                                lowestMatched = 1;
+                                startRange = 0;
+                                endRange = 0;
+                                startRange = Convert.ToDouble(dr1["Start_Range"].ToString());
+                                endRange = Convert.ToDouble(dr1["End_Range"].ToString());
+                                UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Lowest_Range_4", simulatorID);
                             }
                         }
-                        lifinal = "";
+                        lowestBandSign = "";
 
                     }
                 }
@@ -328,27 +328,27 @@ namespace BusinessLayer
                 }
                 // A non-negative lowest amount skips the loop. It can be counted only through the
                 // reversed-bound row 21 check; otherwise it goes to TestRange.
-                if (a3 == 0)
+                if (lowestMatched == 0)
                 {
                     // This check needs at least 22 rows in the "_4" lowest table. With fewer rows,
                     // the index throws and this section counts nothing.
-                    if (utrim <= Convert.ToDouble(dLow.Rows[21]["Start_Range"].ToString()) && utrim >= Convert.ToDouble(dLow.Rows[21]["End_Range"].ToString()))
+                    if (lowest <= Convert.ToDouble(dtLowest.Rows[21]["Start_Range"].ToString()) && lowest >= Convert.ToDouble(dtLowest.Rows[21]["End_Range"].ToString()))
                     {
-                        a = 0;
-                        b = 0;
-                        a = Convert.ToDouble(dLow.Rows[21]["Start_Range"].ToString());
-                        b = Convert.ToDouble(dLow.Rows[21]["End_Range"].ToString());
-                        UpdateWinloseRange(a, b, "Blackjack_Simulator_Lowest_Range_4", simmulatorID);
-                        a3 = 1;
+                        startRange = 0;
+                        endRange = 0;
+                        startRange = Convert.ToDouble(dtLowest.Rows[21]["Start_Range"].ToString());
+                        endRange = Convert.ToDouble(dtLowest.Rows[21]["End_Range"].ToString());
+                        UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Lowest_Range_4", simulatorID);
+                        lowestMatched = 1;
                     }
-                    if (a3 == 0)
+                    if (lowestMatched == 0)
                     {
                         con.Close();
                         cmd.Parameters.Clear();
                         // The tag text here is 'Lowest_Range', which differs in case from
                         // 'Highest_range'.
                         cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
-                        cmd.Parameters.AddWithValue("@Value", utrim.ToString());
+                        cmd.Parameters.AddWithValue("@Value", lowest.ToString());
                         cmd.Connection = con;
                         con.Open();
                         cmd.ExecuteNonQuery();
@@ -376,23 +376,23 @@ namespace BusinessLayer
         /// </summary>
         public void InsertIntoRange_5(ArrayList itemList, long SetID, short cntGame, String SessionId)
         {
-            Int64 simmulatorID;
+            Int64 simulatorID;
             SqlCommand cmd = new SqlCommand();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             StrategyObject strategyobj = new StrategyObject();
-            DataTable dt = new DataTable();
+            DataTable dtWinLose = new DataTable();
             DataTable dtSimID = new DataTable();
-            DataTable dHigh = new DataTable();
-            DataTable dLow = new DataTable();
+            DataTable dtHighest = new DataTable();
+            DataTable dtLowest = new DataTable();
 
-            double a, b;
-            double utrim = 0;
-            double ltrim = 0;
-            double wltrim = 0;
-            string wl = "", wlfinal = "";
-            string hi = "", hifinal = "";
-            string li = "", lifinal = "";
-            int a1 = 0, a2 = 0, a3 = 0;//hanling perfect amount values
+            double startRange, endRange;
+            double lowest = 0;
+            double highest = 0;
+            double winLose = 0;
+            string winLoseSign = "", winLoseBandSign = "";
+            string highestSign = "", highestBandSign = "";
+            string lowestSign = "", lowestBandSign = "";
+            int winLoseMatched = 0, highestMatched = 0, lowestMatched = 0;
 
             #region Execution
 
@@ -409,7 +409,7 @@ namespace BusinessLayer
             con.Close();
             con.Open();
             da.Fill(dtSimID);
-            simmulatorID = Convert.ToInt64(dtSimID.Rows[0]["Simulator_Id"].ToString());
+            simulatorID = Convert.ToInt64(dtSimID.Rows[0]["Simulator_Id"].ToString());
             #region WinLoss Range
 
             try
@@ -421,88 +421,88 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_WinLose_Range_5 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
 
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt);
+                da.Fill(dtWinLose);
 
-                wltrim = 0;
+                winLose = 0;
                 // Commas are stripped, so "2,000" parses as 2000.
-                wltrim = (Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty)));
-                wl = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                winLose = (Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty)));
+                winLoseSign = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
 
                 // The sign comes from the first character of the text and chooses whether negative
                 // or non-negative rows are searched.
-                if (wl == "-")
+                if (winLoseSign == "-")
                 {
-                    foreach (DataRow dr1 in dt.Rows)
+                    foreach (DataRow dr1 in dtWinLose.Rows)
                     {
-                        wlfinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (wlfinal == "-")
+                        winLoseBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (winLoseBandSign == "-")
                         {
 
-                            if (wltrim != 0)
+                            if (winLose != 0)
                             {
                                 // Matching is inclusive at both ends and does not stop at the
                                 // first hit, so overlapping rows are all raised.
-                                if (wltrim >= Convert.ToDouble(dr1["Start_Range"]) && wltrim <= Convert.ToDouble(dr1["End_Range"]))
+                                if (winLose >= Convert.ToDouble(dr1["Start_Range"]) && winLose <= Convert.ToDouble(dr1["End_Range"]))
                                 {
-                                    a1 = 1;
-                                    a = 0;
-                                    b = 0;
-                                    a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                    b = Convert.ToDouble(dr1["End_Range"]);
-                                    UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_5", simmulatorID);
+                                    winLoseMatched = 1;
+                                    startRange = 0;
+                                    endRange = 0;
+                                    startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                    endRange = Convert.ToDouble(dr1["End_Range"]);
+                                    UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_5", simulatorID);
                                 }
                             }
                         }
-                        wlfinal = "";
+                        winLoseBandSign = "";
 
                     }
                 }
                 else
                 {
-                    foreach (DataRow dr1 in dt.Rows)
+                    foreach (DataRow dr1 in dtWinLose.Rows)
                     {
-                        wlfinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (wlfinal != "-")
+                        winLoseBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (winLoseBandSign != "-")
                         {
-                            if (wltrim >= Convert.ToDouble(dr1["Start_Range"]) && wltrim <= Convert.ToDouble(dr1["End_Range"]))
+                            if (winLose >= Convert.ToDouble(dr1["Start_Range"]) && winLose <= Convert.ToDouble(dr1["End_Range"]))
                             {
-                                a1 = 1;
-                                a = 0;
-                                b = 0;
-                                a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                b = Convert.ToDouble(dr1["End_Range"]);
-                                UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_5", simmulatorID);
+                                winLoseMatched = 1;
+                                startRange = 0;
+                                endRange = 0;
+                                startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                endRange = Convert.ToDouble(dr1["End_Range"]);
+                                UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_5", simulatorID);
                             }
                         }
-                        wlfinal = "";
+                        winLoseBandSign = "";
 
                     }
                 }
-                if (a1 == 0)
+                if (winLoseMatched == 0)
                 {
 
                     // Index 21 must exist in the "_5" win/loss rows. Otherwise this section counts
                     // nothing.
-                    if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
+                    if (winLose <= Convert.ToDouble(dtWinLose.Rows[21]["Start_Range"].ToString()) && winLose >= Convert.ToDouble(dtWinLose.Rows[21]["End_Range"].ToString()))
                     {
-                        a = 0;
-                        b = 0;
-                        a = Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()); ;
-                        b = Convert.ToDouble(dt.Rows[21]["End_Range"]);
-                        UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_5", simmulatorID);
-                        a1 = 1;
+                        startRange = 0;
+                        endRange = 0;
+                        startRange = Convert.ToDouble(dtWinLose.Rows[21]["Start_Range"].ToString());
+                        endRange = Convert.ToDouble(dtWinLose.Rows[21]["End_Range"]);
+                        UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_5", simulatorID);
+                        winLoseMatched = 1;
                     }
-                    if (a1 == 0)
+                    if (winLoseMatched == 0)
                     {
                         con.Close();
                         cmd.Parameters.Clear();
                         cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
-                        cmd.Parameters.AddWithValue("@Value", wltrim.ToString());
+                        cmd.Parameters.AddWithValue("@Value", winLose.ToString());
                         cmd.Connection = con;
                         con.Open();
                         cmd.ExecuteNonQuery();
@@ -525,8 +525,8 @@ namespace BusinessLayer
 
             try
             {
-                ltrim = 0;
-                ltrim = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
+                highest = 0;
+                highest = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
                 if (con.State == ConnectionState.Open)
                 {
                     con.Close();
@@ -534,53 +534,53 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_Highest_Range_5 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dHigh);
+                da.Fill(dtHighest);
 
 
-                hi = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                highestSign = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
                 // As in "_4", negative and zero highest amounts are never matched and always go to
                 // TestRange.
-                if (hi != "-")
+                if (highestSign != "-")
                 {
-                    foreach (DataRow dr1 in dHigh.Rows)
+                    foreach (DataRow dr1 in dtHighest.Rows)
                     {
 
-                        hifinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (hifinal != "-")
+                        highestBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (highestBandSign != "-")
                         {
-                            if (ltrim != 0)
+                            if (highest != 0)
                             {
-                                if (ltrim >= Convert.ToDouble(dr1["Start_Range"]) && ltrim <= Convert.ToDouble(dr1["End_Range"]))
+                                if (highest >= Convert.ToDouble(dr1["Start_Range"]) && highest <= Convert.ToDouble(dr1["End_Range"]))
                                 {
 
-                                    a2 = 1;
-                                    a = 0;
-                                    b = 0;
-                                    a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                    b = Convert.ToDouble(dr1["End_Range"]);
-                                    UpdateWinloseRange(a, b, "Blackjack_Simulator_Highest_Range_5", simmulatorID);
+                                    highestMatched = 1;
+                                    startRange = 0;
+                                    endRange = 0;
+                                    startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                    endRange = Convert.ToDouble(dr1["End_Range"]);
+                                    UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Highest_Range_5", simulatorID);
                                 }
                             }
                         }
-                        hifinal = "";
+                        highestBandSign = "";
 
 
                     }
                 }
                 else
                 {
-                    ltrim = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
+                    highest = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
                 }
-                if (a2 == 0)
+                if (highestMatched == 0)
                 {
                     con.Close();
                     cmd.Parameters.Clear();
                     cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
-                    cmd.Parameters.AddWithValue("@Value", ltrim.ToString());
+                    cmd.Parameters.AddWithValue("@Value", highest.ToString());
                     cmd.Connection = con;
                     con.Open();
                     cmd.ExecuteNonQuery();
@@ -601,8 +601,8 @@ namespace BusinessLayer
 
             try
             {
-                utrim = 0;
-                utrim = (Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)));
+                lowest = 0;
+                lowest = (Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)));
                 if (con.State == ConnectionState.Open)
                 {
                     con.Close();
@@ -610,61 +610,61 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_Lowest_Range_5 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dLow);
+                da.Fill(dtLowest);
 
 
-                li = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                lowestSign = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
                 // As in "_4", non-negative lowest amounts reach only the reversed-bound row 21
                 // check.
-                if (li == "-")
+                if (lowestSign == "-")
                 {
-                    foreach (DataRow dr1 in dLow.Rows)
+                    foreach (DataRow dr1 in dtLowest.Rows)
                     {
 
-                        lifinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        lowestBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
 
-                        if (lifinal == "-")
+                        if (lowestBandSign == "-")
                         {
-                            if (utrim >= Convert.ToDouble(dr1["Start_Range"].ToString()) && utrim <= Convert.ToDouble(dr1["End_Range"].ToString()))
+                            if (lowest >= Convert.ToDouble(dr1["Start_Range"].ToString()) && lowest <= Convert.ToDouble(dr1["End_Range"].ToString()))
                             {
-                                a3 = 1;
-                                a = 0;
-                                b = 0;
-                                a = Convert.ToDouble(dr1["Start_Range"].ToString()); ;
-                                b = Convert.ToDouble(dr1["End_Range"].ToString());
-                                UpdateWinloseRange(a, b, "Blackjack_Simulator_Lowest_Range_5", simmulatorID);
+                                lowestMatched = 1;
+                                startRange = 0;
+                                endRange = 0;
+                                startRange = Convert.ToDouble(dr1["Start_Range"].ToString());
+                                endRange = Convert.ToDouble(dr1["End_Range"].ToString());
+                                UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Lowest_Range_5", simulatorID);
                             }
                         }
-                        lifinal = "";
+                        lowestBandSign = "";
 
                     }
                 }
                 else
                 {
                 }
-                if (a3 == 0)
+                if (lowestMatched == 0)
                 {
                     // The match uses reversed bounds, with value at most Start_Range and at least
                     // End_Range, and requires 22 or more "_5" lowest rows.
-                    if (utrim <= Convert.ToDouble(dLow.Rows[21]["Start_Range"].ToString()) && utrim >= Convert.ToDouble(dLow.Rows[21]["End_Range"].ToString()))
+                    if (lowest <= Convert.ToDouble(dtLowest.Rows[21]["Start_Range"].ToString()) && lowest >= Convert.ToDouble(dtLowest.Rows[21]["End_Range"].ToString()))
                     {
-                        a = 0;
-                        b = 0;
-                        a = Convert.ToDouble(dLow.Rows[21]["Start_Range"].ToString());
-                        b = Convert.ToDouble(dLow.Rows[21]["End_Range"].ToString());
-                        UpdateWinloseRange(a, b, "Blackjack_Simulator_Lowest_Range_5", simmulatorID);
-                        a3 = 1;
+                        startRange = 0;
+                        endRange = 0;
+                        startRange = Convert.ToDouble(dtLowest.Rows[21]["Start_Range"].ToString());
+                        endRange = Convert.ToDouble(dtLowest.Rows[21]["End_Range"].ToString());
+                        UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Lowest_Range_5", simulatorID);
+                        lowestMatched = 1;
                     }
-                    if (a3 == 0)
+                    if (lowestMatched == 0)
                     {
                         con.Close();
                         cmd.Parameters.Clear();
                         cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
-                        cmd.Parameters.AddWithValue("@Value", utrim.ToString());
+                        cmd.Parameters.AddWithValue("@Value", lowest.ToString());
                         cmd.Connection = con;
                         con.Open();
                         cmd.ExecuteNonQuery();
@@ -691,23 +691,23 @@ namespace BusinessLayer
         /// </summary>
         public void InsertIntoRange_6(ArrayList itemList, long SetID, short cntGame, String SessionId)
         {
-            Int64 simmulatorID;
+            Int64 simulatorID;
             SqlCommand cmd = new SqlCommand();
             SqlDataAdapter da = new SqlDataAdapter(cmd);
             StrategyObject strategyobj = new StrategyObject();
-            DataTable dt = new DataTable();
+            DataTable dtWinLose = new DataTable();
             DataTable dtSimID = new DataTable();
-            DataTable dHigh = new DataTable();
-            DataTable dLow = new DataTable();
+            DataTable dtHighest = new DataTable();
+            DataTable dtLowest = new DataTable();
 
-            double a, b;
-            double utrim = 0;
-            double ltrim = 0;
-            double wltrim = 0;
-            string wl = "", wlfinal = "";
-            string hi = "", hifinal = "";
-            string li = "", lifinal = "";
-            int a1 = 0, a2 = 0, a3 = 0;//hanling perfect amount values
+            double startRange, endRange;
+            double lowest = 0;
+            double highest = 0;
+            double winLose = 0;
+            string winLoseSign = "", winLoseBandSign = "";
+            string highestSign = "", highestBandSign = "";
+            string lowestSign = "", lowestBandSign = "";
+            int winLoseMatched = 0, highestMatched = 0, lowestMatched = 0;
 
             #region Execution
 
@@ -724,7 +724,7 @@ namespace BusinessLayer
             con.Close();
             con.Open();
             da.Fill(dtSimID);
-            simmulatorID = Convert.ToInt64(dtSimID.Rows[0]["Simulator_Id"].ToString());
+            simulatorID = Convert.ToInt64(dtSimID.Rows[0]["Simulator_Id"].ToString());
             #region WinLoss Range
 
             try
@@ -736,88 +736,88 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_WinLose_Range_6 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
 
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dt);
+                da.Fill(dtWinLose);
 
-                wltrim = 0;
+                winLose = 0;
                 // Commas are stripped before parsing, so "-1,500" parses as -1500.
-                wltrim = (Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty)));
-                wl = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                winLose = (Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty)));
+                winLoseSign = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
 
                 // The sign comes from the first character of the text and selects whether the rows
                 // beginning with "-" are searched or the others.
-                if (wl == "-")
+                if (winLoseSign == "-")
                 {
-                    foreach (DataRow dr1 in dt.Rows)
+                    foreach (DataRow dr1 in dtWinLose.Rows)
                     {
-                        wlfinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (wlfinal == "-")
+                        winLoseBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (winLoseBandSign == "-")
                         {
 
-                            if (wltrim != 0)
+                            if (winLose != 0)
                             {
                                 // Both bounds are inclusive. A boundary value raises each row that
                                 // contains it.
-                                if (wltrim >= Convert.ToDouble(dr1["Start_Range"]) && wltrim <= Convert.ToDouble(dr1["End_Range"]))
+                                if (winLose >= Convert.ToDouble(dr1["Start_Range"]) && winLose <= Convert.ToDouble(dr1["End_Range"]))
                                 {
-                                    a1 = 1;
-                                    a = 0;
-                                    b = 0;
-                                    a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                    b = Convert.ToDouble(dr1["End_Range"]);
-                                    UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_6", simmulatorID);
+                                    winLoseMatched = 1;
+                                    startRange = 0;
+                                    endRange = 0;
+                                    startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                    endRange = Convert.ToDouble(dr1["End_Range"]);
+                                    UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_6", simulatorID);
                                 }
                             }
                         }
-                        wlfinal = "";
+                        winLoseBandSign = "";
 
                     }
                 }
                 else
                 {
-                    foreach (DataRow dr1 in dt.Rows)
+                    foreach (DataRow dr1 in dtWinLose.Rows)
                     {
-                        wlfinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (wlfinal != "-")
+                        winLoseBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (winLoseBandSign != "-")
                         {
-                            if (wltrim >= Convert.ToDouble(dr1["Start_Range"]) && wltrim <= Convert.ToDouble(dr1["End_Range"]))
+                            if (winLose >= Convert.ToDouble(dr1["Start_Range"]) && winLose <= Convert.ToDouble(dr1["End_Range"]))
                             {
-                                a1 = 1;
-                                a = 0;
-                                b = 0;
-                                a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                b = Convert.ToDouble(dr1["End_Range"]);
-                                UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_6", simmulatorID);
+                                winLoseMatched = 1;
+                                startRange = 0;
+                                endRange = 0;
+                                startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                endRange = Convert.ToDouble(dr1["End_Range"]);
+                                UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_6", simulatorID);
                             }
                         }
-                        wlfinal = "";
+                        winLoseBandSign = "";
 
                     }
                 }
-                if (a1 == 0)
+                if (winLoseMatched == 0)
                 {
 
                     // Index 21 must exist in the "_6" win/loss rows. With a shorter table this section
                     // counts nothing.
-                    if (wltrim <= Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()) && wltrim >= Convert.ToDouble(dt.Rows[21]["End_Range"].ToString()))
+                    if (winLose <= Convert.ToDouble(dtWinLose.Rows[21]["Start_Range"].ToString()) && winLose >= Convert.ToDouble(dtWinLose.Rows[21]["End_Range"].ToString()))
                     {
-                        a = 0;
-                        b = 0;
-                        a = Convert.ToDouble(dt.Rows[21]["Start_Range"].ToString()); ;
-                        b = Convert.ToDouble(dt.Rows[21]["End_Range"]);
-                        UpdateWinloseRange(a, b, "Blackjack_Simulator_WinLose_Range_6", simmulatorID);
-                        a1 = 1;
+                        startRange = 0;
+                        endRange = 0;
+                        startRange = Convert.ToDouble(dtWinLose.Rows[21]["Start_Range"].ToString());
+                        endRange = Convert.ToDouble(dtWinLose.Rows[21]["End_Range"]);
+                        UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_WinLose_Range_6", simulatorID);
+                        winLoseMatched = 1;
                     }
-                    if (a1 == 0)
+                    if (winLoseMatched == 0)
                     {
                         con.Close();
                         cmd.Parameters.Clear();
                         cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Winlose_Range')";
-                        cmd.Parameters.AddWithValue("@Value", wltrim.ToString());
+                        cmd.Parameters.AddWithValue("@Value", winLose.ToString());
                         cmd.Connection = con;
                         con.Open();
                         cmd.ExecuteNonQuery();
@@ -840,8 +840,8 @@ namespace BusinessLayer
 
             try
             {
-                ltrim = 0;
-                ltrim = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
+                highest = 0;
+                highest = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
                 if (con.State == ConnectionState.Open)
                 {
                     con.Close();
@@ -849,53 +849,53 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_Highest_Range_6 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dHigh);
+                da.Fill(dtHighest);
 
 
-                hi = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                highestSign = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
                 // Negative and zero highest amounts are never matched here and always reach
                 // TestRange.
-                if (hi != "-")
+                if (highestSign != "-")
                 {
-                    foreach (DataRow dr1 in dHigh.Rows)
+                    foreach (DataRow dr1 in dtHighest.Rows)
                     {
 
-                        hifinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
-                        if (hifinal != "-")
+                        highestBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        if (highestBandSign != "-")
                         {
-                            if (ltrim != 0)
+                            if (highest != 0)
                             {
-                                if (ltrim >= Convert.ToDouble(dr1["Start_Range"]) && ltrim <= Convert.ToDouble(dr1["End_Range"]))
+                                if (highest >= Convert.ToDouble(dr1["Start_Range"]) && highest <= Convert.ToDouble(dr1["End_Range"]))
                                 {
 
-                                    a2 = 1;
-                                    a = 0;
-                                    b = 0;
-                                    a = Convert.ToDouble(dr1["Start_Range"]); ;
-                                    b = Convert.ToDouble(dr1["End_Range"]);
-                                    UpdateWinloseRange(a, b, "Blackjack_Simulator_Highest_Range_6", simmulatorID);
+                                    highestMatched = 1;
+                                    startRange = 0;
+                                    endRange = 0;
+                                    startRange = Convert.ToDouble(dr1["Start_Range"]);
+                                    endRange = Convert.ToDouble(dr1["End_Range"]);
+                                    UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Highest_Range_6", simulatorID);
                                 }
                             }
                         }
-                        hifinal = "";
+                        highestBandSign = "";
 
 
                     }
                 }
                 else
                 {
-                    ltrim = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
+                    highest = (Convert.ToDouble(itemList[9].ToString().Replace(",", string.Empty)));
                 }
-                if (a2 == 0)
+                if (highestMatched == 0)
                 {
                     con.Close();
                     cmd.Parameters.Clear();
                     cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Highest_range')";
-                    cmd.Parameters.AddWithValue("@Value", ltrim.ToString());
+                    cmd.Parameters.AddWithValue("@Value", highest.ToString());
                     cmd.Connection = con;
                     con.Open();
                     cmd.ExecuteNonQuery();
@@ -916,8 +916,8 @@ namespace BusinessLayer
 
             try
             {
-                utrim = 0;
-                utrim = (Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)));
+                lowest = 0;
+                lowest = (Convert.ToDouble(itemList[8].ToString().Replace(",", string.Empty)));
                 if (con.State == ConnectionState.Open)
                 {
                     con.Close();
@@ -925,60 +925,60 @@ namespace BusinessLayer
                 con.Open();
                 cmd.Parameters.Clear();
                 cmd.CommandText = "SELECT Start_Range,End_Range FROM Blackjack_Simulator_Lowest_Range_6 WHERE Simulator_Id = @SimulatorID";
-                cmd.Parameters.AddWithValue("@SimulatorID", simmulatorID);
+                cmd.Parameters.AddWithValue("@SimulatorID", simulatorID);
                 cmd.Connection = con;
                 con.Close();
                 con.Open();
-                da.Fill(dLow);
+                da.Fill(dtLowest);
 
 
-                li = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                lowestSign = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
                 // Non-negative lowest amounts skip the loop and reach only the row 21 check.
-                if (li == "-")
+                if (lowestSign == "-")
                 {
-                    foreach (DataRow dr1 in dLow.Rows)
+                    foreach (DataRow dr1 in dtLowest.Rows)
                     {
 
-                        lifinal = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
+                        lowestBandSign = (Convert.ToString(dr1["Start_Range"])).Substring(0, 1);
 
-                        if (lifinal == "-")
+                        if (lowestBandSign == "-")
                         {
-                            if (utrim >= Convert.ToDouble(dr1["Start_Range"].ToString()) && utrim <= Convert.ToDouble(dr1["End_Range"].ToString()))
+                            if (lowest >= Convert.ToDouble(dr1["Start_Range"].ToString()) && lowest <= Convert.ToDouble(dr1["End_Range"].ToString()))
                             {
-                                a3 = 1;
-                                a = 0;
-                                b = 0;
-                                a = Convert.ToDouble(dr1["Start_Range"].ToString()); ;
-                                b = Convert.ToDouble(dr1["End_Range"].ToString());
-                                UpdateWinloseRange(a, b, "Blackjack_Simulator_Lowest_Range_6", simmulatorID);
+                                lowestMatched = 1;
+                                startRange = 0;
+                                endRange = 0;
+                                startRange = Convert.ToDouble(dr1["Start_Range"].ToString());
+                                endRange = Convert.ToDouble(dr1["End_Range"].ToString());
+                                UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Lowest_Range_6", simulatorID);
                             }
                         }
-                        lifinal = "";
+                        lowestBandSign = "";
 
                     }
                 }
                 else
                 {
                 }
-                if (a3 == 0)
+                if (lowestMatched == 0)
                 {
                     // The match uses reversed bounds on row 21 and requires at least 22 "_6"
                     // lowest rows.
-                    if (utrim <= Convert.ToDouble(dLow.Rows[21]["Start_Range"].ToString()) && utrim >= Convert.ToDouble(dLow.Rows[21]["End_Range"].ToString()))
+                    if (lowest <= Convert.ToDouble(dtLowest.Rows[21]["Start_Range"].ToString()) && lowest >= Convert.ToDouble(dtLowest.Rows[21]["End_Range"].ToString()))
                     {
-                        a = 0;
-                        b = 0;
-                        a = Convert.ToDouble(dLow.Rows[21]["Start_Range"].ToString());
-                        b = Convert.ToDouble(dLow.Rows[21]["End_Range"].ToString());
-                        UpdateWinloseRange(a, b, "Blackjack_Simulator_Lowest_Range_6", simmulatorID);
-                        a3 = 1;
+                        startRange = 0;
+                        endRange = 0;
+                        startRange = Convert.ToDouble(dtLowest.Rows[21]["Start_Range"].ToString());
+                        endRange = Convert.ToDouble(dtLowest.Rows[21]["End_Range"].ToString());
+                        UpdateWinloseRange(startRange, endRange, "Blackjack_Simulator_Lowest_Range_6", simulatorID);
+                        lowestMatched = 1;
                     }
-                    if (a3 == 0)
+                    if (lowestMatched == 0)
                     {
                         con.Close();
                         cmd.Parameters.Clear();
                         cmd.CommandText = "Insert into TestRange(Winlosss,Forwhich) values(@Value,'Lowest_Range')";
-                        cmd.Parameters.AddWithValue("@Value", utrim.ToString());
+                        cmd.Parameters.AddWithValue("@Value", lowest.ToString());
                         cmd.Connection = con;
                         con.Open();
                         cmd.ExecuteNonQuery();
