@@ -91,7 +91,7 @@ namespace BusinessLayer
                 // the current culture, and an empty or non-numeric value throws into the catch.
                 l_WinLose_Value = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
                 //Make Check For neagative Value For WinLose Value.
-                F_Val_WL = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                F_Val_WL = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // The sign is read from the first character of the text, not from the number. "-0"
                 // therefore takes the negative branch, and an empty string makes Substring throw.
                 if (F_Val_WL == "-")
@@ -240,7 +240,7 @@ namespace BusinessLayer
 
                     //update Values And Make Check Whether Actual Value Falls in Start And End Range.
                     string F_L = "";
-                    F_Val_H = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                    F_Val_H = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                     // Only values whose text does not start with "-" are bucketed. A negative
                     // highest value skips the loop, leaves Highestflag at 0 and is always logged.
@@ -341,7 +341,7 @@ namespace BusinessLayer
                     string F_Val_L = "";
                     // The same first-character sign test is used here. An empty itemList[8] throws
                     // and the catch below hands the error on to the caller.
-                    F_Val_L = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                    F_Val_L = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                     if (F_Val_L == "-")
                     {
@@ -487,7 +487,7 @@ namespace BusinessLayer
                 l_WinLose_Value = 0;
                 l_WinLose_Value = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
                 //Make Check For neagative Value For WinLose Value.
-                F_Val_WL = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                F_Val_WL = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // The sign comes from the first character of the text. "-0" counts as negative,
                 // and an empty value throws into the catch.
                 if (F_Val_WL == "-")
@@ -620,7 +620,7 @@ namespace BusinessLayer
 
                     //update Values And Make Check Whether Actual Value Falls in Start And End Range.
                     string F_L = "";
-                    F_Val_H = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                    F_Val_H = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                     // Negative highest values are never matched and are always logged as
                     // 'Highest_range'.
@@ -714,7 +714,7 @@ namespace BusinessLayer
                     string F_L = "";
 
                     string F_Val_L = "";
-                    F_Val_L = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                    F_Val_L = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                     // Only negative lowest values enter the bucket loop. Positive ones rely on the
                     // row-21 check below.
@@ -857,7 +857,7 @@ namespace BusinessLayer
                 // The commas are removed before parsing, so "-3,400" parses as -3400.
                 l_WinLose_Value = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
                 //Make Check For neagative Value For WinLose Value.
-                F_Val_WL = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                F_Val_WL = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // This tests the first character of the text, not the parsed sign.
                 if (F_Val_WL == "-")
                 {
@@ -989,7 +989,7 @@ namespace BusinessLayer
 
                     //update Values And Make Check Whether Actual Value Falls in Start And End Range.
                     string F_L = "";
-                    F_Val_H = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                    F_Val_H = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                     // Negative highest values bypass the buckets and go to TestRange.
                     if (F_Val_H != "-")
@@ -1082,7 +1082,7 @@ namespace BusinessLayer
                     string F_L = "";
 
                     string F_Val_L = "";
-                    F_Val_L = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                    F_Val_L = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                     // Positive lowest values skip this loop entirely.
                     if (F_Val_L == "-")

@@ -108,7 +108,7 @@ namespace BusinessLayer
                 // The sign is taken from the first character of the text rather than from the
                 // parsed number. An empty string makes Substring throw, which also ends this
                 // block.
-                Winlose_Escape = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Winlose_Escape = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
 
                 // Negative values are compared only with rows whose Start_Range text begins with
@@ -271,7 +271,7 @@ namespace BusinessLayer
                 con.Open();//db connection state open
                 da1.Fill(DTHighest);
 
-                Highest_Escape = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Highest_Escape = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
 
                 // Only non-negative highest values are compared with ranges, and only with rows
@@ -378,7 +378,7 @@ namespace BusinessLayer
                 da1.Fill(DTLowest);
 
 
-                Lowest_Escape = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Lowest_Escape = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // Only negative lowest values are compared with rows, and only with rows whose
                 // Start_Range begins with "-". A non-negative lowest value goes straight to the
@@ -554,7 +554,7 @@ namespace BusinessLayer
 
                 // The sign comes from the first character of the comma-stripped text. Empty text
                 // throws and ends this block.
-                Winlose_Escape = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Winlose_Escape = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
 
                 // A negative value is compared only with rows starting with "-". Other values are
@@ -698,7 +698,7 @@ namespace BusinessLayer
                 con.Open();//db connection state open
                 da1.Fill(DTHighest);
 
-                Highest_Escape = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Highest_Escape = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
 
                 // Only non-negative highest values are range-checked, and there is no row-21
@@ -798,7 +798,7 @@ namespace BusinessLayer
                 da1.Fill(DTLowest);
 
 
-                Lowest_Escape = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Lowest_Escape = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // Only negative lowest values are compared in the loop. Non-negative ones rely
                 // only on the row-21 check.
@@ -970,7 +970,7 @@ namespace BusinessLayer
 
                 // The sign is read from the first character of the text. Empty input throws and
                 // skips the step.
-                Winlose_Escape = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Winlose_Escape = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
 
                 if (Winlose_Escape == "-")
@@ -1108,7 +1108,7 @@ namespace BusinessLayer
                 con.Open();//db connection state open
                 da1.Fill(DTHighest);
 
-                Highest_Escape = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Highest_Escape = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
 
                 // Non-negative highest values only. Negative ones are logged through the else
@@ -1205,7 +1205,7 @@ namespace BusinessLayer
                 da1.Fill(DTLowest);
 
 
-                Lowest_Escape = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Lowest_Escape = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // Only negative lowest values are compared with the "-"-prefixed rows. Other
                 // values depend on the row-21 check.

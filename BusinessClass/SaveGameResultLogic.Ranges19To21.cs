@@ -82,7 +82,7 @@ namespace BusinessLayer
                 win_rangevalue = Convert.ToDouble(itemList[1].ToString().Replace(",",string.Empty));
                 // Substring(0, 1) throws on an empty string. The catch then hands the error on to
                 // the caller.
-                Net_Profit = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Net_Profit = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // The sign comes from the first character of the text, not from the parsed number.
                 // A value starting with "-" is compared only with bands whose Start_Range text
@@ -202,7 +202,7 @@ namespace BusinessLayer
                 con.Close();
                 con.Open();
                 da.Fill(highest_bands);
-                HRvalue = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                HRvalue = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // Only a value without a leading "-" is searched, and only against non-negative
                 // bands. A negative highest value goes to the else branch and is always logged to
@@ -283,7 +283,7 @@ namespace BusinessLayer
                 con.Close();
                 con.Open();
                 da.Fill(lowest_bands);
-                LRvalue = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LRvalue = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Only a negative lowest value is searched, and only against bands that start with
                 // "-". A non-negative value, including 0, goes straight to the row-21 fallback and
                 // then to the log.
@@ -408,7 +408,7 @@ namespace BusinessLayer
                 da.Fill(win_bands);
                 win_rangevalue = 0;
                 win_rangevalue = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
-                Net_Profit = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Net_Profit = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 if (Net_Profit == "-")
                 {
@@ -508,7 +508,7 @@ namespace BusinessLayer
                 con.Close();
                 con.Open();
                 da.Fill(highest_bands);
-                HRvalue = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                HRvalue = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 if (HRvalue != "-")
                 {
@@ -578,7 +578,7 @@ namespace BusinessLayer
                 con.Close();
                 con.Open();
                 da.Fill(lowest_bands);
-                LRvalue = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LRvalue = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 if (LRvalue == "-")
                 {
                     foreach (DataRow row in lowest_bands.Rows)
@@ -697,7 +697,7 @@ namespace BusinessLayer
                 da.Fill(win_bands);
                 win_rangevalue = 0;
                 win_rangevalue = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
-                Net_Profit = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Net_Profit = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 if (Net_Profit == "-")
                 {
@@ -797,7 +797,7 @@ namespace BusinessLayer
                 con.Close();
                 con.Open();
                 da.Fill(highest_bands);
-                HRvalue = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                HRvalue = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 if (HRvalue != "-")
                 {
@@ -867,7 +867,7 @@ namespace BusinessLayer
                 con.Close();
                 con.Open();
                 da.Fill(lowest_bands);
-                LRvalue = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LRvalue = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 if (LRvalue == "-")
                 {
                     foreach (DataRow row in lowest_bands.Rows)

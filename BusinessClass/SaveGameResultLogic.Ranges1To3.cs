@@ -98,7 +98,7 @@ namespace BusinessLayer
                 // The sign is taken from the first character of the text, not from the parsed
                 // number, so "-0" counts as negative here. An empty value throws on Substring, and
                 // the catch hands the error on to the caller.
-                LowestWinLoseRangeSign = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LowestWinLoseRangeSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // A negative win/loss is only tested against bands whose Start_Range text starts
                 // with "-". A non-negative one is only tested against the other bands, so a band
@@ -246,7 +246,7 @@ namespace BusinessLayer
                 da.Fill(dt_Highest);
 
 
-                HighestRangeSign = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                HighestRangeSign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Only a non-negative highest value is tested against the bands, and only against
                 // bands whose Start_Range does not start with "-".
                 if (HighestRangeSign != "-")
@@ -332,7 +332,7 @@ namespace BusinessLayer
 
                 // The sign comes from the first character of itemList[8]. An empty string throws
                 // here and the error reaches the caller.
-                LowestWinLoseRangeSign = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LowestWinLoseRangeSign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Only a negative lowest value goes through the band loop. A non-negative one
                 // skips straight to the index-21 check.
                 if (LowestWinLoseRangeSign == "-")
@@ -484,7 +484,7 @@ namespace BusinessLayer
 
                 // A leading "-" sends the win/loss into the negative-band loop. Anything else goes
                 // to the non-negative loop, where zero is skipped.
-                LowestWinLoseRangeSign = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LowestWinLoseRangeSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 if (LowestWinLoseRangeSign == "-")
                 {
@@ -606,7 +606,7 @@ namespace BusinessLayer
                 da.Fill(dt_Highest);
 
 
-                HighestRangeSign = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                HighestRangeSign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // A negative highest value is never matched in the "_2" tables and is always
                 // logged.
                 if (HighestRangeSign != "-")
@@ -679,7 +679,7 @@ namespace BusinessLayer
                 con.Open();
 
                 da.Fill(dt_Lowest);
-                LowestWinLoseRangeSign = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LowestWinLoseRangeSign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // A non-negative lowest value skips the band loop and can only match the row at
                 // index 21.
                 if (LowestWinLoseRangeSign == "-")
@@ -817,7 +817,7 @@ namespace BusinessLayer
                 LowWinLose = 0.0;
                 LowWinLose = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
 
-                LowestWinLoseRangeSign = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LowestWinLoseRangeSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // Sign detection is the same as in the other sets. The zero rules that follow are
                 // different.
@@ -942,7 +942,7 @@ namespace BusinessLayer
                 da.Fill(dt_Highest);
 
 
-                HighestRangeSign = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                HighestRangeSign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Negative highest values are never matched in the "_3" tables and are always
                 // logged.
                 if (HighestRangeSign != "-")
@@ -1019,7 +1019,7 @@ namespace BusinessLayer
 
                 da.Fill(dt_Lowest);
 
-                LowestWinLoseRangeSign = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                LowestWinLoseRangeSign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Only a negative lowest value is tested in the loop. Zero and positive values
                 // depend on the row at index 21.
                 if (LowestWinLoseRangeSign == "-")

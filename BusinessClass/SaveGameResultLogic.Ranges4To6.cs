@@ -84,7 +84,7 @@ namespace BusinessLayer
                 // The sign is read from the first character of the text, not from the parsed
                 // number. This choice decides whether only negative ranges or only non-negative
                 // ranges are searched.
-                winLoseSign = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                winLoseSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // A range counts as negative when its Start_Range text begins with "-". A negative
                 // amount is compared only with those rows.
@@ -209,7 +209,7 @@ namespace BusinessLayer
                 da.Fill(dtHighest);
 
 
-                highestSign = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                highestSign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Only non-negative highest amounts are matched. There is no row 21 fallback in
                 // this section.
                 if (highestSign != "-")
@@ -294,7 +294,7 @@ namespace BusinessLayer
                 da.Fill(dtLowest);
 
 
-                lowestSign = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                lowestSign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Only negative lowest amounts are searched in the loop, against rows whose
                 // Start_Range begins with "-". Unlike the win/loss section, zero is not excluded
                 // here.
@@ -431,7 +431,7 @@ namespace BusinessLayer
                 winLose = 0;
                 // Commas are stripped, so "2,000" parses as 2000.
                 winLose = (Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty)));
-                winLoseSign = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                winLoseSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // The sign comes from the first character of the text and chooses whether negative
                 // or non-negative rows are searched.
@@ -541,7 +541,7 @@ namespace BusinessLayer
                 da.Fill(dtHighest);
 
 
-                highestSign = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                highestSign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // As in "_4", negative and zero highest amounts are never matched and always go to
                 // TestRange.
                 if (highestSign != "-")
@@ -617,7 +617,7 @@ namespace BusinessLayer
                 da.Fill(dtLowest);
 
 
-                lowestSign = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                lowestSign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // As in "_4", non-negative lowest amounts reach only the reversed-bound row 21
                 // check.
                 if (lowestSign == "-")
@@ -746,7 +746,7 @@ namespace BusinessLayer
                 winLose = 0;
                 // Commas are stripped before parsing, so "-1,500" parses as -1500.
                 winLose = (Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty)));
-                winLoseSign = (Convert.ToString(itemList[1].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                winLoseSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // The sign comes from the first character of the text and selects whether the rows
                 // beginning with "-" are searched or the others.
@@ -856,7 +856,7 @@ namespace BusinessLayer
                 da.Fill(dtHighest);
 
 
-                highestSign = (Convert.ToString(itemList[9].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                highestSign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Negative and zero highest amounts are never matched here and always reach
                 // TestRange.
                 if (highestSign != "-")
@@ -932,7 +932,7 @@ namespace BusinessLayer
                 da.Fill(dtLowest);
 
 
-                lowestSign = (Convert.ToString(itemList[8].ToString().Replace(",", string.Empty))).Substring(0, 1);
+                lowestSign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Non-negative lowest amounts skip the loop and reach only the row 21 check.
                 if (lowestSign == "-")
                 {

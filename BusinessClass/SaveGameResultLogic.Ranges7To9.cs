@@ -72,7 +72,7 @@ namespace BusinessLayer
                 // The sign is taken from the first character of the text, not from the parsed
                 // number. "0" and "0.00" therefore count as non-negative. An empty string throws
                 // on Substring, and the error reaches the caller.
-                WinLossColumnSign = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                WinLossColumnSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // Negative results are compared only with brackets whose stored Start_Range text
                 // begins with "-". Non-negative results are compared only with the others. This
@@ -204,7 +204,7 @@ namespace BusinessLayer
                 con.Open();
                 ad.Fill(dtHighest_Range);
 
-                Highest_Rangesign = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Highest_Rangesign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Highest-balance brackets are searched only for values whose text does not start
                 // with "-". A negative highest balance never matches; it falls through to the
                 // TestRange insert with its parsed value.
@@ -287,7 +287,7 @@ namespace BusinessLayer
                 con.Open();
                 ad.Fill(dtLowest_Range);
 
-                Lowest_Rangesign = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Lowest_Rangesign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 // Only negative lowest balances are searched against the negative brackets. A zero
                 // or positive lowest balance skips the search and goes straight to the row-21
                 // fallback below.
@@ -413,7 +413,7 @@ namespace BusinessLayer
 
                 WinLossColumn = 0;
                 WinLossColumn = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
-                WinLossColumnSign = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                WinLossColumnSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 // Side selection works as in InsertIntoRange_7: it uses the first character of the
                 // value text and of each Start_Range text.
@@ -516,7 +516,7 @@ namespace BusinessLayer
                 con.Open();
                 ad.Fill(dtHighest_Range);
 
-                Highest_Rangesign = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Highest_Rangesign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 if (Highest_Rangesign != "-")
                 {
                     foreach (DataRow dr in dtHighest_Range.Rows)
@@ -588,7 +588,7 @@ namespace BusinessLayer
                 con.Open();
                 ad.Fill(dtLowest_Range);
 
-                Lowest_Rangesign = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Lowest_Rangesign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 if (Lowest_Rangesign == "-")
                 {
                     foreach (DataRow dr in dtLowest_Range.Rows)
@@ -699,7 +699,7 @@ namespace BusinessLayer
 
                 WinLossColumn = 0;
                 WinLossColumn = Convert.ToDouble(itemList[1].ToString().Replace(",", string.Empty));
-                WinLossColumnSign = Convert.ToString(itemList[1].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                WinLossColumnSign = itemList[1].ToString().Replace(",", string.Empty).Substring(0, 1);
 
                 if (WinLossColumnSign == "-")
                 {
@@ -800,7 +800,7 @@ namespace BusinessLayer
                 con.Open();
                 ad.Fill(dtHighest_Range);
 
-                Highest_Rangesign = Convert.ToString(itemList[9].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Highest_Rangesign = itemList[9].ToString().Replace(",", string.Empty).Substring(0, 1);
                 if (Highest_Rangesign != "-")
                 {
                     foreach (DataRow dr in dtHighest_Range.Rows)
@@ -872,7 +872,7 @@ namespace BusinessLayer
                 con.Open();
                 ad.Fill(dtLowest_Range);
 
-                Lowest_Rangesign = Convert.ToString(itemList[8].ToString().Replace(",", string.Empty)).Substring(0, 1);
+                Lowest_Rangesign = itemList[8].ToString().Replace(",", string.Empty).Substring(0, 1);
                 if (Lowest_Rangesign == "-")
                 {
                     foreach (DataRow dr in dtLowest_Range.Rows)

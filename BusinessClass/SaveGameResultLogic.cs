@@ -87,7 +87,7 @@ namespace BusinessLayer
                 SqlCmd.Parameters.AddWithValue("@Save_ID", SetID);
                 SqlCmd.Parameters.AddWithValue("@Player_Seq", Convert.ToString(itemList[0]));
                 SqlCmd.Parameters.AddWithValue("@Player_dealer_flag", DBNull.Value);
-                SqlCmd.Parameters.AddWithValue("@Win_Lost_Amount", Convert.ToString(itemList[1].ToString().Replace(",", String.Empty)));
+                SqlCmd.Parameters.AddWithValue("@Win_Lost_Amount", itemList[1].ToString().Replace(",", String.Empty));
                 SqlCmd.Parameters.AddWithValue("@EV", Convert.ToString(itemList[2]));
                 SqlCmd.Parameters.AddWithValue("@TOTAL_BETS", Convert.ToString(itemList[3]));
                 SqlCmd.Parameters.AddWithValue("@BUST", Convert.ToString(itemList[4]));
@@ -344,23 +344,23 @@ namespace BusinessLayer
                 Table.Append("<tr bgcolor=#F5F5DC><td> From </td> <td> To </td><td>Occurs</td> <td >%Occurs</td><td >EV(%Win)</td></td><td>BetinUnits</td><td>Original bets</td><td>Occurs per hour</td><td>Total earning per hour</td><td>Per bet</td><td>Percentage of earning</td></tr>");
                 Table.Append("");
                 double totEarninBets = 0, totEarninPhour = 0;
-                DataTable myGlo = GetRoutineCount(Convert.ToInt64(settings_id));
+                DataTable routineCount = GetRoutineCount(Convert.ToInt64(settings_id));
                 DataColumn newDataBetCol = new DataColumn();
                 newDataBetCol.ColumnName = "BetinUnits";
                 dt.Columns.Add(newDataBetCol);
-                DataTable myGlo1 = new DataTable();
+                DataTable betInUnits = new DataTable();
                 foreach (DataRow dr in dt.Rows)
                 {
                     for (int t = 1; t <= 24; t++)
                     {
                         if (Convert.ToInt32(dr["Save_Cards"].ToString()) == t)
                         {
-                            myGlo1 = GetBet_in_Units(t.ToString(), settings_id);
+                            betInUnits = GetBet_in_Units(t.ToString(), settings_id);
 
                         }
 
                     }
-                    dr["BetinUnits"] = myGlo1.Rows[0]["BetAmt"].ToString();
+                    dr["BetinUnits"] = betInUnits.Rows[0]["BetAmt"].ToString();
 
                 }
 

@@ -294,7 +294,7 @@ namespace BusinessLayer
             // procedure then applies its default or fails.
             if (obj.expiredate == "")
             {
-                cmdinsert.Parameters.AddWithValue("@expiredate",(object)DBNull.Value);
+                cmdinsert.Parameters.AddWithValue("@expiredate", DBNull.Value);
             }
             else
             {
@@ -728,7 +728,7 @@ namespace BusinessLayer
                 // to the server for date conversion.
                 if (obj.expiredate == "")
                 {
-                    cmdinsert.Parameters.AddWithValue("@expiredate", (object)DBNull.Value);
+                    cmdinsert.Parameters.AddWithValue("@expiredate", DBNull.Value);
 
                 }
                 else
@@ -937,7 +937,7 @@ namespace BusinessLayer
                 // becomes SQL NULL.
                 if (obj.Simulator_Expire_Date == "")
                 {
-                    cmdinsert.Parameters.AddWithValue("@expiredate", (object)DBNull.Value);
+                    cmdinsert.Parameters.AddWithValue("@expiredate", DBNull.Value);
                 }
                 else
                 {
@@ -983,14 +983,14 @@ namespace BusinessLayer
 
                 cmdselect.Parameters.AddWithValue("@Note_Id", Note_Id);
 
-                SqlParameter retwval = new SqlParameter();
-                retwval.ParameterName = "@flag";
+                SqlParameter flagParam = new SqlParameter();
+                flagParam.ParameterName = "@flag";
                 // A Bit output parameter needs no size. It arrives as a bool, or as DBNull if the
                 // procedure never sets it.
-                retwval.SqlDbType = SqlDbType.Bit;
+                flagParam.SqlDbType = SqlDbType.Bit;
 
-                retwval.Direction = ParameterDirection.Output;
-                cmdselect.Parameters.Add(retwval);
+                flagParam.Direction = ParameterDirection.Output;
+                cmdselect.Parameters.Add(flagParam);
 
 
 
@@ -1002,7 +1002,7 @@ namespace BusinessLayer
                 con.Open();
                 cmdselect.ExecuteNonQuery();
 
-                check = Convert.ToBoolean(retwval.Value);
+                check = Convert.ToBoolean(flagParam.Value);
 
                 return check;
             }

@@ -76,7 +76,7 @@ namespace BusinessLayer
                    // This query returns dealer rows only (Player_Seq = N'Dealer') for one setting.
                    // The HAVING clause does the filtering after grouping, so the result has one
                    // row per group, and only the first row is read.
-                   cmd.CommandText = cmd.CommandText = "SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRoundg, "
+                   cmd.CommandText = "SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRoundg, "
                                             + " Blackjack_Simulator_SaveResult.Settings_ID,Blackjack_ResultFinal.Player_Seq,"
                                             + " Blackjack_Simulator_AlternateData.Sim_Dealer_Ern_Per_round AS SDEPR,"
                                             + " Blackjack_Simulator_AlternateData.PerHour AS PerHour,"
@@ -274,10 +274,7 @@ namespace BusinessLayer
 
                     if (dtWinLose.Rows.Count > 0)
                     {
-                        double ttw = 0;
-
-                        ttw = Convert.ToDouble(dtWinLose.Rows[0]["WinLose"]);
-                        dr["WinLose"] = ttw;
+                        dr["WinLose"] = Convert.ToDouble(dtWinLose.Rows[0]["WinLose"]);
                     }
                     // Total bets are scaled by 1000 in the same way, and the ISNULL guards make an
                     // empty result yield 0.
@@ -293,9 +290,7 @@ namespace BusinessLayer
                     sda.Fill(dtTotalBets);
                     if (dtTotalBets.Rows.Count > 0)
                     {
-                        double ttt = 0;
-                        ttt = Convert.ToDouble(dtTotalBets.Rows[0]["TotalBets"]);
-                        dr["TotalBets"] =ttt;
+                        dr["TotalBets"] = Convert.ToDouble(dtTotalBets.Rows[0]["TotalBets"]);
 
                     }
               } 
@@ -593,7 +588,7 @@ namespace BusinessLayer
                    cmd.Parameters.AddWithValue("@Settings_Id", Settings_Id);
                    
                    cmd.CommandType = CommandType.Text;
-                   cmd.CommandText = cmd.CommandText = "SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRoundg, "
+                   cmd.CommandText = "SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRoundg, "
                                             + " Blackjack_Simulator_SaveResult.Settings_ID,Blackjack_ResultFinal.Player_Seq,"
                                             + " Blackjack_Simulator_AlternateData.Sim_Dealer_Ern_Per_round AS SDEPR,"
                                             + " Blackjack_Simulator_AlternateData.PerHour AS PerHour,"
@@ -776,13 +771,10 @@ namespace BusinessLayer
 
                     if (dtWinLose.Rows.Count > 0)
                     {
-                        Int64 ttw = 0;
-
                         // Convert.ToInt64 rounds to the nearest whole number, with ties going to
                         // the even number. For example, 2.5 becomes 2 and 3.5 becomes 4, so
                         // fractional thousands are dropped from the display.
-                        ttw = Convert.ToInt64(dtWinLose.Rows[0]["WinLose"]);
-                        dr["WinLose"] = ttw;
+                        dr["WinLose"] = Convert.ToInt64(dtWinLose.Rows[0]["WinLose"]);
                     }
                     cmd.CommandText = "SELECT ISNULL((ISNULL(SUM(ISNUll(RF.TOTAL_BETS,0)),0))/1000,0) As TotalBets"
                                     +" FROM dbo.Blackjack_ResultFinal AS RF INNER JOIN"
@@ -796,10 +788,8 @@ namespace BusinessLayer
                     sda.Fill(dtTotalBets);
                     if (dtTotalBets.Rows.Count > 0)
                     {
-                        Int64 ttt = 0;
                         // The same rounding applies here. A scaled total of 12.7 is stored as 13.
-                        ttt = Convert.ToInt64(dtTotalBets.Rows[0]["TotalBets"]);
-                        dr["TotalBets"] =ttt;
+                        dr["TotalBets"] = Convert.ToInt64(dtTotalBets.Rows[0]["TotalBets"]);
 
                     }
               } 

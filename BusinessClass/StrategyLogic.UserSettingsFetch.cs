@@ -50,7 +50,7 @@ namespace BusinessLayer
                     cmd.Parameters.Clear();
                     // The ID is bound as a string and compared with Settings_ID on the server.
                     cmd.Parameters.AddWithValue("@SID", SID);
-                    cmd.CommandText = cmd.CommandText = @"SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRound, 
+                    cmd.CommandText = @"SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRound, 
                                         Blackjack_Simulator_SaveResult.Settings_ID,Blackjack_ResultFinal.Player_Seq,                                                                          
                                         Blackjack_Simulator_AlternateData.Sim_Dealer_Ern_Per_round AS SDEPR,
                                         Blackjack_Simulator_AlternateData.PerHour AS PerHour,
@@ -322,7 +322,7 @@ namespace BusinessLayer
                     // zero, or a zero round total, raises a divide error that ends up in the empty
                     // catch. PerHour multiplies the per-round figure by HandsPerRound. Example: -5
                     // per round with 60 gives -300.
-                    cmd.CommandText = cmd.CommandText = @"SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRound, Blackjack_Simulator_SaveResult.Settings_ID,Blackjack_ResultFinal.Player_Seq, 
+                    cmd.CommandText = @"SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRound, Blackjack_Simulator_SaveResult.Settings_ID,Blackjack_ResultFinal.Player_Seq, 
                                                         SUM(Blackjack_ResultFinal.Win_Lost_Amount) / SUM(Blackjack_Simulator_SaveResult.CRounds) AS SDEPR, 
                                                         (SUM(Blackjack_ResultFinal.Win_Lost_Amount) /SUM(Blackjack_Simulator_SaveResult.CRounds)) / Blackjack_Simulator_Players.Players AS PerHand, 
                                                         SUM(Blackjack_ResultFinal.Win_Lost_Amount) /SUM(Blackjack_Simulator_SaveResult.CRounds) AS PerRound, 

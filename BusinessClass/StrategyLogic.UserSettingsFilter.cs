@@ -60,8 +60,8 @@ namespace BusinessLayer
                     cmd.Parameters.AddWithValue("@Settings_ID", SQL_ID);
                     // Runs once per settings row, so each match costs several queries. Rows whose
                     // SaveResult, ResultFinal, Players or AlternateData link is missing drop out
-                    // of the inner joins and give an empty dtXY.
-                    cmd.CommandText = cmd.CommandText = @"SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRoundg, 
+                    // of the inner joins and give an empty dtAlternateData.
+                    cmd.CommandText = @"SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRoundg, 
                                         Blackjack_Simulator_SaveResult.Settings_ID,Blackjack_ResultFinal.Player_Seq,                                                                          
                                         Blackjack_Simulator_AlternateData.Sim_Dealer_Ern_Per_round AS SDEPR,
                                         Blackjack_Simulator_AlternateData.PerHour AS PerHour,
@@ -91,39 +91,39 @@ namespace BusinessLayer
                                         Blackjack_Simulator_AlternateData.Simulated_New_Dealer_Earning_Per_Hour
                                         HAVING (Blackjack_Simulator_SaveResult.Settings_ID = @Settings_ID) AND (Blackjack_ResultFinal.Player_Seq = N'Dealer')";
                     da1.SelectCommand = cmd;
-                    DataTable dtXY = new DataTable();
-                    da1.Fill(dtXY);
-                    if(dtXY.Rows.Count>0)
+                    DataTable dtAlternateData = new DataTable();
+                    da1.Fill(dtAlternateData);
+                    if(dtAlternateData.Rows.Count>0)
                     {
                     // A value is replaced only when its text is exactly "0.00". A null, "0", "0.0"
                     // or any other zero form is left as it is.
                     if(drow["SDEPR"].ToString()=="0.00")
                     {
-                        drow["SDEPR"] = dtXY.Rows[0]["SDEPR"];
+                        drow["SDEPR"] = dtAlternateData.Rows[0]["SDEPR"];
                     }
                     if (drow["TotalRound"].ToString() == "0.00")
                     {
-                        drow["TotalRound"] = dtXY.Rows[0]["TotalRound"];
+                        drow["TotalRound"] = dtAlternateData.Rows[0]["TotalRound"];
                     }
                     if (drow["PerHand"].ToString() == "0.00")
                     {
-                        drow["PerHand"] = dtXY.Rows[0]["PerHand"];
+                        drow["PerHand"] = dtAlternateData.Rows[0]["PerHand"];
                     }
                     if (drow["PerRound"].ToString() == "0.00")
                     {
-                        drow["PerRound"] = dtXY.Rows[0]["PerRound"];
+                        drow["PerRound"] = dtAlternateData.Rows[0]["PerRound"];
                     }
                     if (drow["PerHour"].ToString() == "0.00")
                     {
-                        drow["PerHour"] = dtXY.Rows[0]["PerHour"];
+                        drow["PerHour"] = dtAlternateData.Rows[0]["PerHour"];
                     }
                     if (drow["PerHourPerPlayer"].ToString() == "0.00")
                     {
-                        drow["PerHourPerPlayer"] = dtXY.Rows[0]["PerHourPerPlayer"];
+                        drow["PerHourPerPlayer"] = dtAlternateData.Rows[0]["PerHourPerPlayer"];
                     }
                     if (drow["Simulatednewdealerearningperhour"].ToString() == "0.00")
                     {
-                        drow["Simulatednewdealerearningperhour"] = dtXY.Rows[0]["Simulatednewdealerearningperhour"];
+                        drow["Simulatednewdealerearningperhour"] = dtAlternateData.Rows[0]["Simulatednewdealerearningperhour"];
                     }
                     
                     }
@@ -148,7 +148,7 @@ namespace BusinessLayer
                     double dEVTotalbyTotalRound = 0;
                     // The average is only worked out when the dealer query found a row. Without
                     // one, AVERAGEEV is set to "0.00".
-                    if (dtXY.Rows.Count > 0)
+                    if (dtAlternateData.Rows.Count > 0)
                     {
                         for (int i = 0; i < dtSAvedRoundResult.Rows.Count; i++)
                         {

@@ -677,7 +677,7 @@ namespace BusinessLayer
                     cmd.CommandType = CommandType.Text;
                     // Dealer totals for one setting. The HAVING clause restricts the result to the
                     // current Settings_ID and to the row where Player_Seq is 'Dealer'.
-                    cmd.CommandText = cmd.CommandText = "SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRoundg, " +
+                    cmd.CommandText = "SELECT SUM(Blackjack_Simulator_SaveResult.CRounds) as TotalRoundg, " +
                                         "Blackjack_Simulator_SaveResult.Settings_ID,Blackjack_ResultFinal.Player_Seq, " +
                                         "Blackjack_Simulator_AlternateData.Sim_Dealer_Ern_Per_round AS SDEPR," +
                                         "Blackjack_Simulator_AlternateData.PerHour AS PerHour," +
